@@ -1,0 +1,520 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Text;
+using System.Text.RegularExpressions;
+using System.Net;
+using System.Net.Sockets;
+
+namespace Evvelio.Util
+{
+    /// <summary>
+    /// Assortment of utility functions
+    /// </summary>
+    public class Tools
+    {
+        /// <summary>
+        /// Ordinal case is ignored using the current culture. Two nulls compare equal, and null
+        /// never equals a non-null string.
+        /// </summary>
+        public static Boolean Compare(String a, String b)
+        {
+            return String.Compare(a, b, true) == 0;
+        }
+
+        public static Boolean ToInt(String str, out Int32 res)
+        {
+            res = 0;
+
+            // An empty string fails at once, without going through Parse. A null string goes on to
+            // Parse.
+            if (str=="")
+            {
+                return false;
+            }
+
+            try
+            {
+                res = Int32.Parse(str);
+                return true;
+            }
+            catch(FormatException)
+            {
+                return false;
+            }
+        }
+
+        public static Boolean ToUInt(String str, out UInt32 res)
+        {
+            res = 0;
+
+            if (str == "")
+            {
+                return false;
+            }
+
+            try
+            {
+                res = UInt32.Parse(str);
+                return true;
+            }
+            catch (FormatException)
+            {
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Converts an array of strings into an array of integers.
+        /// </summary>
+        /// <param name="stringArray">The array of strings to convert.</param>
+        /// <returns>An array of integers filled with the values from the first argument.</returns>
+        /// <remarks>This method uses internally the Tools.ToInt method</remarks>
+        public static Int32[] ToIntArray(String[] stringArray)
+        {
+            // Entries that don't parse are dropped, so the result can be shorter than the input
+            // and indexes need not line up. For example, {"1","x","3"} gives {1,3}.
+            List<Int32> intArray = new List<Int32>(stringArray.Length);
+
+            int i;
+
+            foreach (string s in stringArray)
+            {
+                if (Tools.ToInt(s,out i))
+                {
+                    intArray.Add(i);
+                }
+            }
+
+            return intArray.ToArray();
+        }
+
+        /// <summary>
+        /// Bytes are decoded as UTF-7 only when the transfer encoding is none of the four named
+        /// ones. For those four the result is an empty string, and charset is not consulted.
+        /// </summary>
+        public static String DecodeText(Byte[] encodedBytes, String transferEncoding, String charset)
+        {
+            if (!Evvelio.Util.Tools.Compare(transferEncoding, "8BIT") && 
+                !Evvelio.Util.Tools.Compare(transferEncoding, "BINARY") &&
+                !Evvelio.Util.Tools.Compare(transferEncoding, "QUOTED-PRINTABLE") &&
+                !Evvelio.Util.Tools.Compare(transferEncoding, "BASE64"))
+            {
+                System.Text.UTF7Encoding utf7 = new UTF7Encoding();
+                return utf7.GetString(encodedBytes, 0, encodedBytes.Length);
+            }
+            return "";
+        }
+
+        public static String FromBase64(String charset, String encodedText)
+        {
+            // Null and empty pass through unchanged.
+            if (String.IsNullOrEmpty(encodedText))
+            {
+                return encodedText;
+            }
+
+            // An unknown charset name falls back to Encoding.Default instead of throwing.
+            Encoding enc = GetEncoding(charset);
+            byte[] byes = Convert.FromBase64String(encodedText);
+
+            return enc.GetString(byes, 0, byes.Length);
+        }
+
+        /// <summary>
+        /// Decodes e-mail subject
+        /// </summary>
+        /// <param name="encodedText">Encoded text</param>
+        /// <returns>Decoded text</returns>
+        public static String DecodeText(String encodedText)
+        {
+            // Null and empty are returned as given, and a result with no encoded words is returned
+            // unchanged.
+            if (String.IsNullOrEmpty(encodedText))
+            {
+                return encodedText;
+            }
+            Boolean foundEncodedText = false;
+
+            // This matches one RFC 2047 encoded word, =?charset?B|Q?text?=. The conditional group
+            // also eats the spaces that come before another encoded word, so adjacent words join
+            // without a gap.
+            Regex rgx = new Regex(@"=\?(?<code_page>[^?]+)\?(?<encoding_type>[B|Q])\?(?<text>[^?]*)\?=(?(?= +=\?) +)", RegexOptions.IgnoreCase | RegexOptions.Multiline);
+            // The evaluator sets foundEncodedText, which drives the recursion below.
+            String result = rgx.Replace(encodedText, delegate(Match m)
+            {
+                foundEncodedText = true;
+                String text = m.Groups["text"].Value;
+                if (String.IsNullOrEmpty(text))
+                {
+                    return text;
+                }
+
+                Encoding enc = GetEncoding(m.Groups["code_page"].Value);
+
+                
+                if (Evvelio.Util.Tools.Compare(m.Groups["encoding_type"].Value, "b"))
+                {
+                    byte[] bytes = Convert.FromBase64String(m.Groups["text"].Value);
+                    text = enc.GetString(bytes, 0, bytes.Length);
+                }
+                else if (Evvelio.Util.Tools.Compare(m.Groups["encoding_type"].Value, "q"))
+                {
+                    // In Q encoding an underscore stands for a space, and this must happen before
+                    // the hex escapes are expanded so that an escaped underscore survives.
+                    text = text.Replace("_", " ");
+                    List<Byte> bytes = new List<Byte>(text.Length);
+                    Regex bytesRgx = new Regex(@"(\=([0-9A-F][0-9A-F]))",RegexOptions.IgnoreCase|RegexOptions.Multiline);
+                    // Whole runs of =XX are decoded together so a multi-byte character stays
+                    // intact. For example, "=C3=A9" becomes bytes C3 A9, decoded as one UTF-8
+                    // character.
+                    rgx = new Regex(@"(=[0-9A-F][0-9A-F])+", RegexOptions.IgnoreCase);
+                    text = rgx.Replace(text, delegate(Match qpm)
+                        {
+                            // The list is shared across runs, so it is cleared before each one.
+                            bytes.Clear();
+                            MatchCollection matches = bytesRgx.Matches(qpm.Value);
+                            foreach (Match byteMatch in matches)
+                            {
+                                String b = byteMatch.Groups[2].Value;
+                                int iByte = Convert.ToInt32(b, 16);
+                                bytes.Add(Convert.ToByte(iByte));
+                            }
+                            byte[] byteText = bytes.ToArray();
+                            return enc.GetString(byteText, 0, byteText.Length);
+                    });
+                }
+                return text;
+            });
+            if (!foundEncodedText)
+            {
+                return result;
+            }
+
+            // The function repeats until a pass finds no encoded word, which handles decoded text
+            // that itself still contains encoded words.
+            return DecodeText(result);
+        }
+       
+
+        /// <summary>
+        /// Modified UTF-7 is rewritten into ordinary UTF-7 bytes, then decoded. '&amp;' opens a
+        /// shifted run as '+', ',' inside a run becomes '/', and '-' closes the run. The charset
+        /// argument is not used.
+        /// </summary>
+        public static String FromModifiedUTF7(String encodedText, String charset)
+        {
+            if (String.IsNullOrEmpty(encodedText))
+            {
+                return encodedText;
+            }
+
+            List<Byte> utf7 = new List<Byte>(encodedText.Length);
+            Boolean plg = false;
+            char last = '\0';
+
+            for (int i = 0; i < encodedText.Length; i++)
+            {
+                switch (encodedText[i])
+                {
+                    case '&':
+                        if (!plg)
+                        {
+                            plg = true;
+                            utf7.Add((Byte)'+');
+                        }
+                        else
+                        {
+                            utf7.Add((Byte)'&');
+                        }
+                        break;
+                    case '-':
+                        // A '-' straight after the opening '&' is treated as the escape for a
+                        // literal ampersand.
+                        if ((plg) && (last == '&'))
+                        {
+                            utf7.Add((Byte)'&');
+                        }
+                        else
+                        {
+                            utf7.Add((Byte)'-');
+                        }
+                        plg = false;
+                        break;
+                    case ',':
+                        utf7.Add(plg ? (Byte)'/' : (Byte)',');
+                        break;
+                    default:
+                        utf7.Add((Byte)encodedText[i]);
+                        break;
+                }
+                last = encodedText[i];
+            }
+            byte[] b = Encoding.Convert(Encoding.UTF7, Encoding.Unicode, utf7.ToArray());
+            return Encoding.Unicode.GetString(b);
+        }
+
+        public enum ENCODE_TYPE
+        {
+            CODED_PRINTABLE,
+            BASE64
+        };
+        public static String ToQuotedPrintableOrBase64(String text, String codePage, ENCODE_TYPE encType)
+        {
+            if (String.IsNullOrEmpty(text))
+            {
+                return text;
+            }
+
+            String hex;
+            StringBuilder sb;
+            int res;
+
+            switch (encType)
+            {
+                case ENCODE_TYPE.CODED_PRINTABLE:
+                    sb = new StringBuilder();
+                    for (int i = 0; i < text.Length; i++)
+                    {
+                        res = Convert.ToInt32(text[i]);
+                        // Control characters, '=' (61) and anything above '~' are escaped. For
+                        // example, '=' becomes "=3D" and a tab becomes "=09". Characters above 255
+                        // give more than two hex digits.
+                        if (res < 32 || res == 61 || res > 126)
+                        {
+                            hex = res.ToString("X").ToUpper();
+                            if (hex.Length == 1)
+                            {
+                                hex = "0" + hex;
+                            }
+                            sb.Append("=");
+                            sb.Append(hex);
+                        }
+                        else
+                        {
+                            sb.Append(text[i]);
+                        }
+                    }
+                    return sb.ToString();
+                case ENCODE_TYPE.BASE64:
+                    Encoding enc;
+                    try
+                    {
+                        // An unknown code page falls back to Encoding.Default.
+                        enc = Encoding.GetEncoding(codePage);
+                    }
+                    catch (Exception)
+                    {
+                        enc = Encoding.Default;
+                    }
+
+                    string res2 = Convert.ToBase64String(enc.GetBytes(text));
+                    return res2;
+                default:
+                    return String.Empty;
+            }
+        }
+        public static String ToModifiedUTF7(String text, Char hierarchySeparator)
+        {
+            string chars = "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789+,=";
+            int b = hierarchySeparator;
+            List<Byte> buffer = new List<Byte>(3);
+            buffer.Add((Byte)chars[0]);
+            // The separator's two nibbles index the 64-character alphabet. The low nibble is
+            // shifted left by 2, so its index stays below 64.
+            buffer.Add((Byte)chars[(b & 0xF0) >> 4]);
+            buffer.Add((Byte)chars[(b & 0xF) << 2]);
+            byte[] u7buffer = Encoding.Convert(Encoding.Unicode, Encoding.UTF7, buffer.ToArray());
+
+            StringBuilder utf7 = new StringBuilder(u7buffer.Length / 2 * 7 + 6);
+            int encode = 0;
+            int qty = 0;
+            bool plg = false;
+            int remaining = u7buffer.Length;
+            int j = 0;
+            int len = u7buffer.Length;
+            while (j < len)
+            {
+                // Delimiter
+                if (!plg && (u7buffer[j] == hierarchySeparator))
+                {
+                    utf7.Append('&');
+                    utf7.Append(buffer);
+                    utf7.Append('-');
+                    j++;
+                    remaining--;
+                }
+                else
+                {
+                    // utf8 -> decoder
+                    int U;
+                    int bytes = 0;
+                    // UTF-8 lead-byte decoding. The number of continuation bytes follows from the
+                    // lead byte's range, and any malformed sequence makes the whole result an
+                    // empty string.
+                    if (u7buffer[j] < 0x80)
+                    {
+                        U = u7buffer[j];
+                        bytes = 0;
+                    }
+                    else if (u7buffer[j] < 0xC2) return "";
+                    else if (u7buffer[j] < 0xE0)
+                    {
+                        U = u7buffer[j] & 0x1F;
+                        bytes = 1;
+                    }
+                    else if (u7buffer[j] < 0xF0)
+                    {
+                        U = u7buffer[j] & 0x0F;
+                        bytes = 2;
+                    }
+                    else if (u7buffer[j] < 0xF8)
+                    {
+                        U = u7buffer[j] & 0x07;
+                        bytes = 3;
+                    }
+                    else if (u7buffer[j] < 0xFC)
+                    {
+                        U = u7buffer[j] & 0x03;
+                        bytes = 4;
+                    }
+                    else if (u7buffer[j] < 0xFE)
+                    {
+                        U = u7buffer[j] & 0x01;
+                        bytes = 5;
+                    }
+                    else return "";
+
+                    // This guards against reading past the buffer when a lead byte promises more
+                    // bytes than are left.
+                    if (bytes > remaining) return "";
+                    
+                    ++j;
+                    --remaining;
+                    for (int k = 0; k < bytes; ++k)
+                    {
+                        if ((u7buffer[j + k] & 0xC0) != 0x80) return "";
+
+                        U = U << 6 | u7buffer[j + k] & 0x3F;
+                    }
+
+                    if (bytes > 1)
+                    {
+                        // This rejects overlong forms, where the value would fit in a shorter
+                        // sequence.
+                        if (U >> (5 * bytes + 1) == 0)
+                            return "";
+                    }
+
+                    j += bytes;
+                    remaining -= bytes;
+                    // end utf8->decoder
+
+                    // Visualizable chars
+                    if ((U < 0x20) || (U >= 0x7f))
+                    {
+                        if (!plg)
+                        {
+                            utf7.Append('&');
+                            plg = true;
+                            encode = 0;
+                            qty = 10;
+                        }
+                        // Values beyond 16 bits do not fit the 16-bit packing, so they are
+                        // replaced by 0xFFFE.
+                        if ((U & ~0xFFFF) != 0)
+                        {
+                            U = 0xFFFE;
+                        }
+
+                        // Each 16-bit unit is packed into 6-bit groups. qty tracks how many bits
+                        // are still unwritten, and encode carries the leftover low bits into the
+                        // next group.
+                        utf7.Append(chars[encode | (U >> qty)]);
+                        qty -= 6;
+                        while (qty >= 0)
+                        {
+                            utf7.Append(chars[(U >> qty) & 0x3F]);
+                            qty -= 6;
+                        }
+
+                        encode = (U << (-qty)) & 0x3F;
+                        qty += 16;
+                    }
+                    else
+                    {
+                        if (plg)
+                        {
+                            // qty above 10 means leftover bits are pending, so a final padded
+                            // group is written before the closing '-'.
+                            if (qty > 10)
+                            {
+                                utf7.Append(chars[encode]);
+                            }
+                            utf7.Append('-');
+                            plg = false;
+                        }
+                        utf7.Append(U);
+                        if (U == '&')
+                        {
+                            utf7.Append('-');
+                        }
+                    }
+                    
+                }
+                
+            }
+
+            // A shifted run still open at the end is closed the same way.
+            if (plg) 
+            {
+                if (qty > 10)
+                {
+                    utf7.Append(chars[encode]);
+                }
+                utf7.Append('-');
+            }
+            return utf7.ToString();
+        }
+
+
+        /// <summary>
+        /// Any failure to resolve the name, including a null or unknown charset, falls back to
+        /// Encoding.Default.
+        /// </summary>
+        private static Encoding GetEncoding(string codePage)
+        {
+            try
+            {
+                return Encoding.GetEncoding(codePage);
+            }
+            catch (Exception)
+            {
+                return Encoding.Default;
+            }
+        }
+
+        /// <summary>
+        /// Return the first IPv4 address without using is an IPv6 address
+        /// </summary>
+        /// <param name="addresses">List of IP Address to discriminate</param>
+        /// <returns>First IPv4 address or null in no address</returns>
+        public static IPAddress GetFirstIPv4Address(IPAddress[] addresses)
+        {
+            IPAddress address = null;
+
+            foreach (IPAddress iaddress in addresses)
+            {
+                // Every family except IPv6 is accepted, and the first one in array order wins. An
+                // empty array returns null.
+                if (iaddress.AddressFamily != AddressFamily.InterNetworkV6)
+                {
+                    address = iaddress;
+                    break;
+                }
+            }
+
+            return address;
+        }
+    }
+}

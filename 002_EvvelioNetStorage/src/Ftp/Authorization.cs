@@ -1,0 +1,124 @@
+using Evvelio.Net.Tools;
+using System;
+using System.Text;
+
+namespace Evvelio.Net.Storage.Ftp
+{
+    internal class Authorization : FtpCommand
+    {
+        /// <summary>
+        /// An empty password is allowed; only the user name is required.
+        /// </summary>
+        public Authorization(string user, string password)
+        {
+            if (string.IsNullOrEmpty(user))
+                throw new ArgumentException("user argument is null or empty");
+
+            Username = user;
+            Password = password;
+            Authenticated = false;
+            ServerType = FtpServerType.Unknown;
+            UseMLSD = false;
+        }
+
+        public string Username { get; private set; }
+
+        public string Password { get; private set; }
+
+        public bool Authenticated { get; private set; }
+
+        public FtpServerType ServerType { get; private set; }
+
+        public bool UseMLSD { get; private set;}
+
+        public string RemoteDirectory { get; private set; }
+
+        protected override FtpResult InternalExecute(Connection connection)
+        {
+            // Username
+            FtpResponse r1 = connection.SendCommand("USER " + Username);
+            // A 2xx reply to USER means no password is needed.
+            if (r1.Type == FtpResponse.FtpResponseType.CompletedOK)
+            {
+                Authenticated = true;
+                return FtpResult.OK;
+            }
+            else if (r1.Type == FtpResponse.FtpResponseType.CompletedPartial)
+            {
+                //Password
+                r1 = connection.SendCommand("PASS " + Password);
+                // Only 202 and 230 count as logged in; a 332 asking for an account is treated as
+                // failure.
+                Authenticated = r1.Id == 202 || r1.Id == 230;
+            }
+
+            if (!Authenticated)
+            {
+                return FtpResult.Error("Authentication failed. Response: ", r1);
+            }
+
+            // Feature detection runs only after a known system type, since an unknown type aborts
+            // login.
+            FtpResult sys = DetectSystemType(connection);
+            if (sys != Result.ResultType.OK)
+                return sys;
+            else
+                return DetectFeatures(connection);
+        }
+
+        private FtpResult DetectSystemType(Connection c)
+        {
+            //SYST
+            FtpResponse r3 = c.SendCommand("SYST");
+            // Matching ignores case; the first of UNIX or WINDOWS found wins.
+            if (r3.Contains("UNIX") != null)
+                ServerType = FtpServerType.Unix;
+            else if (r3.Contains("WINDOWS") != null)
+                ServerType = FtpServerType.Windows;
+
+            if (ServerType == FtpServerType.Unknown)
+                return FtpResult.Error("Could not detect the OS type of the server. Response: ", r3);
+
+            return FtpResult.OK;
+        }
+
+        private FtpResult DetectFeatures(Connection c)
+        {
+            FtpResponse r4 = c.SendCommand("FEAT");
+            
+            // UTF-8 is switched on only if the server accepts it; otherwise the connection keeps
+            // its encoding.
+            FtpResponse r5 = c.SendCommand("OPTS UTF8 ON");
+            if (FtpResponse.IsCompletedOK(r5))
+                c.Encoding = Encoding.UTF8;
+
+            foreach (string line in r4.Lines)
+            {
+                // Any FEAT line mentioning MLST enables MLSD listings.
+                if (line.Contains("MLST"))
+                    UseMLSD = true;
+            }
+
+            //Check the working directory
+            FtpResponse r6 = c.SendCommand("PWD");
+            if (!FtpResponse.IsCompletedOK(r6))
+                return FtpResult.Error("Could not get working directory", r6);
+            else
+            {
+                // The directory is the text between the first two double quotes of the PWD reply,
+                // for example "/home" gives /home.
+                int index = r6.Lines[0].IndexOf("\"");
+                int index2 = -1;
+                if( index >= 0 )
+                    index2 = r6.Lines[0].IndexOf("\"", index + 1);
+
+                if (index2 > index)
+                	RemoteDirectory = r6.Lines[0].Substring(index + 1, index2 - index - 1);
+                else
+                    return FtpResult.Error("Could not get working directory", r6);
+            }
+            
+            return FtpResult.OK;
+        }
+    }
+}

@@ -1,0 +1,28 @@
+Public Class clsRemoteKeyboard
+	
+	''' <summary>
+	''' Carries an already encoded buffer. Sending it is left to whichever object handles this
+	''' event.
+	''' </summary>
+	Public Event OnKeyboardCommandToSend(ByRef CommandBuff As Byte())
+	
+	Public Sub New()
+		MyBase.New
+		Me.oRemoteKeyboadProtocol = New clsKeyboardProtocol
+	End Sub
+	
+	Private WithEvents oRemoteKeyboadProtocol As clsKeyboardProtocol
+	
+	Public Sub HandlePS2Keys(ByVal vKeyCode As Integer, ByVal KeyType As Integer)
+		' The key code and key type are passed unchanged to the encoder, which writes them in
+		' that order.
+		Dim buff As Byte() = Me.oRemoteKeyboadProtocol.EncodeKeybordKey(vKeyCode, KeyType)
+		RaiseEvent OnKeyboardCommandToSend(buff)
+	End Sub
+	
+	Public Sub HandlePS2ScanCode(ByVal ScanCode As Byte)
+		Dim buff As Byte() = Me.oRemoteKeyboadProtocol.EncodeKeybordScanCode(ScanCode)
+		RaiseEvent OnKeyboardCommandToSend(buff)
+	End Sub
+	
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class frmLineCalculator
+    Inherits System.Windows.Forms.Form
+
+End Class
