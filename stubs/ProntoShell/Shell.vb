@@ -1,0 +1,125 @@
+' Stand-in for the notetaker's shell program, the start of the suite: it prepares the device folders,
+' calls every part's Loader.load(), lists the registered menu items in a window and raises
+' On_MenuItemClick of the AppManager that owns the picked item (or the item named by --open <text>).
+Imports System.IO
+Imports System.Reflection
+
+Public Class Shell
+    Inherits Form
+
+    Private ReadOnly Tree As New TreeView
+
+    ''' <summary>Where the built assemblies and the parts' shipped data files (data\...) are.</summary>
+    Public Shared ReadOnly Property BinFolder() As String
+        Get
+            Return AppDomain.CurrentDomain.BaseDirectory
+        End Get
+    End Property
+
+    <STAThread()> _
+    Public Shared Sub Main(ByVal args() As String)
+        PrepareDevice()
+        LoadParts()
+        Dim shell As New Shell
+        For i As Integer = 0 To args.Length - 2
+            If args(i) = "--open" Then
+                Dim name As String = args(i + 1)
+                AddHandler shell.Shown, Sub() Open(name)
+            End If
+        Next
+        Application.Run(shell)
+    End Sub
+
+    ''' <summary>Creates the device folders and copies the parts' data files into them: data\Localize to the
+    ''' localisation folder, data\User (where missing) to the user folder, data\StorageCard (where missing) to
+    ''' the storage card; the program folder gets the built assemblies.</summary>
+    Public Shared Sub PrepareDevice()
+        Dim program As String = Pronto.Strings.Pathes.ProgramFolder()
+        For Each folder As String In New String() {program, Pronto.Strings.Pathes.Localize(-1), Pronto.Strings.Pathes.User(), _
+                                                   Pronto.Strings.Pathes.StorageCard(), Pronto.Strings.Pathes.Beep()}
+            Directory.CreateDirectory(folder)
+        Next
+        Dim data As String = Path.Combine(BinFolder, "data")
+        CopyTree(Path.Combine(data, "Localize"), Pronto.Strings.Pathes.Localize(-1), True)
+        CopyTree(Path.Combine(data, "User"), Pronto.Strings.Pathes.User(), False)
+        CopyTree(Path.Combine(data, "StorageCard"), Pronto.Strings.Pathes.StorageCard(), False)
+        For Each f As String In Directory.GetFiles(BinFolder)
+            Dim target As String = program & "\" & Path.GetFileName(f)
+            If Path.GetFullPath(f) <> Path.GetFullPath(target) Then File.Copy(f, target, True)
+        Next
+    End Sub
+
+    Private Shared Sub CopyTree(ByVal source As String, ByVal target As String, ByVal overwrite As Boolean)
+        If Not Directory.Exists(source) Then Return
+        For Each f As String In Directory.GetFiles(source, "*", SearchOption.AllDirectories)
+            Dim dest As String = Path.Combine(target, f.Substring(source.Length + 1))
+            Directory.CreateDirectory(Path.GetDirectoryName(dest))
+            If overwrite OrElse Not File.Exists(dest) Then File.Copy(f, dest, True)
+        Next
+    End Sub
+
+    ''' <summary>Calls Loader.load() of every part in the program folder that has one.</summary>
+    Public Shared Sub LoadParts()
+        For Each f As String In Directory.GetFiles(BinFolder, "*.dll")
+            Dim asm As Assembly
+            Try
+                asm = Assembly.LoadFrom(f)
+                If Not Array.Exists(asm.GetReferencedAssemblies(), Function(n) n.Name = "Pronto") Then Continue For
+            Catch ex As Exception
+                Continue For
+            End Try
+            For Each t As Type In asm.GetExportedTypes()
+                If t.Name <> "Loader" Then Continue For
+                Dim load As MethodInfo = t.GetMethod("load", BindingFlags.Public Or BindingFlags.Static Or BindingFlags.IgnoreCase)
+                If load Is Nothing Then Continue For
+                Try
+                    load.Invoke(Nothing, Nothing)
+                Catch ex As TargetInvocationException
+                    Console.WriteLine("shell: " & t.FullName & ".load failed: " & ex.InnerException.ToString())
+                End Try
+            Next
+        Next
+    End Sub
+
+    ''' <summary>Raises On_MenuItemClick for the registered item (or sub-item) with this text.</summary>
+    Public Shared Function Open(ByVal text As String) As Boolean
+        Dim owner As Pronto.AppManager = Nothing
+        Dim mi As MenuItem = Pronto.AppManager.FindMenuItem(text, owner)
+        If mi Is Nothing Then
+            Console.WriteLine("shell: no menu item " & text)
+            Return False
+        End If
+        owner.MenuItemClick(mi)
+        Return True
+    End Function
+
+    Public Sub New()
+        Me.Text = "Pronto"
+        Me.ClientSize = New Drawing.Size(400, 400)
+        Tree.Dock = DockStyle.Fill
+        Controls.Add(Tree)
+        For Each m As Pronto.AppManager In Pronto.AppManager.Registered
+            For Each mi As MenuItem In m.MenuItems
+                Tree.Nodes.Add(NodeOf(m, mi))
+            Next
+        Next
+        AddHandler Tree.NodeMouseDoubleClick, Sub(s, e) Pick(e.Node)
+        AddHandler Tree.KeyDown, Sub(s, e) If e.KeyCode = Keys.Enter AndAlso Tree.SelectedNode IsNot Nothing Then Pick(Tree.SelectedNode)
+    End Sub
+
+    Private Shared Function NodeOf(ByVal owner As Pronto.AppManager, ByVal mi As MenuItem) As TreeNode
+        Console.WriteLine("shell: menu item " & mi.Text)
+        Dim node As New TreeNode(mi.Text)
+        node.Tag = New KeyValuePair(Of Pronto.AppManager, MenuItem)(owner, mi)
+        For Each child As MenuItem In mi.MenuItems
+            node.Nodes.Add(NodeOf(owner, child))
+        Next
+        Return node
+    End Function
+
+    Private Shared Sub Pick(ByVal node As TreeNode)
+        Dim item As KeyValuePair(Of Pronto.AppManager, MenuItem) = DirectCast(node.Tag, KeyValuePair(Of Pronto.AppManager, MenuItem))
+        item.Key.MenuItemClick(item.Value)
+    End Sub
+
+End Class
