@@ -1,3 +1,4 @@
+Imports ProntoAppsDevices.Wifi
 Imports System.Runtime.InteropServices
 Imports Pronto
 Imports Pronto.StandardDialogs

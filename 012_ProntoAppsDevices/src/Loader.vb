@@ -5,6 +5,6 @@ Public Class Loader
     ''' Shared, so callers can invoke it without creating a Loader instance.
     ''' </summary>
     Public Shared Sub load()
-        Pronto.ProntoInterface.Load()
+        ProntoInterface.Load()
     End Sub
 End Class

@@ -425,7 +425,6 @@ Partial Public Class Wifi
 
     End Sub
 
-    Private Property APName As String
 
 
     Public Sub UpdatePreferredList(ByVal boIsSwitchOn As Boolean)

@@ -587,7 +587,7 @@ Partial Public Class Wifi
                     End If
                 End If
             End If
-            FlagConnectNew = m_enWLANConnectionStatus < Wifi.ENUM_WLANCONNECTIONSTATUS_TYP.CONNECTEDandGatewayFound
+            FlagConnectNew = m_enWLANConnectionStatus < Wifi.ENUM_WLANCONNECTIONSTATUS_TYP.CONNECTED
         Catch exp As Exception
         End Try
 

@@ -77,8 +77,8 @@ Partial Public Class Wifi
         Try
             For Each objNetwork As clsNetworkDefinition In NWdefs
                 If objNetwork.SSID = strAutomaticEncryptionModeSearchSSIDPara Then
-                    If objNetwork.AutomaticEncryptionModeSearch = clsNetworkDefinition.ENUM_DETECTMODE_TYP.DETECTMODE Then
-                        objNetwork.AutomaticEncryptionModeSearch = clsNetworkDefinition.ENUM_DETECTMODE_TYP.DONE
+                    If objNetwork.AutomaticEncryptionModeSearch = ENUM_DETECTMODE_TYP.DO_IT Then
+                        objNetwork.AutomaticEncryptionModeSearch = ENUM_DETECTMODE_TYP.DONE
                         If Wifi.obj.objclsWifiSettings.intWriteLog >= 2 Then Wifi.obj.objclsLog.WriteLog("UpdateList_AutomaticEncryptionModeSearchSettingFoundFor:: AutomaticEncryptionModeSearch = ENUM_DETECTMODE_TYP.DONE")
 
                         ' The mode that was being tried when the network was found becomes the
@@ -110,7 +110,7 @@ Partial Public Class Wifi
             Dim boFound As Boolean = False
             For Each objNetwork As clsNetworkDefinition In NWdefs
                 If objNetwork.SSID = strAutomaticEncryptionModeSearchSSIDPara Then
-                    If objNetwork.AutomaticEncryptionModeSearch = clsNetworkDefinition.ENUM_DETECTMODE_TYP.DETECTMODE Then
+                    If objNetwork.AutomaticEncryptionModeSearch = ENUM_DETECTMODE_TYP.DO_IT Then
 
                         ' An empty queue means every candidate mode has been tried. The search is
                         ' closed, the profile is deactivated, the flag to announce the failure is
@@ -118,7 +118,7 @@ Partial Public Class Wifi
                         If m_queueAutomaticEncryptionMode.Count = 0 Then
                             m_boSpeak_AutomaticEncryptionModeSearch_ModeNotFound = True
 
-                            objNetwork.AutomaticEncryptionModeSearch = clsNetworkDefinition.ENUM_DETECTMODE_TYP.DONE
+                            objNetwork.AutomaticEncryptionModeSearch = ENUM_DETECTMODE_TYP.DONE
                             If Wifi.obj.objclsWifiSettings.intWriteLog >= 2 Then Wifi.obj.objclsLog.WriteLog("UpdateList_AutomaticEncryptionModeSearchChangeSettingFor:: AutomaticEncryptionModeSearch = ENUM_DETECTMODE_TYP.DONE")
 
                             objNetwork.activeProfile = False
@@ -166,7 +166,7 @@ Partial Public Class Wifi
                     nwPara.Authentication = OpenNETCF.Net.NetworkInformation.AuthenticationMode.Open
                     nwPara.boInfrastructureMode = True
                     nwPara.EAAPParameters.Enable8021x = False
-                    nwPara.Encr = OpenNETCF.Net.NetworkInformation.WEPStatus.EncryptionDisabled
+                    nwPara.Encr = OpenNETCF.Net.NetworkInformation.WEPStatus.WEPDisabled
                     nwPara.EAAPParameters.EapType = OpenNETCF.Net.NetworkInformation.EAPType.PEAP
 
                 Case ENUM_WLANENCRYPTIONMODE_TYP.WEP_Mode

@@ -296,6 +296,15 @@ Partial Public Class Wifi
     End Class
 
 
+    ''' <summary>
+    ''' Compared with clsWifiSettings.WarningPossibleErrorInternWLANAdapterWrongKey; 0 switches the
+    ''' wrong-key warning off.
+    ''' </summary>
+    Public Enum ENUM_WARNINGPOSSIBLEERRORINTERNWLANADAPTER_TYP As Integer
+        No_Warning
+    End Enum
+
+
     Public Enum ENUM_DETECTMODE_TYP As Integer
         DO_NOT
         DO_IT
