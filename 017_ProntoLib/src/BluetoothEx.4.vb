@@ -8,7 +8,7 @@ Imports OpenNETCF.Net.NetworkInformation
 Partial Public Class BluetoothEx
 
 #Region "Nested types"
-    Partial Private Class SyncWindow
+    Partial Friend Class SyncWindow
         Inherits MessageWindow
 
         Public Event OnBluetoothStatus As OnBluetoothStatusEventHandler

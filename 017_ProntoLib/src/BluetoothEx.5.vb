@@ -4,7 +4,7 @@ Imports System.Threading
 Imports Microsoft.WindowsCE.Forms
 
 Partial Public Class BluetoothEx
-    Partial Private Class SyncWindow
+    Partial Friend Class SyncWindow
         Inherits MessageWindow
 
         Public Delegate Sub OnAVDTPStateChangedEventHandler(ByVal Device As BluetoothDevice, ByVal State As BluetoothEx.AVDTP_STATE)

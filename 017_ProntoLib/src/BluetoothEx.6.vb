@@ -28,6 +28,11 @@ Partial Public Class BluetoothEx
 		BTM_SNIFF = &H2
 		BTM_PARK = &H3
 		BTM_UNKNOWN = &HFF
+		ACTIVE = BTM_ACTIVE
+		HOLD = BTM_HOLD
+		SNIFF = BTM_SNIFF
+		PARK = BTM_PARK
+		UNKNOWN = BTM_UNKNOWN
 	End Enum
 
 	''' <summary>
@@ -110,6 +115,9 @@ Partial Public Class BluetoothEx
 		BT_AVDTP_STATE_DISCONNECTED = 0
 		BT_AVDTP_STATE_SUSPENDED
 		BT_AVDTP_STATE_STREAMING
+		DISCONNECTED = BT_AVDTP_STATE_DISCONNECTED
+		SUSPENDED = BT_AVDTP_STATE_SUSPENDED
+		STREAMING = BT_AVDTP_STATE_STREAMING
 	End Enum
 
 	Private Enum BTENUM_DEVICE_CLASS
@@ -123,6 +131,7 @@ Partial Public Class BluetoothEx
 		BTENUM_DEVICE_HID
 		BTENUM_DEVICE_PAN
 		BTENUM_DEVICE_HANDSFREE 'Hands-free Profile
+		STR_DC_PERIPHERAL = BTENUM_DEVICE_HID
 	End Enum
 
 
@@ -363,6 +372,10 @@ Partial Public Class BluetoothEx
 			deviceAddress = device.Address.ToBytes()
 			iServiceGuid = service
 			iPort = 0
+		End Sub
+
+		Public Sub New(ByVal device As BluetoothDevice, ByVal service As ServiceTypes)
+			Me.New(device, ServiceGuid(service))
 		End Sub
 
 		Public Sub New(ByVal deviceAddress() As Byte, ByVal service As Guid)

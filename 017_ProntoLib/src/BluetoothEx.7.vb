@@ -66,6 +66,7 @@ Partial Public Class BluetoothEx
         ESDP_UPNP_IP_PAN = &H1300
         ESDP_UPNP_IP_LAP = &H1301
         ESDP_UPNP_L2CAP = &H1302
+        Serial = SerialPort
     End Enum
 
     ''' <summary>
@@ -79,6 +80,13 @@ Partial Public Class BluetoothEx
         HS_SDP_QUERY_FAILED
         HS_CONNECT_FAILED
         HS_DISCONNECT_FAILED
+        UNKNOWN = HS_UNKNOWN
+        CONNECTED = HS_CONNECTED
+        DISCONNECTED = HS_DISCONNECTED
+        STATE_DISCONNECTED = HS_DISCONNECTED
+        SDP_QUERY_FAILED = HS_SDP_QUERY_FAILED
+        CONNECT_FAILED = HS_CONNECT_FAILED
+        DISCONNECT_FAILED = HS_DISCONNECT_FAILED
     End Enum
 
     ''' <summary>
@@ -90,6 +98,11 @@ Partial Public Class BluetoothEx
         PS_BOUND
         PS_CONNECTED
         PS_DISCONNECTED
+        UNKNOWN = PS_UNKNOWN
+        UNBOUND = PS_UNBOUND
+        BOUND = PS_BOUND
+        CONNECTED = PS_CONNECTED
+        DISCONNECT = PS_DISCONNECTED
     End Enum
 
     Public Delegate Sub OnAVDTPStateChangedEventHandler(ByVal Device As BluetoothDevice, ByVal State As AVDTP_STATE)
@@ -127,6 +140,9 @@ Partial Public Class BluetoothEx
         BTR_MASTER = 0 ' Indicates that the device is the master.
         BTR_SLAVE ' Indicates that the device is the slave.
         BTR_UNKNOWN = &HFF ' Unknown role situation. 
+        MASTER = BTR_MASTER
+        SLAVE = BTR_SLAVE
+        UNKNOWN = BTR_UNKNOWN
     End Enum
 
     ''' <summary>

@@ -411,6 +411,7 @@ Public Class Braille
         Dot7 = 64
         Dot8 = 128
         Dot78 = 192
+        NOATTRIB = None
     End Enum
 
     Protected WithEvents Port As SerialPort

@@ -25,6 +25,7 @@ Public Class RemoteBraille
         IDLE = 0
         RUNNING = 1
         PAUSED = 2
+        Working = RUNNING
     End Enum
     Public Delegate Sub OnStatusChangeEventHandler(ByVal Status As REMOTE_BRAILLE_STATUS)
     Public Event OnStatusChange As OnStatusChangeEventHandler

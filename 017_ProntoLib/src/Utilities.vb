@@ -45,6 +45,8 @@ Partial Public Class Utilities
         ASCM_Bluetooth
         ASCM_IRDA
         ASCM_Network
+        CONN_USB = ASCM_USB
+        CONN_SERIAL = ASCM_SerialCable
     End Enum
 
     Public Enum TypeOfRegSave As Integer
@@ -426,6 +428,11 @@ Partial Public Class Utilities
         PRONTO_BS = 5
         POCKET_PC = 6
         PRONTO_18NT = 7
+        PPC = POCKET_PC
+        AT2 = PRONTO_40
+        CEQRFWVGA = PRONTO_QS
+        Iris = 8
+        Trekker = 9
     End Enum
     Private Const DEVICE_ID_TYPE_MICROSOFT As Integer = 0
     Private Const DEVICE_ID_TYPE_KUK As Integer = 1

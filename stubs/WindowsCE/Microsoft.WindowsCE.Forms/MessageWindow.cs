@@ -19,7 +19,7 @@ namespace Microsoft.WindowsCE.Forms
         }
     }
 
-    public class MessageWindow : IDisposable
+    public partial class MessageWindow : IDisposable
     {
         public IntPtr Hwnd { get; private set; }
 
