@@ -105,9 +105,15 @@ namespace OpenNETCF.Net.NetworkInformation
 
     public class IPInterfaceProperties
     {
-        public List<IPAddress> DhcpServerAddresses = new List<IPAddress>();
-        public GatewayIPAddressInformationCollection GatewayAddresses = new GatewayIPAddressInformationCollection();
-        public List<IPAddress> WinsServersAddresses = new List<IPAddress>();
+        public List<IPAddress> DhcpServerAddresses { get; } = new List<IPAddress>();
+        public GatewayIPAddressInformationCollection GatewayAddresses { get; } = new GatewayIPAddressInformationCollection();
+        public List<IPAddress> WinsServersAddresses { get; } = new List<IPAddress>();
+    }
+
+    public partial interface INetworkInterface
+    {
+        IPAddress CurrentIpAddress { get; }
+        IPInterfaceProperties GetIPProperties();
     }
 
     public partial class NetworkInterface
