@@ -97,6 +97,7 @@ Public Class RTC
             buf(3) = Bin2Bcd(Value.Hour)
             buf(4) = Bin2Bcd(Value.Day)
             buf(5) = Bin2Bcd(Value.Month)
+            I2C.WriteRTC(1, buf, 6)
         End Set
     End Property
 

@@ -1,0 +1,288 @@
+/* Stand-in for the coredll functions that 017_ProntoLib declares, apart from the message queues and
+ * window messages (msgqueue.c, window.c). Events (CreateEvent, EventModify, waits) really block and
+ * wake; WaitForMultipleObjects waits on events and queues alike. Device files ("PTO0:", "BTD0:",
+ * "COM6:", ...) open as handles; the input driver PTO0: keeps what its SET controls write for the
+ * matching GET, and a port made by RegisterDevice reports its RFCOMM channel. The rest answers plain
+ * success values: no process is started, no sound is played, no dial-up connection exists. */
+#define _GNU_SOURCE
+#include <pthread.h>
+#include <stdint.h>
+#include <stdio.h>
+#include <stdlib.h>
+#include <string.h>
+#include <strings.h>
+#include <time.h>
+#include <unistd.h>
+
+#define WAIT_OBJECT_0 0
+#define WAIT_TIMEOUT 258
+#define WAIT_FAILED -1
+#define EVBASE 0x52000
+#define DEVBASE 0x53000
+#define NEV 256
+#define NDEV 64
+
+int WaitForSingleObject(intptr_t h, int32_t ms) __attribute__((weak));
+
+static pthread_mutex_t mx = PTHREAD_MUTEX_INITIALIZER;
+static pthread_cond_t cv = PTHREAD_COND_INITIALIZER;
+static int last_error;
+
+/* ---- events ---- */
+typedef struct { int used, manual, set; } event;
+static event evs[NEV];
+
+static event *ev(intptr_t h)
+{
+    h = (int32_t)h;
+    return h >= EVBASE && h < EVBASE + NEV && evs[h - EVBASE].used ? &evs[h - EVBASE] : NULL;
+}
+
+intptr_t CreateEvent(void *attr, int manual, int initial, void *name)
+{
+    pthread_mutex_lock(&mx);
+    for (int i = 0; i < NEV; i++)
+        if (!evs[i].used) {
+            evs[i] = (event){ 1, manual, initial };
+            pthread_mutex_unlock(&mx);
+            return EVBASE + i;
+        }
+    pthread_mutex_unlock(&mx);
+    return 0;
+}
+
+/* func: 1 pulse, 2 reset, 3 set */
+int EventModify(intptr_t h, int func)
+{
+    pthread_mutex_lock(&mx);
+    event *e = ev(h);
+    if (e) {
+        e->set = func != 2;
+        pthread_cond_broadcast(&cv);
+        if (func == 1) {
+            /* a pulse releases the waiters that are there now, then the event is reset */
+            pthread_mutex_unlock(&mx);
+            usleep(1000);
+            pthread_mutex_lock(&mx);
+            if ((e = ev(h))) e->set = 0;
+        }
+    }
+    pthread_mutex_unlock(&mx);
+    return e != NULL;
+}
+
+static long long now_ms(void)
+{
+    struct timespec t;
+    clock_gettime(CLOCK_MONOTONIC, &t);
+    return t.tv_sec * 1000LL + t.tv_nsec / 1000000;
+}
+
+/* Waits for an event of this file (called by WaitForSingleObject); other handles are signalled. */
+int ce_wait_handle(intptr_t h, int ms)
+{
+    pthread_mutex_lock(&mx);
+    event *e = ev(h);
+    if (!e) { pthread_mutex_unlock(&mx); return WAIT_OBJECT_0; }
+    struct timespec until;
+    clock_gettime(CLOCK_REALTIME, &until);
+    if (ms > 0) {
+        until.tv_sec += ms / 1000;
+        until.tv_nsec += (ms % 1000) * 1000000L;
+        if (until.tv_nsec >= 1000000000L) { until.tv_sec++; until.tv_nsec -= 1000000000L; }
+    }
+    int r = WAIT_OBJECT_0;
+    while ((e = ev(h)) && !e->set) {
+        if (ms == 0 || (ms > 0 && pthread_cond_timedwait(&cv, &mx, &until))) { r = WAIT_TIMEOUT; break; }
+        if (ms < 0) pthread_cond_wait(&cv, &mx);
+    }
+    if (!e) r = WAIT_FAILED;
+    else if (r == WAIT_OBJECT_0 && !e->manual) e->set = 0;
+    pthread_mutex_unlock(&mx);
+    return r;
+}
+
+static int wait1(intptr_t h, int ms)
+{
+    return WaitForSingleObject ? WaitForSingleObject(h, ms) : ce_wait_handle(h, ms);
+}
+
+/* Handles come as an array of pointer-sized or of 32-bit values (both are declared). */
+int WaitForMultipleObjects(int n, void *handles, int all, int32_t ms)
+{
+    intptr_t h[64];
+    int64_t *wide = handles;
+    int narrow = n > 1 && (wide[0] >> 32) != 0;
+    if (n > 64) n = 64;
+    for (int i = 0; i < n; i++) h[i] = narrow ? ((int32_t *)handles)[i] : (intptr_t)wide[i];
+    long long end = ms < 0 ? -1 : now_ms() + ms;
+    for (;;) {
+        int done = 0;
+        for (int i = 0; i < n; i++) {
+            int r = wait1(h[i], 0);
+            if (r == WAIT_FAILED) return WAIT_FAILED;
+            if (r == WAIT_OBJECT_0) {
+                if (!all) return WAIT_OBJECT_0 + i;
+                done++;
+            }
+        }
+        if (all && done == n) return WAIT_OBJECT_0;
+        if (end >= 0 && now_ms() >= end) return WAIT_TIMEOUT;
+        usleep(10000);
+    }
+}
+
+/* ---- device files ---- */
+typedef struct { int used; char name[32]; } device;
+static device devs[NDEV];
+typedef struct { int code; int len; unsigned char data[512]; } control;
+static control pto[8];          /* input driver PTO0: SET x+1 stores what GET x answers */
+typedef struct { char name[32]; int channel; } port;
+static port ports[32];          /* ports made by RegisterDevice */
+
+static device *dev(intptr_t h)
+{
+    h = (int32_t)h;
+    return h >= DEVBASE && h < DEVBASE + NDEV && devs[h - DEVBASE].used ? &devs[h - DEVBASE] : NULL;
+}
+
+intptr_t CreateFile(const char *name, int access, int share, void *sa, int disposition, int flags, void *tmpl)
+{
+    size_t l = name ? strlen(name) : 0;
+    if (!l || l >= 32 || name[l - 1] != ':') { last_error = 2; return -1; }
+    pthread_mutex_lock(&mx);
+    for (int i = 0; i < NDEV; i++)
+        if (!devs[i].used) {
+            devs[i].used = 1;
+            strcpy(devs[i].name, name);
+            pthread_mutex_unlock(&mx);
+            return DEVBASE + i;
+        }
+    pthread_mutex_unlock(&mx);
+    return -1;
+}
+
+int CloseHandle(intptr_t h)
+{
+    pthread_mutex_lock(&mx);
+    event *e = ev(h);
+    device *d = dev(h);
+    if (e) { e->used = 0; pthread_cond_broadcast(&cv); }
+    if (d) d->used = 0;
+    pthread_mutex_unlock(&mx);
+    return 1;
+}
+
+static control *pto_control(int code)
+{
+    for (int i = 0; i < 8; i++)
+        if (pto[i].code == code || !pto[i].code) { pto[i].code = code; return &pto[i]; }
+    return NULL;
+}
+
+#define IOCTL_BLUETOOTH_GET_RFCOMM_CHANNEL 0x1B0060
+
+int DeviceIoControl(intptr_t h, int code, void *in, int inlen, void *out, int outlen, int *ret, void *ov)
+{
+    pthread_mutex_lock(&mx);
+    device *d = dev(h);
+    int n = 0;
+    if (d && !strcmp(d->name, "PTO0:")) {
+        /* GET/SET pairs: keyboard mode 4/5, scan-code notification 11/12, routing 13/14,
+         * potentiometer-to-volume table 512/513 */
+        int get = code == 5 || code == 12 || code == 14 || code == 513 ? code - 1 : 0;
+        control *c;
+        if (get && in && (c = pto_control(get))) {
+            c->len = inlen < 512 ? inlen : 512;
+            memcpy(c->data, in, c->len);
+        } else if ((code == 4 || code == 11 || code == 13 || code == 512) && out && (c = pto_control(code))) {
+            n = c->len < outlen ? c->len : outlen;
+            memcpy(out, c->data, n);
+        }
+    } else if (d && code == IOCTL_BLUETOOTH_GET_RFCOMM_CHANNEL && out && outlen >= 4) {
+        for (int i = 0; i < 32; i++)
+            if (!strcmp(ports[i].name, d->name)) { *(int32_t *)out = ports[i].channel; n = 4; }
+    }
+    pthread_mutex_unlock(&mx);
+    if (ret) *ret = n;
+    return d != NULL;
+}
+
+/* A driver instance; a port of btd.dll keeps its RFCOMM channel (first field of its parameters). */
+intptr_t RegisterDevice(const char *prefix, int index, const char *lib, void *param)
+{
+    static int next = 1;
+    if (prefix && lib && !strcasecmp(lib, "btd.dll") && param) {
+        char name[32];
+        snprintf(name, sizeof name, "%s%d:", prefix, index);
+        pthread_mutex_lock(&mx);
+        for (int i = 0; i < 32; i++)
+            if (!ports[i].name[0] || !strcmp(ports[i].name, name)) {
+                strcpy(ports[i].name, name);
+                ports[i].channel = *(int32_t *)param;
+                break;
+            }
+        pthread_mutex_unlock(&mx);
+    }
+    return 0x54000 + next++;
+}
+
+int DeregisterDevice(intptr_t h) { return 1; }
+intptr_t ActivateDeviceEx(const char *key, void *regs, int n, const char *param) { return 0x55001; }
+int DeactivateDevice(intptr_t h) { return 1; }
+intptr_t GetServiceHandle(const char *prefix, void *dll, void *buf) { return 0x56001; }
+int DeregisterService(intptr_t h) { return 1; }
+intptr_t RequestBluetoothNotifications(int classes, intptr_t queue) { return 0x57001; }
+int StopBluetoothNotifications(intptr_t h) { return 1; }
+
+/* ---- system ---- */
+uint32_t GetTickCount(void) { return (uint32_t)now_ms(); }
+void Sleep(uint32_t ms) { usleep(ms * 1000); }
+int GetLastError(void) { return last_error; }
+intptr_t FindWindow(const void *cls, const void *title) { return 0; }
+int GwesPowerOffSystem(void) { return 1; }
+int CeRunAppAtEvent(const char *app, int ev) { return 1; }
+int RasEnumConnections(void *conns, int *cb, int *count) { if (count) *count = 0; return 0; }
+int RasHangUp(intptr_t h) { return 0; }
+
+typedef struct { intptr_t hProcess, hThread; int32_t pid, tid; } PROCESS_INFORMATION;
+/* Device programs (repllog.exe, rnaapp.exe) are not on this machine: the start is answered. */
+int CreateProcessW(const void *app, const void *cmd, void *pa, void *ta, int inherit, int flags,
+                   void *env, void *dir, void *si, PROCESS_INFORMATION *pi)
+{
+    if (pi) *pi = (PROCESS_INFORMATION){ 0x58001, 0x58002, 1, 1 };
+    return 1;
+}
+
+intptr_t CreateMutexW(void *attr, int owner, const void *name) { return 0x59001; }
+int ReleaseMutex(intptr_t h) { return 1; }
+
+/* ---- sound ---- */
+static uint32_t wave_volume = 0xFFFFFFFF;
+int PlaySound(const void *name, intptr_t module, int flags) { return 1; }
+int waveOutSetVolume(intptr_t hwo, uint32_t v) { wave_volume = v; return 0; }
+int waveOutGetVolume(intptr_t hwo, uint32_t *v) { if (v) *v = wave_volume; return 0; }
+
+/* ---- keyboard ---- */
+typedef struct { int32_t delay, rate, ndelays, nrates; } KBDI_AUTOREPEAT_INFO;
+static int32_t layout = 0x0407;
+int MapVirtualKey(int code, int mode) { return mode == 2 && code >= 0x30 && code <= 0x5A ? code : 0; }
+int GetKeyboardLayout(int thread) { return layout; }
+int ActivateKeyboardLayout(int hkl, int flags) { int old = layout; layout = hkl; return old; }
+int KeybdGetDeviceInfo(int id, KBDI_AUTOREPEAT_INFO *info)
+{
+    if (id != 1 || !info) return 0;
+    *info = (KBDI_AUTOREPEAT_INFO){ 500, 20, 0, 0 };
+    return 1;
+}
+void NotifyWinUserSystem(int ev) { }
+
+/* ---- C runtime ---- */
+void wprintf(const char *s) { if (s) fputs(s, stdout); }
+uint16_t *_wcsdup(const char *s)
+{
+    size_t n = strlen(s);
+    uint16_t *w = malloc((n + 1) * 2);
+    for (size_t i = 0; w && i <= n; i++) w[i] = (unsigned char)s[i];
+    return w;
+}
