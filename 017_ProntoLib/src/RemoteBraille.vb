@@ -107,7 +107,7 @@ Public Class RemoteBraille
                     tcp = New TcpClient
                     ' A failed connect is not fatal: ResetNet leaves net_state IDLE and the timer
                     ' retries every second, while Status still becomes RUNNING.
-                    tcp.Connect("192.168.55.100", &HB100)
+                    tcp.Connect(NetAddress()(0), CInt(NetAddress()(1)))
                     net = tcp.GetStream()
                     net.BeginRead(net_data, 0, net_data.Length, AddressOf OnNetData, Nothing)
                     net_state = NET_STATES.RUNNING
@@ -333,6 +333,16 @@ Public Class RemoteBraille
         End If
     End Sub
 
+    ''' <summary>
+    ''' The PC on the ActiveSync link as host and port. The setting PRONTO_ACTIVESYNC ("host:port",
+    ''' environment) points it elsewhere, e.g. at this machine.
+    ''' </summary>
+    Private Shared Function NetAddress() As String()
+        Dim s As String = Environment.GetEnvironmentVariable("PRONTO_ACTIVESYNC")
+        If String.IsNullOrEmpty(s) Then s = "192.168.55.100:" & &HB100
+        Return s.Split(":"c)
+    End Function
+
     Private Sub ResetNet()
         If Not net Is Nothing Then net.Close()
         If Not tcp Is Nothing Then tcp.Close()
@@ -347,7 +357,7 @@ Public Class RemoteBraille
             Case NET_STATES.IDLE
                 Try
                     tcp = New TcpClient
-                    tcp.Connect("192.168.55.100", &HB100)
+                    tcp.Connect(NetAddress()(0), CInt(NetAddress()(1)))
                     net = tcp.GetStream()
                     net_state = NET_STATES.RUNNING
                     net.BeginRead(net_data, 0, net_data.Length, AddressOf OnNetData, Nothing)

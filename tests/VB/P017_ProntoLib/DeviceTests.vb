@@ -1,0 +1,57 @@
+Imports System.Linq
+Imports System.Threading
+Imports ProntoLib
+
+''' <summary>The built-in display, the chips and the licence check on the device stand-ins.</summary>
+Public Class DeviceTests
+    <Fact>
+    Public Sub SetTextPutsTheTableDotsOnTheDisplay()
+        Ui.Run(Sub()
+                   Dim b As New Braille()
+                   Assert.Equal(40, b.CellCount)
+                   b.SetText("abc 12")
+                   Assert.Equal(New Byte() {1, 3, 9, 0, &H21, &H23, 0}, I2C.ReadPICBuffer(1, 7))
+                   b.SetText("A", -1, Braille.enBrailleAttribute.Dot8)
+                   Assert.Equal(&HC1, I2C.ReadPICBuffer(1, 1)(0))
+                   b.BrailleStyle = Braille.enBrailleStyle.SixDot
+                   Assert.Equal(&H81, I2C.ReadPICBuffer(1, 1)(0))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub RadioTunesListedStationsAndSeeksToTheNext()
+        Radio.On()
+        Radio.SetFrequency(94.3)
+        Assert.True(Radio.Tuned)
+        Assert.False(Radio.Stereo)
+        Assert.Equal(30, Radio.FieldStrength)
+        Radio.Seek(True)
+        Assert.Equal(101.7, Radio.TunePosition)
+        Assert.True(Radio.Stereo)
+        Radio.Seek(True)
+        Assert.False(Radio.Tuned)
+        Radio.SetFrequency(100.0)
+        Assert.False(Radio.Tuned)
+        Assert.Equal(100.0, Radio.TunePosition)
+    End Sub
+
+    <Fact>
+    Public Sub ClockKeepsTheTimeItIsSetTo()
+        Ui.Run(Sub()
+                   Dim r As New RTC()
+                   Dim t As Date = Now.Date.AddHours(7).AddMinutes(5)
+                   r.RTCTime = t
+                   Assert.InRange((r.RTCTime - t).TotalSeconds, 0, 2)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub LicenceCheckRefusesAPresentLicence()
+        Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "P017_licence.lic")
+        IO.File.WriteAllText(file, "key")
+        Dim info As New Utilities.LicenseInfo
+        info.LicenseFile = file
+        info.ProductID = "PRONTO"
+        Assert.False(Utilities.VerifyLicense(info))
+    End Sub
+End Class
