@@ -289,9 +289,9 @@ Partial Public Class Edit_NWDef
             boAutomaticEncrytionModeSearchVisibility = False
         End If
 
-        ' Setting Checked raises CheckStateChanged when the value changes, and that reapplies the
-        ' enabled state of the lists and the key box.
-        CB_AutomaticEncryptionModeSearch.Checked = boAutomaticEncrytionModeSearchVisibility
+        ' Setting the check state raises CheckStateChanged when the value changes (under Mono only
+        ' CheckState does), and that reapplies the enabled state of the lists and the key box.
+        CB_AutomaticEncryptionModeSearch.CheckState = If(boAutomaticEncrytionModeSearchVisibility, CheckState.Checked, CheckState.Unchecked)
 
         m_Detectet_Values_Exist = boDetectedSettings
         If m_Detectet_Values_Exist Then

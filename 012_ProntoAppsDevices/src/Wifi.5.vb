@@ -56,6 +56,8 @@ Partial Public Class Wifi
         ' Clearing the data source first makes the list box rebind even though NWdefs is the same
         ' list object, so edited or added entries show up.
         LB_NWDefinitions.DataSource = Nothing
+        ' Mono keeps the old position of the same list object; refreshed, it fits a shorter list.
+        CType(LB_NWDefinitions.BindingContext(NWdefs), CurrencyManager).Refresh()
         LB_NWDefinitions.DataSource = NWdefs
         ' Out-of-range indexes fall back to the first entry. With an empty list the index stays 0,
         ' setting SelectedIndex throws and is ignored, and UpdateBTVisibility then treats 0 as no
