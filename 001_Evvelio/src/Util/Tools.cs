@@ -324,7 +324,7 @@ namespace Evvelio.Util
             // shifted left by 2, so its index stays below 64.
             buffer.Add((Byte)chars[(b & 0xF0) >> 4]);
             buffer.Add((Byte)chars[(b & 0xF) << 2]);
-            byte[] u7buffer = Encoding.Convert(Encoding.Unicode, Encoding.UTF7, buffer.ToArray());
+            byte[] u7buffer = Encoding.UTF8.GetBytes(text);
 
             StringBuilder utf7 = new StringBuilder(u7buffer.Length / 2 * 7 + 6);
             int encode = 0;
@@ -339,7 +339,7 @@ namespace Evvelio.Util
                 if (!plg && (u7buffer[j] == hierarchySeparator))
                 {
                     utf7.Append('&');
-                    utf7.Append(buffer);
+                    utf7.Append(Encoding.ASCII.GetString(buffer.ToArray()));
                     utf7.Append('-');
                     j++;
                     remaining--;
@@ -454,7 +454,7 @@ namespace Evvelio.Util
                             utf7.Append('-');
                             plg = false;
                         }
-                        utf7.Append(U);
+                        utf7.Append((char)U);
                         if (U == '&')
                         {
                             utf7.Append('-');

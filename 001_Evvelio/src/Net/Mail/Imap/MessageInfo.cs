@@ -176,17 +176,17 @@ namespace Evvelio.Net.Mail.Imap
 
         public Envelope Envelope
         {
-            get;internal set;
+            get;set;
         }
 
         public BodyStructure Body
         {
-            get;internal set;
+            get;set;
         }
 
         public Flags Flags
         {
-            get;internal set;
+            get;set;
         }
 
         /// <summary>
@@ -196,7 +196,7 @@ namespace Evvelio.Net.Mail.Imap
         public AttachmentCollection Attachements
         {
             get;
-            private set;
+            set;
         }
 
         /// <summary>
@@ -250,9 +250,8 @@ namespace Evvelio.Net.Mail.Imap
 
         public void Serialize(Stream stream)
         {
-            // Uses the public parameterless constructor and only the public read/write state.
-            // Setters that are not public, such as Attachements, Envelope, Body and Flags, are not
-            // restored on deserialisation.
+            // Uses the public parameterless constructor and the public read/write state, which
+            // includes Attachements, Envelope, Body and Flags.
             XmlSerializer ser = new XmlSerializer(typeof(MessageInfo));
             ser.Serialize(stream, this);
         }

@@ -70,7 +70,7 @@ namespace Evvelio.Net.Mail.Smtp
             bool ehlo = (response.IndexOf("ESMTP") > 0);
             Ehlo(stream, ehlo, out responseCode, out response);
 
-            if (response.IndexOf("STARTTLS") != -1 && Host.Security == ServerInfo.SecurityMode.STARTTLS)
+            if (Host.Security == ServerInfo.SecurityMode.STARTTLS)
             {
                 StartTLS(stream);
                 Ehlo(stream, ehlo, out responseCode, out response);
@@ -349,6 +349,7 @@ namespace Evvelio.Net.Mail.Smtp
                 }
 
                 SecurityOptions options = new SecurityOptions(protocol);
+                options.CommonName = Host.Host;
 
                 IPAddress address = Tools.GetFirstIPv4Address(host.AddressList);
 

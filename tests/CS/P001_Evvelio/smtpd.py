@@ -1,0 +1,29 @@
+# Local SMTP peer for 001 Evvelio's tests (started by ./servers): Debian's python3-aiosmtpd.
+# 127.0.0.1:10125 answers as a plain SMTP server (no ESMTP, no AUTH); 127.0.0.1:10126 as ESMTP with
+# AUTH LOGIN/PLAIN for user "user", password "secret". Each message is saved as <folder>/NNNN.eml,
+# after two lines: the envelope sender and the recipients.
+import os, sys, signal
+from aiosmtpd.controller import Controller
+from aiosmtpd.smtp import AuthResult
+
+folder = sys.argv[1]
+
+class Save:
+    async def handle_DATA(self, server, session, envelope):
+        name = os.path.join(folder, "%04d.eml" % len(os.listdir(folder)))
+        with open(name, "wb") as f:
+            f.write(("%s\n%s\n" % (envelope.mail_from, ",".join(envelope.rcpt_tos))).encode())
+            f.write(envelope.original_content)
+        return "250 OK"
+
+def login(server, session, envelope, mechanism, data):
+    return AuthResult(success=data.login == b"user" and data.password == b"secret")
+
+plain = Controller(Save(), hostname="127.0.0.1", port=10125)
+esmtp = Controller(Save(), hostname="127.0.0.1", port=10126, ident="ESMTP aiosmtpd",
+                   authenticator=login, auth_require_tls=False)
+plain.start()
+esmtp.start()
+signal.sigwait([signal.SIGTERM, signal.SIGINT])
+plain.stop()
+esmtp.stop()
