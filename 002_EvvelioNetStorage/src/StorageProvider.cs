@@ -47,6 +47,8 @@ namespace Evvelio.Net.Storage
             // A Control is created on the constructing thread, so BeginInvoke runs handlers on
             // that thread. The provider should therefore be built on the UI thread.
             control = new Control();
+            // The handle binds the control to this thread; without it BeginInvoke fails.
+            IntPtr handle = control.Handle;
             CurrentFolder = null;
             root = null;
             State = StorageProviderState.Idle;

@@ -7,7 +7,7 @@ namespace Evvelio.Net.Storage.Dropbox
     /// Holds everything DropboxClient.Connect needs; Culture must not be null because its Name is
     /// read.
     /// </summary>
-    class DropboxCredentials : IStorageProviderCredentials
+    public class DropboxCredentials : IStorageProviderCredentials
     {
         public OAuthToken Token
         {

@@ -311,7 +311,7 @@ namespace Evvelio.Net.Storage.Ftp
                                    month, day);
             var sbFormat = new StringBuilder("yyyy MMM d");
 
-            if (string.IsNullOrEmpty(year))
+            if (!string.IsNullOrEmpty(hour))
             {
                 sbToParse.AppendFormat(" {0}:{1}", hour, minutes);
                 sbFormat.Append(" HH:mm");

@@ -97,9 +97,8 @@ namespace Evvelio.Net.Storage.Ftp
                 }
                 else
                 {
-                    // Otherwise lines from index 2 up to Count-3 are returned; the first two and
-                    // last two lines are skipped.
-                    for (int i = 2; i < Lines.Count-2; i++)
+                    // Otherwise every line between the first and the last is an entry.
+                    for (int i = 1; i < Lines.Count-1; i++)
                         entries.Add(Lines[i]);
                 }
 

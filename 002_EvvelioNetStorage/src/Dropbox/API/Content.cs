@@ -5,8 +5,6 @@ namespace Evvelio.Net.Storage.Dropbox.API
 {
     class Content : BaseAPI
     {
-        private const string API_CONTENT = @"https://api-content.dropbox.com";
-
         public Content(OAuthToken token, string appKey, string appSecret, string culture, bool sandbox) : base(token, appKey, appSecret, culture, sandbox) 
         {
             if (token == null) 
