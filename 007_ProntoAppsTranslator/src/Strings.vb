@@ -56,7 +56,7 @@ Public Class Strings
 
     ''' <summary>
     ''' Builds code-to-name pairs from the lng_ fields. For example, lng_zh_CHS gives the key
-    ''' "zh_CHS" with the value "Chinese (Simplified)".
+    ''' "zh-CHS" (the service's code) with the value "Chinese (Simplified)".
     ''' </summary>
     Friend Function GetLangs() As Dictionary(Of String, String)
         Dim value As String
@@ -70,7 +70,7 @@ Public Class Strings
             If info.Name.StartsWith("lng_") Then
                 ' A field left as Nothing would make ToString throw here.
                 value = info.GetValue(Me).ToString
-                langs.Add(info.Name.Substring(4).Replace("-"c, "_"c), value)
+                langs.Add(info.Name.Substring(4).Replace("_"c, "-"c), value)
             End If
         Next info
         Return langs
