@@ -17,7 +17,7 @@ class Save:
         return "250 OK"
 
 def login(server, session, envelope, mechanism, data):
-    return AuthResult(success=data.login == b"user" and data.password == b"secret")
+    return AuthResult(success=data.login == b"user" and data.password == b"secret", handled=False)
 
 plain = Controller(Save(), hostname="127.0.0.1", port=10125)
 esmtp = Controller(Save(), hostname="127.0.0.1", port=10126, ident="ESMTP aiosmtpd",

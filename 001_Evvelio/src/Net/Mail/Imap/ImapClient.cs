@@ -21,7 +21,6 @@ namespace Evvelio.Net.Mail.Imap
         private const int TIMEOUT = 60000;
         private const string FETCH_ITEMS = "FLAGS INTERNALDATE RFC822.SIZE ENVELOPE BODY";
 
-        private static readonly Encoding Latin1 = Encoding.GetEncoding(28591);
         private static readonly Regex LiteralAtEnd = new Regex(@"\{(\d+)\}$");
 
         private bool useUids;
@@ -465,7 +464,10 @@ namespace Evvelio.Net.Mail.Imap
                 {
                     MemoryStream bytes = new MemoryStream();
                     Copy(length, bytes);
-                    text.Append("\r\n").Append(Latin1.GetString(bytes.ToArray()));
+                    // The literal is kept as text, so its count becomes a count of chars.
+                    string value = Encoding.UTF8.GetString(bytes.ToArray());
+                    text.Length -= literal.Length;
+                    text.Append("{" + value.Length + "}\r\n").Append(value);
                     continue;
                 }
                 parser.ParseResponse(head ? new Response(text.ToString()) : Response.Continuation(text.ToString()));
@@ -495,7 +497,7 @@ namespace Evvelio.Net.Mail.Imap
                     break;
                 }
             }
-            string text = Latin1.GetString(line.ToArray()).TrimEnd('\r');
+            string text = Encoding.UTF8.GetString(line.ToArray()).TrimEnd('\r');
             Trace(text, false);
             return text;
         }

@@ -6,7 +6,7 @@ namespace Evvelio.Net.Mail.Imap
 {
     /// <summary>
     /// One server response (a line with its literals, or the part of it that follows a literal),
-    /// read from left to right. Bytes are held one per char (Latin-1).
+    /// read from left to right; a literal in it counts chars.
     /// </summary>
     internal class Response
     {
