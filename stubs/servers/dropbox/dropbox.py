@@ -23,9 +23,6 @@ def enc(s):
 
 
 class Handler(BaseHTTPRequestHandler):
-    def log_message(self, *args):
-        pass
-
     def reply(self, code, body, ctype='application/json'):
         data = body if isinstance(body, bytes) else (json.dumps(body) if ctype == 'application/json' else body).encode()
         self.send_response(code)
