@@ -465,8 +465,8 @@ Public Class clsLineCalculator
 
     ''' <summary>
     ''' Converts one plain number, accepting a leading minus, digits, ',' and '.'; commas become
-    ''' points. Returns 1 for other characters or an exception. A failed conversion still returns 0,
-    ''' with a general error message in strResult.
+    ''' points. Returns 1 for other characters, an exception or a failed conversion, with the error
+    ''' message in strResult.
     ''' </summary>
     Public Function MakeConversion(ByVal enMathConversion As SolvoRix.clsLineCalculator.ENUM_MATHCONVERSION_TYP, ByVal strConversionPara As String, ByRef strResult As String) As Integer
         Try
@@ -517,7 +517,7 @@ Public Class clsLineCalculator
                 Case Else
                     strResult = str.strErrorGeneral + " " + strResult
             End Select
-            Return 0
+            Return 1
         Catch ex5 As Exception
             strResult = ""
             Return 1
@@ -2486,7 +2486,7 @@ Public Class clsLineCalculator
         Public strIDATan As String = "ATAN"
 
         Public strIDPercent As String = "%"
-        Public strIDModulo As String = "mod"
+        Public strIDModulo As String = "MOD"
 
         Public strIDReplaceVar1 As String = "X"
         Public strIDReplaceVar2 As String = "Y"

@@ -7,11 +7,6 @@ Partial Public Class frmLineCalculator
 
 #Region " declaration"
 
-    ''' <summary>
-    ''' INIT becomes CALCULATION on the first typed change. RESULT drops back to CALCULATION as soon
-    ''' as the shown result is edited or removed.
-    ''' </summary>
-    Public Property enStatusCalculationLine As ENUM_STATUS_CALCULATIONLINE_TYP
 
 #End Region
 

@@ -137,7 +137,7 @@ Partial Public Class frmLineCalculator
     ''' These values name the sections for the settings form, kept apart from the line calculator's
     ''' own form sections above.
     ''' </summary>
-    Private Const C_SECTION_FORM_LINECALCULATORSETTINGS_COMPONENT As String = "FORM_LINECALCULATORSETTINGS_COMPONENT"
+    Friend Const C_SECTION_FORM_LINECALCULATORSETTINGS_COMPONENT As String = "FORM_LINECALCULATORSETTINGS_COMPONENT"
     Private Const C_SECTION_FORM_LINECALCULATORSETTINGS_MENU As String = "FORM_LINECALCULATORSETTINGS_MENU"
 
     ' #####################################################################################################################################
