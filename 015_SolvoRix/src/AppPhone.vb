@@ -1201,7 +1201,7 @@ Public Class AppPhone
 
             ' The number is passed ByRef, so the caller's variable is replaced by the raw dial
             ' number.
-            strDialPhoneNumber = Pronto.Applications.Connection.AppConnectionDial.GetRawDialPhoneNumber(strDialPhoneNumber)
+            strDialPhoneNumber = vsclsCurrentPhoneNumber.GetRawDialPhoneNumber(strDialPhoneNumber)
 
             If strDialPhoneNumber.Length <= 5 Then
                 boNoCallIsPossible = False
@@ -1483,7 +1483,7 @@ Public Class AppPhone
     ''' </summary>
     Private Sub ATCommandManager_ATCommand_OnSMSReadAllFinished(ByVal intSuccess As Integer)
 
-        clsPhoneGlobal.objclsPhoneSettingData.StatusReadingAllSMS = clsPhoneSettingData.SMStoReadStatuses.All_SMS_read_FINISHED
+        clsPhoneGlobal.objclsPhoneSettingData.StatusReadingAllSMS = PhoneSettingData.SMStoReadStatuses.All_SMS_read_FINISHED
 
         If objfrmSMS Is Nothing Then
             objfrmSMS = New frmSMS()

@@ -25,6 +25,20 @@ Public Class PhoneDeviceLevel
         PHERR_SMS_ERROR
     End Enum
 
+    ''' <summary>What a caller of the dial service (AppConnectionDial) asks for.</summary>
+    Public Enum enDialTyp
+        EN_DIALTYP_DIALDIRECT
+        EN_DIALTYP_DIALDIALOG
+        EN_DIALTYP_SMSSEND
+    End Enum
+
+    ''' <summary>What the dial service reports back to its caller.</summary>
+    Public Enum enProcessState
+        EN_PROCESSSTATE_WAIT_FINISHED
+        EN_PROCESSSTATE_READY
+        EN_PROCESSSTATE_FAULT
+    End Enum
+
 
 #Region "General vars and declarations"
 

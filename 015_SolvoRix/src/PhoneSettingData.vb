@@ -118,6 +118,9 @@ Public Class PhoneSettingData
         ''' </summary>
         Public intStatusReadingAllSMS As Integer
     End Structure
+    Public Enum SMStoReadStatuses
+        All_SMS_read_FINISHED = 0
+    End Enum
     Private structPhoneStorage As PHONESTORAGE_STRUCT
 
     Public Enum enAVAILABLE

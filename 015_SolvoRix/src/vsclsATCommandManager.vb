@@ -1143,7 +1143,7 @@ Public Class vsclsATCommandManager
                         strws = strResponse.Substring(intCMGREchoPosition, intarrayPosition(enCommandResponsComponent_InResponsePosition2) - intCMGREchoPosition)
                         arDelimitedStrings = strws.Split(arCharsDelimiters)
 
-                        If objConnectionConfigData.ProfileActiveSMSCodeMode <> ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_PDU_MODE Then
+                        If objConnectionConfigData.ProfileActiveSMSCodeMode <> ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_TEXT Then
                             strPhoneNO = ""
                             strPhoneSoft = ""
                             strSMSCoded = ""
@@ -1173,7 +1173,7 @@ Public Class vsclsATCommandManager
 
                         arDelimitedStrings = strws.Split(arCharsDelimiters)
 
-                        If objConnectionConfigData.ProfileActiveSMSCodeMode <> ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_PDU_MODE Then
+                        If objConnectionConfigData.ProfileActiveSMSCodeMode <> ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_TEXT Then
                             strPhoneNO = ""
                             strPhoneSoft = ""
                             strSMSCoded = ""

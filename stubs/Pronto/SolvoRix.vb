@@ -1,6 +1,6 @@
-' Stand-in members of the notetaker shell's API that 015_SolvoRix (line calculator) calls and the core
+' Stand-in members of the notetaker shell's API that 015_SolvoRix (line calculator, phone) calls and the core
 ' stand-in lacks: focus-message flag and menu jump of the FormReader, the speech parser's verbosity,
-' the braille text box's non-literary mode and the shell's clipboard.
+' the braille text box's non-literary mode, the shell's clipboard, its dial service and address book.
 Namespace Pronto
 
     Partial Public Class FormReader
@@ -47,6 +47,46 @@ Namespace Pronto.Tools
 
         Public Shared Sub SetData(ByVal format As ClipboardFormats, ByVal value As Object)
             System.Windows.Forms.Clipboard.SetText(CStr(value), TextDataFormat.UnicodeText)
+        End Sub
+
+    End Class
+
+End Namespace
+
+Namespace Pronto.Applications.Connection
+
+    ''' <summary>Dials (or opens the call or SMS dialog for) a number: number, shown name, dial type, returned state.</summary>
+    Public Delegate Sub Del_Dial(ByVal strDialTo As String, ByVal strShow As String, ByVal DialTyp As Integer, ByRef intProcessState As Integer)
+
+    ''' <summary>The shell's dial service: the phone app registers how it dials, other apps dial through it.</summary>
+    Public Class AppConnectionDial
+
+        Public Shared Dial As Del_Dial
+
+        Public Shared Sub RegisterDial(ByVal dialer As Del_Dial)
+            Dial = dialer
+        End Sub
+
+    End Class
+
+End Namespace
+
+Namespace Pronto.Applications.Phone
+
+    ''' <summary>The shell's address book as the phone app searches it: number to name.</summary>
+    Public Class clsPhoneContacts
+
+        Public Shared ReadOnly Contacts As New Dictionary(Of String, String)
+
+        ''' <summary>Sets strName to the contact whose number ends like strPhoneNo (its last 7 digits); leaves it when none.</summary>
+        Public Shared Sub Search_NameForCallPhoneNo(ByVal strPhoneNo As String, ByVal intSearchSort As Integer, ByRef strName As String)
+            Dim tail As String = Right(strPhoneNo, 7)
+            For Each entry As KeyValuePair(Of String, String) In Contacts
+                If tail.Length > 0 AndAlso entry.Key.EndsWith(tail) Then
+                    strName = entry.Value
+                    Return
+                End If
+            Next
         End Sub
 
     End Class
