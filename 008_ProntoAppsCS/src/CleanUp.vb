@@ -135,9 +135,9 @@ Public Class CleanUp
 
     Private Sub MsgBoxDone(ByVal result As DialogResult)
         Select Case result
-            Case DialogResult.OK
+            Case DialogResult.Yes
                 StandardDialogs.StatusBox.Show(Calendar.strings.Msg_CleaningUp, Calendar.strings.Msg_CleaningUp, New StandardDialogs.StatusBox.fnDoWork(AddressOf DoWork), Nothing, New StandardDialogs.StatusBox.fnStatusBox_WorkDone(AddressOf IsWorkDone), AddressOf StatusBox_Callback, 1500, 0, 500)
-            ' Any answer other than OK reports zero counts.
+            ' Any answer other than Yes reports zero counts.
             Case Else
                 RaiseEvent done(DialogResult.Cancel, 0, 0)
                 Me.Hide()
