@@ -1,12 +1,9 @@
 ' Stand-in members of the notetaker shell's API that 015_SolvoRix (line calculator, phone) calls and the core
-' stand-in lacks: focus-message flag and menu jump of the FormReader, the speech parser's verbosity,
-' the braille text box's non-literary mode, the shell's clipboard, its dial service and address book.
+' stand-in lacks: the FormReader's menu jump, time as text with seconds, the speech parser's verbosity,
+' the shell's clipboard, its dial service and address book.
 Namespace Pronto
 
     Partial Public Class FormReader
-
-        ''' <summary>True while the shell reads a newly focused element rather than a change of its content.</summary>
-        Public Shared IsFocusedElementMessage As Boolean
 
         ''' <summary>Opens the form's menu at this item: the item is read out.</summary>
         Public Sub JumpToMenuItem(ByVal mi As MenuItem)
@@ -16,6 +13,14 @@ Namespace Pronto
 
     End Class
 
+    Partial Public Module DateTime
+
+        Public Function Time2HMSStr(ByVal d As Date) As String
+            Return d.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
+        End Function
+
+    End Module
+
     Public Enum enVerbosity
         None
         Normal
@@ -23,15 +28,6 @@ Namespace Pronto
 
     Partial Public Class ParserControl
         Public verbosity As enVerbosity = enVerbosity.Normal
-    End Class
-
-End Namespace
-
-Namespace Pronto.Controls
-
-    Partial Public Class TextBox
-        ''' <summary>Braille shows the text as computer braille (numbers, operators) instead of literary braille.</summary>
-        Public NonLiteraryContext As Boolean
     End Class
 
 End Namespace
