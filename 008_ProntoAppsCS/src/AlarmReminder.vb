@@ -294,6 +294,8 @@ Public Class AlarmReminder
         ' the changed ArrayList again.
         LB_Reminders.DataSource = Nothing
         LB_Reminders.Items.Clear()
+        ' A new binding context, because Mono keeps the list's old position, past the end of a shorter list.
+        LB_Reminders.BindingContext = New BindingContext
         LB_Reminders.DataSource = ShownReminders
         ' This clamps the old index after removals, so removing the last row selects the new last
         ' row. On an empty list the index is -1 and nothing is selected.

@@ -41,7 +41,7 @@ Namespace Pronto
         End Function
 
         Public Sub TimeRoundToMinutes(ByRef d As Date)
-            d = New Date((d.Ticks + TimeSpan.TicksPerMinute \ 2) \ TimeSpan.TicksPerMinute * TimeSpan.TicksPerMinute, d.Kind)
+            d = New Date(((d.Ticks + TimeSpan.TicksPerMinute \ 2) \ TimeSpan.TicksPerMinute) * TimeSpan.TicksPerMinute, d.Kind)
         End Sub
 
         ''' <summary>Time spans as the shell writes them: dd:hh:mm, e.g. 00:05 for five minutes.</summary>

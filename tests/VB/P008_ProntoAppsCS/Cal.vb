@@ -28,6 +28,13 @@ Public Module Cal
         If TypeOf target Is MenuItem Then DirectCast(target, MenuItem).PerformClick() Else DirectCast(target, Button).PerformClick()
     End Sub
 
+    ''' <summary>Jumps to the day as the user does: jump to, the date, OK.</summary>
+    Public Sub JumpTo(ByVal d As Date)
+        Click(Form(), "MI_JumpTo")
+        SetText(Member(Form(), "frmInputDate"), "TB_Date", Pronto.DateTime.Date2Str(d))
+        Click(Member(Form(), "frmInputDate"), "BT_OK")
+    End Sub
+
     Public Sub SetText(ByVal obj As Object, ByVal name As String, ByVal text As String)
         DirectCast(Member(obj, name), Control).Text = text
     End Sub
@@ -50,6 +57,7 @@ Public Module Cal
         Items.Clear()
         mCalendar.SortedApps.Clear()
         mCalendar.MyFilter.ShowAll = True
+        Pronto.FormReader.WriteUserData(mCalendar.MyFilter, "Calendar.xml", "Calendar_Filter")
         mCalendar.ShownMyApp = Nothing
         DirectCast(Member(Form(), "View"), ShownParameters).SetAllToDefaults()
     End Sub
