@@ -10,6 +10,8 @@ Imports Pronto.StandardDialogs.MsgBox
 Imports ProntoLib
 Imports ProntoLib.SerialPort
 Imports ProntoLib.ProntoInputEx
+Imports Keyboard = Pronto.Keyboard.Keyboard
+Imports Braille = ProntoLib.Braille
 
 
 Public Class clsRemoteSR

@@ -100,6 +100,14 @@ Public Class clsTransportProtocol
                     RedimDataBuffer(DataLengthBuff)
                     State = modUtils.eRSRReceiveStates.EXPECT_DATA
                     commandBuffData.commandBufferIndex = 0
+                    ' Each frame counts its ESC runs afresh, so a broken frame does not abort the next.
+                    ESC_sequence_Data_Flag = 0
+                    ' An empty payload is complete at once; waiting for a data byte would eat the
+                    ' start of the next frame.
+                    If commandBuffData.commandBuffer.Length = 0 Then
+                        RaiseEvent OnCommandReceived(commandBuffData.commandType, commandBuffData.commandBuffer)
+                        State = modUtils.eRSRReceiveStates.IDLE
+                    End If
                 End If
                 tmpDataLengthcnt += 1
             Case modUtils.eRSRReceiveStates.EXPECT_DATA

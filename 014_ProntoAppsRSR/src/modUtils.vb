@@ -1,6 +1,6 @@
 Imports System.Runtime.InteropServices ' Marshal functions.
 
-Module modUtils
+Public Module modUtils
     Public Const RSR_LOCALIZATION_FILE As String = "RemoteScreenReader.xml"
 
 
@@ -24,6 +24,14 @@ Private Const IntLen As Integer = 4 ' In current PPC's Int has a length of 4 byt
         TCPIP = 3 '!! If you change this enum, change also the order  (force the order) in the Preferences Form. 
     End Enum
 
+    ' The connection options form names the list entries of eConnectionType so.
+    Public Enum eRSRConnectiontype
+        ActiveSync = eConnectionType.ACTIVESYNC
+        Bluetooth = eConnectionType.BLUETOOTH
+        Serial_port = eConnectionType.SERIAL
+        TCPIP = eConnectionType.TCPIP
+    End Enum
+
     Public Enum eConnectionErrorCodes
         ERR_INVALID_CONNECTION_DATA = 0
         ERR_CANNOT_CONNECT = 1
@@ -38,6 +46,8 @@ Private Const IntLen As Integer = 4 ' In current PPC's Int has a length of 4 byt
         BRAILE
         SPEECH
         BRAILLE_AND_SPEECH
+        BRAILLE = BRAILE
+        BRAILLEANDSPEECH = BRAILLE_AND_SPEECH
     End Enum
 
     Public Enum eRSRReceiveStates
@@ -222,4 +232,9 @@ Private Const IntLen As Integer = 4 ' In current PPC's Int has a length of 4 byt
     End Function
 
 
+End Module
+
+' The transport protocol reads the frame start as AppStrings.ESCAPE_CHAR; it is the ESC of modUtils.
+Public Module AppStrings
+    Public Const ESCAPE_CHAR As Byte = modUtils.ESC
 End Module

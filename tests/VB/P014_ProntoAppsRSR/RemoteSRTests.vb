@@ -1,0 +1,126 @@
+Imports System.Linq
+Imports ProntoAppsRSR
+Imports ProntoLib
+
+''' <summary>The remote screen reader, opened from the shell's item, against the PC stand-in.</summary>
+Public Class RemoteSRTests
+    Implements IClassFixture(Of RsrPeer)
+
+    Private ReadOnly Peer As RsrPeer
+
+    Public Sub New(ByVal peer As RsrPeer)
+        Me.Peer = peer
+    End Sub
+
+    <Fact>
+    Public Sub KeepsTheGeneralSettings()
+        Ui.Open("Remote Screen Reader")
+        Ui.Run(Sub()
+                   Click(RsrForm(), "MIGeneralSettings")
+                   Dim dlg As Object = Member(RsrForm(), "formSettings")
+                   DirectCast(Member(dlg, "lstControlType"), ListBox).SelectedIndex = 1
+                   Click(dlg, "btnOK")
+               End Sub)
+        Assert.Equal(1, New clsRSROptions().GeneralOptions.ControlType)
+        Ui.Run(Sub()
+                   Click(RsrForm(), "MIGeneralSettings")
+                   Dim dlg As Object = Member(RsrForm(), "formSettings")
+                   Assert.Equal("Speech", DirectCast(Member(dlg, "lstControlType"), ListBox).Text)
+                   DirectCast(Member(dlg, "lstControlType"), ListBox).SelectedIndex = 2
+                   Click(dlg, "btnOK")
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub KeepsTheConnectionSettingsAndRefusesAnInvalidAddress()
+        Ui.Open("Remote Screen Reader")
+        Ui.Run(Sub() SetTcpIp("no such host", "10801", "secret"))
+        Dim options As New clsRSROptions
+        Assert.Equal(eConnectionType.TCPIP, CType(options.GeneralOptions.ConnectionType, eConnectionType))
+        Assert.Equal("no such host", options.TCPIPOptions.IPAddress)
+        Assert.Equal(10801, options.TCPIPOptions.Port)
+        Assert.Equal("secret", options.TCPIPOptions.Password)
+        Ui.TakeOutput()
+        Ui.Post(Sub() Click(RsrForm(), "MIConnect"))
+        Ui.Answer("OK")
+        Assert.Contains("Error: Invalid connection data.", Ui.TakeOutput())
+    End Sub
+
+    <Fact>
+    Public Sub ConnectsAndAnswersThePasswordRequest()
+        Ui.TakeOutput()
+        Connect(Peer)
+        Try
+            Assert.True(Ui.WaitFor(Function() Ui.TakeOutput().Contains("speech: Connected")))
+            Peer.Send("auth ask")
+            Peer.Expect("password abc")
+            Peer.Send("auth ok")
+            Assert.True(Ui.WaitFor(Function() Ui.TakeOutput().Contains("speech: Authentication successfull")))
+        Finally
+            Disconnect(Peer)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DisconnectsWhenTheAuthenticationFails()
+        Connect(Peer)
+        Ui.TakeOutput()
+        Peer.Send("auth fail")
+        Peer.Expect("disconnected")
+        Assert.Contains("speech: Error: Authentication failed!", Ui.TakeOutput())
+        Assert.True(Ui.Run(Function() DirectCast(Member(RsrForm(), "MIConnect"), MenuItem).Enabled))
+    End Sub
+
+    <Fact>
+    Public Sub SpeaksWhatThePCSendsAndReportsTheEnd()
+        Connect(Peer)
+        Try
+            Ui.TakeOutput()
+            Peer.Send("say 7 Hello from the PC")
+            Peer.Expect("speech end 7")
+            Assert.Contains("speech: Hello from the PC", Ui.TakeOutput())
+        Finally
+            Disconnect(Peer)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ShowsThePCsDotsAndSendsTheDeviceKeys()
+        Connect(Peer)
+        Try
+            Peer.Send("braille on")
+            Peer.Expect("braille id Evvelio Pronto")
+            Peer.Expect("braille cells 40")
+            Peer.Send("dots 01 03 1b" & String.Concat(Enumerable.Repeat(" 00", 37)))
+            Assert.True(Ui.WaitFor(Function() I2C.ReadPICBuffer(1, 4).SequenceEqual(New Byte() {1, 3, &H1B, 0})))
+            Ui.Run(Sub() DirectCast(Member(RsrForm(), "oFR"), Pronto.FormReader).DeviceKey(New Pronto.Keyboard.clsDeviceKeys("B13D2")))
+            Peer.Expect("braille keys 5")
+            Peer.Expect("display keys 2")
+            Peer.Expect("display keys 0")
+            Peer.Expect("braille keys 0")
+        Finally
+            Disconnect(Peer)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ConnectsAgainAfterADisconnect()
+        Connect(Peer)
+        Disconnect(Peer)
+        Assert.True(Ui.Run(Function() DirectCast(Member(RsrForm(), "MIConnect"), MenuItem).Enabled))
+        Ui.Run(Sub() Click(RsrForm(), "MIConnect"))
+        Peer.Expect("connected")
+        Disconnect(Peer)
+    End Sub
+
+    <Fact>
+    Public Sub SpeaksTheLostConnection()
+        Connect(Peer)
+        Ui.TakeOutput()
+        Peer.Send("close")
+        Peer.Expect("disconnected")
+        Assert.True(Ui.WaitFor(Function() Ui.TakeOutput().Contains("speech: Connection to the PC was lost. Please reconnect.")))
+        Assert.True(Ui.Run(Function() DirectCast(Member(RsrForm(), "MIConnect"), MenuItem).Enabled))
+    End Sub
+
+End Class
