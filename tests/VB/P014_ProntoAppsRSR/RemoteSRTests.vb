@@ -53,7 +53,7 @@ Public Class RemoteSRTests
         Try
             Assert.True(Ui.WaitFor(Function() Ui.TakeOutput().Contains("speech: Connected")))
             Peer.Send("auth ask")
-            Peer.Expect("password abc")
+            Peer.Expect("password pc-secret")
             Peer.Send("auth ok")
             Assert.True(Ui.WaitFor(Function() Ui.TakeOutput().Contains("speech: Authentication successfull")))
         Finally
@@ -108,8 +108,7 @@ Public Class RemoteSRTests
         Connect(Peer)
         Disconnect(Peer)
         Assert.True(Ui.Run(Function() DirectCast(Member(RsrForm(), "MIConnect"), MenuItem).Enabled))
-        Ui.Run(Sub() Click(RsrForm(), "MIConnect"))
-        Peer.Expect("connected")
+        Connect(Peer)
         Disconnect(Peer)
     End Sub
 

@@ -72,7 +72,7 @@ Public Module Rsr
     Public Sub Connect(ByVal peer As RsrPeer)
         Ui.Open("Remote Screen Reader")
         Ui.Run(Sub()
-                   SetTcpIp("127.0.0.1", RsrPeer.Port.ToString(), "abc")
+                   SetTcpIp("127.0.0.1", RsrPeer.Port.ToString(), "pc-secret")
                    Click(RsrForm(), "MIConnect")
                End Sub)
         peer.Expect("connected")
