@@ -256,6 +256,7 @@ Public Class Playlist
         nIndex = CInt(arPending(nRand))
         arPending.RemoveAt(nRand)
         SelectAt(nIndex)
+        Return True
 
     End Function
 

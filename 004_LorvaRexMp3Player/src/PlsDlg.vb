@@ -211,15 +211,14 @@ Public Class PlsDlg
         If result <> OpenFileDlg.enButton.OK Then
             Return
         End If
-        ' Lowercased so the extension match is case-insensitive. Later steps and the stored
-        ' playlist name also receive the lowercased path.
-        fullname = fullname.ToLower()
+        ' Only the extension is lowercased, so its match is case-insensitive and the path still
+        ' names the file on a case-sensitive file system.
 
         If oFileDlg.FileFilter.ShowFoldersOnly Then
             sLastFolderPath = oFileDlg.Directory
             LoadFolder(fullname)
         Else
-            Dim sExt As String = IO.Path.GetExtension(fullname)
+            Dim sExt As String = IO.Path.GetExtension(fullname).ToLower()
             Select Case sExt
                 Case ".mp3", ".wma", ".wav"
                     sLastMp3Path = oFileDlg.Directory
