@@ -182,7 +182,7 @@ Public Class Voice
 
     ''' <summary>
     ''' If no timalarm file exists, count stays -1 and the result is "timalarm_00.wav". The number
-    ''' is zero-padded to two digits. The count comes from the last file name parsed in the loop.
+    ''' is zero-padded to two digits. The count is the highest number among the files found.
     ''' </summary>
     Private Function GetTimAlarmFile() As String
         Dim alarms(), alarm As String
@@ -196,7 +196,7 @@ Public Class Voice
             If iStart >= 0 Then
                 iEnd = alarm.LastIndexOf("."c)
                 If iEnd >= 0 AndAlso iEnd >= iStart Then
-                    count = CInt(alarm.Substring(iStart + 1, iEnd - iStart))
+                    count = Math.Max(count, CInt(alarm.Substring(iStart + 1, iEnd - iStart)))
                 End If
             End If
         Next
