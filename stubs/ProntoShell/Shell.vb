@@ -19,6 +19,8 @@ Public Class Shell
     <STAThread()> _
     Public Shared Sub Main(ByVal args() As String)
         PrepareDevice()
+        ' The device has no working folder: a relative path is read from its root.
+        Directory.SetCurrentDirectory("/")
         LoadParts()
         Dim shell As New Shell
         For i As Integer = 0 To args.Length - 2
