@@ -44,6 +44,7 @@ namespace System.MsgQueue
 					public short wNumWriters;
 				}
 
+				[ StructLayout( LayoutKind.Sequential ) ]
 				public class MsgQueueOptions
 				{
 					public int dwSize;
