@@ -26,7 +26,7 @@ Public Class RichEdSrvTests
                    AddHandler IPC.GotTextMsg, AddressOf Answer
                End Sub)
         Dim server As Process = StartServer(IPC)
-        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() server.Kill()
+        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() server.Kill()
     End Sub
 
     Private Shared Function Msg(ByVal id As Short, ByVal w As Integer, ByVal l As Integer) As Integer
