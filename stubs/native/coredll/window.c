@@ -125,7 +125,7 @@ static void *listener(void *unused)
     for (;;) {
         ssize_t n = recv(sock, buf, size, 0);
         if (n < (ssize_t)sizeof(pkt)) continue;
-        pkt *p = (pkt *)buf;
+        pkt *p = (pkt *)buf, r = { .kind = REPLY, .pid = getpid(), .id = p->id };
         pthread_mutex_lock(&mx);
         if (p->kind == REPLY) {
             for (item *it = pending; it; it = it->next)
@@ -135,8 +135,8 @@ static void *listener(void *unused)
                     pthread_cond_broadcast(&it->from->cond);
                 }
         } else if (p->kind == QUERY) {
-            pkt r = { .kind = REPLY, .pid = getpid(), .id = p->id, .result = find(p->hwnd) != NULL };
-            sendpkt(p->pid, &r, NULL);
+            r.result = find(p->hwnd) != NULL;
+            r.kind = -REPLY;
         } else {
             win *w = find(p->hwnd);
             if (w) {
@@ -152,12 +152,15 @@ static void *listener(void *unused)
                     }
                 }
                 enqueue(w, it);
-            } else if (p->kind == SEND) {
-                pkt r = { .kind = REPLY, .pid = getpid(), .id = p->id };
-                sendpkt(p->pid, &r, NULL);
-            }
+            } else if (p->kind == SEND)
+                r.kind = -REPLY;
         }
         pthread_mutex_unlock(&mx);
+        /* answered here: a query, or a message for a window that is gone */
+        if (r.kind == -REPLY) {
+            r.kind = REPLY;
+            sendpkt(p->pid, &r, NULL);
+        }
     }
     return unused;
 }
@@ -211,9 +214,11 @@ static int handle_sent(tq *q)
         pthread_cond_broadcast(&it->from->cond);
     } else {
         pkt rep = { .kind = REPLY, .pid = getpid(), .id = it->id, .result = r };
+        pthread_mutex_unlock(&mx);
         sendpkt(it->pid, &rep, NULL);
         free(it->cds.lpData);
         free(it);
+        pthread_mutex_lock(&mx);
     }
     return 1;
 }
@@ -232,7 +237,9 @@ static void fill(MSG *m, item *it)
     memset(m, 0, sizeof(*m));
     if (!it) return;
     m->hwnd = it->hwnd; m->message = it->msg; m->wparam = it->w; m->lparam = it->l;
-    m->time = (int32_t)(clock() / (CLOCKS_PER_SEC / 1000));
+    struct timespec t;
+    clock_gettime(CLOCK_MONOTONIC, &t);
+    m->time = (int32_t)(t.tv_sec * 1000 + t.tv_nsec / 1000000);
 }
 
 static int alive(int pid) { return pid > 0 && (kill(pid, 0) == 0 || errno == EPERM); }
@@ -247,7 +254,10 @@ static intptr_t ask(pkt *p, const void *data)
     p->id = it.id;
     it.next = pending;
     pending = &it;
-    if (!sendpkt(pidof(p->hwnd), p, data)) it.done = 1;
+    pthread_mutex_unlock(&mx);
+    int sent = sendpkt(pidof(p->hwnd), p, data);
+    pthread_mutex_lock(&mx);
+    if (!sent) it.done = 1;
     while (!it.done) {
         if (handle_sent(it.from)) continue;
         struct timespec t;
@@ -334,12 +344,14 @@ int PostMessage(intptr_t hwnd, int32_t msg, intptr_t w, intptr_t l)
             enqueue(wi, it);
             ok = 1;
         }
+        pthread_mutex_unlock(&mx);
     } else if (hwnd > 0xFF) {
         ensure_sock();
+        pthread_mutex_unlock(&mx);
         pkt p = { .kind = POST, .pid = getpid(), .msg = msg, .hwnd = hwnd, .w = w, .l = l };
         ok = sendpkt(pidof(hwnd), &p, NULL);
-    }
-    pthread_mutex_unlock(&mx);
+    } else
+        pthread_mutex_unlock(&mx);
     return ok;
 }
 
