@@ -354,7 +354,7 @@ Partial Public Class BluetoothEx
     ''' <summary>
     ''' cBuffer counts characters of Name; pcRequired reports the length needed.
     ''' </summary>
-    Private Declare Function BthRemoteNameQuery Lib "btdrt" (ByRef pba As BT_ADDR, ByVal cBuffer As Integer, ByRef pcRequired As Integer, ByVal Name() As Char) As Integer
+    Private Declare Unicode Function BthRemoteNameQuery Lib "btdrt" (ByRef pba As BT_ADDR, ByVal cBuffer As Integer, ByRef pcRequired As Integer, ByVal Name() As Char) As Integer
 
     ''' <summary>
     ''' hEvent is signalled when a remote device asks for a PIN; BthGetPINRequest then yields its

@@ -11,10 +11,11 @@ Public Class DeviceTests
                    Assert.Equal(40, b.CellCount)
                    b.SetText("abc 12")
                    Assert.Equal(New Byte() {1, 3, 9, 0, &H21, &H23, 0}, I2C.ReadPICBuffer(1, 7))
+                   ' Six dots (the default) drop the capital's dot 7 but keep the attribute's dot 8.
                    b.SetText("A", -1, Braille.enBrailleAttribute.Dot8)
-                   Assert.Equal(&HC1, I2C.ReadPICBuffer(1, 1)(0))
-                   b.BrailleStyle = Braille.enBrailleStyle.SixDot
                    Assert.Equal(&H81, I2C.ReadPICBuffer(1, 1)(0))
+                   b.BrailleStyle = Braille.enBrailleStyle.EightDot
+                   Assert.Equal(&HC1, I2C.ReadPICBuffer(1, 1)(0))
                End Sub)
     End Sub
 

@@ -1,0 +1,29 @@
+Imports System.Linq
+Imports ProntoLib
+
+Public Class BluetoothTests
+    <Fact>
+    Public Sub DiscoveryFindsThePeersThatPairAndTakeAPort()
+        DeviceRegistry.Prepare()
+        Dim found As Integer = -1, paired As Boolean
+        Ui.Run(Sub()
+                   AddHandler BluetoothEx.OnDiscoverDevicesEnd, Sub(n) found = n
+                   AddHandler BluetoothEx.OnPairingResult, Sub(d, ok) paired = ok
+                   BluetoothEx.DiscoverDevices()
+               End Sub)
+        Assert.True(Ui.WaitFor(Function() found >= 0))
+        Assert.Equal(3, found)
+        Dim phone As BluetoothEx.BluetoothDevice = Nothing
+        Assert.True(Ui.WaitFor(Function()
+                                   phone = BluetoothEx.Devices.Values.FirstOrDefault(Function(d) d.Name = "Phone")
+                                   Return phone IsNot Nothing
+                               End Function))
+        Assert.Equal("00803789a1b2", phone.Address.ToString)
+        Ui.Run(Sub() phone.Pair("1234"))
+        Assert.True(Ui.WaitFor(Function() paired))
+        Assert.True(BluetoothEx.CreatePort(8, BluetoothEx.ServiceTypes.Serial, phone, True, "COM"))
+        Assert.True(BluetoothEx.IsPort(8))
+        Assert.True(BluetoothEx.DestroyPort(8, "COM"))
+        Assert.False(BluetoothEx.IsPort(8))
+    End Sub
+End Class
