@@ -5,6 +5,7 @@
  * matching GET, and a port made by RegisterDevice reports its RFCOMM channel. The rest answers plain
  * success values: no process is started, no sound is played, no dial-up connection exists. */
 #define _GNU_SOURCE
+#include <errno.h>
 #include <pthread.h>
 #include <stdint.h>
 #include <stdio.h>
@@ -25,7 +26,6 @@
 int WaitForSingleObject(intptr_t h, int32_t ms) __attribute__((weak));
 
 static pthread_mutex_t mx = PTHREAD_MUTEX_INITIALIZER;
-static pthread_cond_t cv = PTHREAD_COND_INITIALIZER;
 static int last_error;
 
 /* ---- events ---- */
@@ -58,11 +58,10 @@ int EventModify(intptr_t h, int func)
     event *e = ev(h);
     if (e) {
         e->set = func != 2;
-        pthread_cond_broadcast(&cv);
         if (func == 1) {
             /* a pulse releases the waiters that are there now, then the event is reset */
             pthread_mutex_unlock(&mx);
-            usleep(1000);
+            usleep(10000);
             pthread_mutex_lock(&mx);
             if ((e = ev(h))) e->set = 0;
         }
@@ -78,23 +77,22 @@ static long long now_ms(void)
     return t.tv_sec * 1000LL + t.tv_nsec / 1000000;
 }
 
-/* Waits for an event of this file (called by WaitForSingleObject); other handles are signalled. */
+/* Waits for an event of this file (called by WaitForSingleObject); other handles are signalled.
+ * A signal to the waiting thread (the runtime's, e.g. to end the thread) ends the wait early as a
+ * timeout, so that the caller returns to managed code. */
 int ce_wait_handle(intptr_t h, int ms)
 {
+    long long end = ms < 0 ? -1 : now_ms() + ms;
     pthread_mutex_lock(&mx);
     event *e = ev(h);
     if (!e) { pthread_mutex_unlock(&mx); return WAIT_OBJECT_0; }
-    struct timespec until;
-    clock_gettime(CLOCK_REALTIME, &until);
-    if (ms > 0) {
-        until.tv_sec += ms / 1000;
-        until.tv_nsec += (ms % 1000) * 1000000L;
-        if (until.tv_nsec >= 1000000000L) { until.tv_sec++; until.tv_nsec -= 1000000000L; }
-    }
     int r = WAIT_OBJECT_0;
     while ((e = ev(h)) && !e->set) {
-        if (ms == 0 || (ms > 0 && pthread_cond_timedwait(&cv, &mx, &until))) { r = WAIT_TIMEOUT; break; }
-        if (ms < 0) pthread_cond_wait(&cv, &mx);
+        if (end >= 0 && now_ms() >= end) { r = WAIT_TIMEOUT; break; }
+        pthread_mutex_unlock(&mx);
+        int interrupted = usleep(5000) && errno == EINTR;
+        pthread_mutex_lock(&mx);
+        if (interrupted) { r = WAIT_TIMEOUT; break; }
     }
     if (!e) r = WAIT_FAILED;
     else if (r == WAIT_OBJECT_0 && !e->manual) e->set = 0;
@@ -128,7 +126,7 @@ int WaitForMultipleObjects(int n, void *handles, int all, int32_t ms)
         }
         if (all && done == n) return WAIT_OBJECT_0;
         if (end >= 0 && now_ms() >= end) return WAIT_TIMEOUT;
-        usleep(10000);
+        if (usleep(10000) && errno == EINTR) return WAIT_TIMEOUT;   /* interrupted, as above */
     }
 }
 
@@ -167,7 +165,7 @@ int CloseHandle(intptr_t h)
     pthread_mutex_lock(&mx);
     event *e = ev(h);
     device *d = dev(h);
-    if (e) { e->used = 0; pthread_cond_broadcast(&cv); }
+    if (e) e->used = 0;
     if (d) d->used = 0;
     pthread_mutex_unlock(&mx);
     return 1;
