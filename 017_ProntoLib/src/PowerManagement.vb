@@ -16,7 +16,7 @@ Public Class PowerManagement
     Private Shared UserConfig As New XMLCfgFile
     Private disposed As Boolean = False
 
-    Private Declare Function RegisterWindowMessage Lib "coredll" (ByRef MessageName As String) As Integer
+    Private Declare Function RegisterWindowMessage Lib "coredll" (ByVal MessageName As String) As Integer
     Private Declare Function MHRegisterInputClient Lib "ProntoHelpers" (ByVal Hwnd As Integer) As Integer
     Private Declare Function MHUnregisterInputClient Lib "ProntoHelpers" (ByVal Hwnd As Integer) As Integer
     Private Declare Function PortAllocPhysical Lib "ProntoHelpers" (ByVal PhysBaseAddres As Integer, ByVal Size As Integer) As Integer

@@ -56,3 +56,25 @@ Public Class DeviceTests
         Assert.False(Utilities.VerifyLicense(info))
     End Sub
 End Class
+
+Public Class Mp3PlayerTests
+    <Fact>
+    Public Sub PlaysAFileToItsEnd()
+        ' One MPEG-1 layer III header (128 kbit/s) and 8000 bytes in all: half a second.
+        Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "P017_play.mp3")
+        Dim bytes(7999) As Byte
+        Array.Copy(New Byte() {&HFF, &HFB, &H90, 0}, bytes, 4)
+        IO.File.WriteAllBytes(file, bytes)
+        Dim log As New List(Of String)
+        Dim t As Date = Now
+        Ui.Run(Sub()
+                   Dim p As New Mp3Player()
+                   AddHandler p.OnPlayBegin, Sub() log.Add("begin")
+                   AddHandler p.OnPlayComplete, Sub() log.Add("complete")
+                   p.Play(file)
+               End Sub)
+        Assert.True(Ui.WaitFor(Function() log.Contains("complete"), 3000))
+        Assert.Equal({"begin", "complete"}, log)
+        Assert.InRange((Now - t).TotalSeconds, 0.4, 2)
+    End Sub
+End Class
