@@ -497,7 +497,7 @@ Partial Public Class BluetoothEx
 			Dim Key As Microsoft.Win32.RegistryKey
 			Dim KeyL2Cap As Microsoft.Win32.RegistryKey
 			Key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Comm\BTPAN1\Parms", True)
-			KeyL2Cap = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("\Software\Microsoft\Bluetooth\l2cap", True)
+			KeyL2Cap = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Microsoft\Bluetooth\l2cap", True)
 
 			Dim PanType As String = UCase(value)
 			Dim authMode As Short = &HF
@@ -617,7 +617,7 @@ Partial Public Class BluetoothEx
 		Dim Info As AsyncHIDConnectParameters
 		Info = CType(Params, AsyncHIDConnectParameters)
 		Dim Key As Microsoft.Win32.RegistryKey
-		Key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("\Software\Microsoft\Bluetooth\device\hid\" & Info.Device.Address.ToString(), True)
+		Key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Microsoft\Bluetooth\device\hid\" & Info.Device.Address.ToString(), True)
 		' No cached entry means this device has never been connected here. Query SDP once and
 		' store the record, so later connects skip the query.
 		If Key Is Nothing Then
@@ -636,7 +636,7 @@ Partial Public Class BluetoothEx
 				hid_connecting = False
 				Exit Sub
 			Else
-				Key = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("\Software\Microsoft\Bluetooth\device\hid\" & Info.Device.Address.ToString())
+				Key = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Microsoft\Bluetooth\device\hid\" & Info.Device.Address.ToString())
 				Key.SetValue("hid_subclass", X)
 				Key.SetValue("name", Info.Name)
 				' The record is copied byte by byte into managed memory before BTHFreeSdpRecord
@@ -736,13 +736,13 @@ Partial Public Class BluetoothEx
 				' changes even if the driver call failed.
 				If RemoveFromRegistry Then
 					Try
-						Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree("\Software\Microsoft\Bluetooth\device\hid\" & Device.Address.ToString())
+						Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree("Software\Microsoft\Bluetooth\device\hid\" & Device.Address.ToString())
 						Microsoft.Win32.Registry.LocalMachine.Flush()
 					Catch ex As Exception
 					End Try
 				Else
 					Dim Key As Microsoft.Win32.RegistryKey
-					Key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("\Software\Microsoft\Bluetooth\device\hid\" & Device.Address.ToString(), True)
+					Key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Microsoft\Bluetooth\device\hid\" & Device.Address.ToString(), True)
 					If Key IsNot Nothing Then
 						Key.SetValue("active", CType(0, Int64))
 						Key.Close()

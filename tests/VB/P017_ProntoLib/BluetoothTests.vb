@@ -27,3 +27,21 @@ Public Class BluetoothTests
         Assert.False(BluetoothEx.IsPort(8))
     End Sub
 End Class
+
+Public Class BluetoothHidTests
+    <Fact>
+    Public Sub HidConnectReportsConnectedThenDisconnected()
+        DeviceRegistry.Prepare()
+        Dim states As New List(Of BluetoothEx.HID_STATE)
+        Dim kb As BluetoothEx.BluetoothDevice = Nothing
+        Ui.Run(Sub()
+                   kb = New BluetoothEx.BluetoothDevice(New BluetoothEx.BT_ADDR("001b1c2d3e4f"))
+                   AddHandler BluetoothEx.OnHIDStatusChanged, Sub(s, r) states.Add(s)
+                   BluetoothEx.HIDConnect(kb, True, True)
+               End Sub)
+        Assert.True(Ui.WaitFor(Function() states.Count > 0))
+        Ui.Run(Sub() BluetoothEx.HIDDisconnect(kb, True))
+        Assert.True(Ui.WaitFor(Function() states.Count > 1))
+        Assert.Equal(New BluetoothEx.HID_STATE() {BluetoothEx.HID_STATE.CONNECTED, BluetoothEx.HID_STATE.DISCONNECTED}, states.ToArray)
+    End Sub
+End Class
