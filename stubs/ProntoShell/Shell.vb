@@ -34,7 +34,7 @@ Public Class Shell
 
     ''' <summary>Creates the device folders and copies the parts' data files into them: data\Localize to the
     ''' localisation folder, data\User (where missing) to the user folder, data\StorageCard (where missing) to
-    ''' the storage card; the program folder gets the built assemblies.</summary>
+    ''' the storage card; the program folder gets the built assemblies. The registry gets the device's keys.</summary>
     Public Shared Sub PrepareDevice()
         Dim program As String = Pronto.Strings.Pathes.ProgramFolder()
         For Each folder As String In New String() {program, Pronto.Strings.Pathes.Localize(-1), Pronto.Strings.Pathes.User(), _
@@ -45,10 +45,26 @@ Public Class Shell
         CopyTree(Path.Combine(data, "Localize"), Pronto.Strings.Pathes.Localize(-1), True)
         CopyTree(Path.Combine(data, "User"), Pronto.Strings.Pathes.User(), False)
         CopyTree(Path.Combine(data, "StorageCard"), Pronto.Strings.Pathes.StorageCard(), False)
+        PrepareRegistry()
         For Each f As String In Directory.GetFiles(BinFolder)
             Dim target As String = program & "\" & Path.GetFileName(f)
             If Path.GetFullPath(f) <> Path.GetFullPath(target) Then File.Copy(f, target, True)
         Next
+    End Sub
+
+    ''' <summary>The device registry's keys that every unit has, which the parts open without creating them.</summary>
+    Private Shared Sub PrepareRegistry()
+        For Each key As String In New String() {"Comm\BTPAN1\Parms\TCPIP", "Comm\BTPAN1\Associations", "Comm\BGW1\Parms", _
+                                                 "System\CurrentControlSet\Control\Layouts", "Drivers\USB\FunctionDrivers", _
+                                                 "Drivers\Unimodem\Init", "Software\Microsoft\Bluetooth\l2cap"}
+            Microsoft.Win32.Registry.LocalMachine.CreateSubKey(key).Close()
+        Next
+        For Each key As String In New String() {"ControlPanel\Comm", "ControlPanel\Volume"}
+            Microsoft.Win32.Registry.CurrentUser.CreateSubKey(key).Close()
+        Next
+        Using ident As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Ident")
+            If ident.GetValue("Name") Is Nothing Then ident.SetValue("Name", "Pronto")
+        End Using
     End Sub
 
     Private Shared Sub CopyTree(ByVal source As String, ByVal target As String, ByVal overwrite As Boolean)

@@ -4,7 +4,6 @@ Imports ProntoLib
 Public Class BluetoothTests
     <Fact>
     Public Sub DiscoveryFindsThePeersThatPairAndTakeAPort()
-        DeviceRegistry.Prepare()
         Dim found As Integer = -1, paired As Boolean
         Ui.Run(Sub()
                    AddHandler BluetoothEx.OnDiscoverDevicesEnd, Sub(n) found = n
@@ -31,7 +30,6 @@ End Class
 Public Class BluetoothHidTests
     <Fact>
     Public Sub HidConnectReportsConnectedThenDisconnected()
-        DeviceRegistry.Prepare()
         Dim states As New List(Of BluetoothEx.HID_STATE)
         Dim kb As BluetoothEx.BluetoothDevice = Nothing
         Ui.Run(Sub()
