@@ -4,7 +4,8 @@
  * registers and the FM radio's registers. The PIC reports a Pronto 40 (register 255 = 0x50): a
  * braille display of 40 cells, both keyboards and the FM radio. The radio receives the stations
  * listed in radio.stations beside this library ($PRONTO_RADIO_STATIONS overrides), one per line:
- * "<MHz> <field strength 0-7> <stereo 0|1>". The licence check always refuses. Hooks, input
+ * "<MHz> <field strength 0-7> <stereo 0|1>". What reaches the display's cells is printed as a line
+ * "braille: " with one Unicode braille pattern per cell. The licence check always refuses. Hooks, input
  * clients, registry flushes, database saves and the Bluetooth helpers answer plain success values. */
 #define _GNU_SOURCE
 #include <pthread.h>
@@ -26,6 +27,16 @@ void I2CHTerminate(void) { }
 int I2CHReadPIC(uint8_t reg, uint8_t *data) { *data = pic[reg]; return 1; }
 int I2CHWritePIC(uint8_t reg, uint8_t data) { if (reg != 255) pic[reg] = data; return 1; }
 
+/* prints the cells of the display as Unicode braille patterns (U+2800 + dots, bit 0 = dot 1) */
+static void show_cells(const uint8_t *dots, int count)
+{
+    printf("braille: ");
+    for (int i = 0; i < count; i++)
+        printf("%c%c%c", 0xE2, 0xA0 | dots[i] >> 6, 0x80 | (dots[i] & 0x3F));
+    printf("\n");
+    fflush(stdout);
+}
+
 int I2CHReadPICBuffer(int16_t addr, int16_t count, uint8_t *data)
 {
     if (addr < 0 || count < 0 || addr + count > (int)sizeof picbuf) return 0;
@@ -37,6 +48,7 @@ int I2CHWritePICBuffer(int16_t addr, int16_t count, const uint8_t *data)
 {
     if (addr < 0 || count < 0 || addr + count > (int)sizeof picbuf) return 0;
     memcpy(picbuf + addr, data, count);
+    if (addr == 1) show_cells(data, count);
     return 1;
 }
 
@@ -147,7 +159,7 @@ static uint8_t cells[18];
 static int display_on = 1;
 void BRHInit(void) { }
 void BRHTerminate(void) { }
-void BRHSetDots(const uint8_t *dots) { memcpy(cells, dots, sizeof cells); }
+void BRHSetDots(const uint8_t *dots) { memcpy(cells, dots, sizeof cells); show_cells(cells, sizeof cells); }
 void BRHPowerOn(void) { display_on = 1; }
 void BRHPowerOff(void) { display_on = 0; }
 
