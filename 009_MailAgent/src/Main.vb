@@ -31,6 +31,7 @@ Module modMain
             If Not oClient.SetAccount(args(3)) Then Return eCannotStart
             If Not oClient.SetAdditionalParameters(args(2), args(4), args(5), args(6)) Then Return eCannotStart
             oClient.Work()
+            oClient.WaitUntilQueueIsRead()
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
             Return eCannotStart

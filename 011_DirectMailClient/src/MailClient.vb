@@ -300,7 +300,7 @@ Public Class MailClient
         Dim oAccount = accounts.ReturnAccountBasedOnEmailAddress(operation.sAccountMailAddress)
         Try
             oDirectMUA = New System.Diagnostics.Process()
-            oDirectMUA.StartInfo.FileName = "\Flashdisk\Pronto\MailAgent.exe"
+            oDirectMUA.StartInfo.FileName = DevicePath("\Flashdisk\Pronto\MailAgent.exe")
 
             Dim sMessageUID = "0"
             If operation.oMailMessage IsNot Nothing Then sMessageUID = operation.oMailMessage.messageID
@@ -475,7 +475,7 @@ Public Class MailClient
         Try
 
             oDirectMUA = New System.Diagnostics.Process()
-            oDirectMUA.StartInfo.FileName = "\Flashdisk\Pronto\MailAgent.exe"
+            oDirectMUA.StartInfo.FileName = DevicePath("\Flashdisk\Pronto\MailAgent.exe")
             ' POP passes "0" for sub-operation, UID and both mailbox slots.
             oDirectMUA.StartInfo.Arguments = String.Format("{0} {1} {2} {3} {4} {5} {6}", _
                         CType(Me.Hwnd, Integer).ToString, CInt(eMailOperationMode.POP), "0", _
@@ -583,7 +583,7 @@ Public Class MailClient
 
         Try
             oDirectMUA = New System.Diagnostics.Process()
-            oDirectMUA.StartInfo.FileName = "\Flashdisk\Pronto\MailAgent.exe"
+            oDirectMUA.StartInfo.FileName = DevicePath("\Flashdisk\Pronto\MailAgent.exe")
 
             Dim sUID = "0"
             If operation.oMailMessage IsNot Nothing Then sUID = operation.oMailMessage.messageID
@@ -610,7 +610,7 @@ Public Class MailClient
         Dim oAccount = accounts.ReturnAccountBasedOnEmailAddress(accountEmailAddress)
         Try
             oDirectMUA = New System.Diagnostics.Process()
-            oDirectMUA.StartInfo.FileName = "\Flashdisk\Pronto\MailAgent.exe"
+            oDirectMUA.StartInfo.FileName = DevicePath("\Flashdisk\Pronto\MailAgent.exe")
 
             Dim sUID = "0"
             If mail IsNot Nothing Then sUID = mail.messageID

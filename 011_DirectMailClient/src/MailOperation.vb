@@ -1,4 +1,4 @@
-Imports ProntoMail.MailClient
+Imports DirectMailClient.MailClient
 Imports nsoftware.IPWorksSSLCF
 Imports Evvelio.Net.Mail
 

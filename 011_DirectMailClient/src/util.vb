@@ -224,6 +224,14 @@ Public Module util
         UWM_MC_CONVERSION_ERROR = RegisterWindowMessage("UWM_MC_CONVERSION_ERROR")
     End Sub
 
+    ''' <summary>
+    ''' A device path for starting a program: the start does not map the device's backslash paths as
+    ''' file access does where the separator is "/" (Mono on Linux), so they are turned here.
+    ''' </summary>
+    Public Function DevicePath(ByVal sPath As String) As String
+        Return sPath.Replace("\"c, Path.DirectorySeparatorChar)
+    End Function
+
     ''' <summary>Largest message the client downloads or sends, in bytes.</summary>
     Public Const MAX_MESSAGE_SIZE As Integer = 10 * 1024 * 1024
 

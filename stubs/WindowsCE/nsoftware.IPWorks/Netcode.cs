@@ -1,0 +1,33 @@
+// Stand-in for nsoftware IPWorks' Netcode component, of which the mail client only uses
+// quoted-printable encoding (DecodedData -> EncodedData), handing on to MimeKit's encoder. The
+// characters of DecodedData are taken as bytes of the default code page.
+using System;
+using System.Text;
+using MimeKit.Encodings;
+
+namespace nsoftware.IPWorks
+{
+    public enum NetcodeFormats { fmtUUEncode, fmtBase64, fmtQP, fmtURL }
+
+    public class Netcode
+    {
+        public Netcode() { }
+        public Netcode(string runtimeLicense) { }
+
+        public string DecodedData { get; set; }
+        public string EncodedData { get; private set; }
+        public NetcodeFormats Format { get; set; }
+
+        public void EncodeToString()
+        {
+            byte[] data = Encoding.Default.GetBytes(DecodedData ?? "");
+            IMimeEncoder encoder;
+            if (Format == NetcodeFormats.fmtQP) encoder = new QuotedPrintableEncoder();
+            else if (Format == NetcodeFormats.fmtBase64) encoder = new Base64Encoder();
+            else throw new NotSupportedException(Format.ToString());
+            var output = new byte[encoder.EstimateOutputLength(data.Length)];
+            int n = encoder.Flush(data, 0, data.Length, output);
+            EncodedData = Encoding.ASCII.GetString(output, 0, n).TrimEnd('\r', '\n');
+        }
+    }
+}
