@@ -820,8 +820,8 @@ Imports DirectMailClient.Email.Tools
     End Sub
 
     ''' <summary>
-    ''' The flag value comes in partID_or_mailbox_name2 as a bit mask. Only Flagged and Seen can
-    ''' be set here. When neither bit is present, no command is sent.
+    ''' The flag value comes in partID_or_mailbox_name2 as a bit mask of Flagged, Seen, Answered and
+    ''' Forwarded. When no bit is present, no command is sent.
     ''' </summary>
     Private Sub SetFlagsForMessage()
         Dim sMessagePath As String = ""
@@ -857,6 +857,12 @@ Imports DirectMailClient.Email.Tools
             End If
             If (iConvertedFlag And DirectMailClient.util.eIMAPMessageFlags.IMAP_FLAG_SEEN) = DirectMailClient.util.eIMAPMessageFlags.IMAP_FLAG_SEEN Then
                 aFlags.Add(Evvelio.Net.Mail.Imap.Flags.Seen)
+            End If
+            If (iConvertedFlag And DirectMailClient.util.eMessageFlags.FLAG_ANSWERED) = DirectMailClient.util.eMessageFlags.FLAG_ANSWERED Then
+                aFlags.Add(Evvelio.Net.Mail.Imap.Flags.Answered)
+            End If
+            If (iConvertedFlag And DirectMailClient.util.eMessageFlags.FLAG_FORWARDED) = DirectMailClient.util.eMessageFlags.FLAG_FORWARDED Then
+                aFlags.Add(Evvelio.Net.Mail.Imap.Flags.Forwarded)
             End If
             If aFlags.Count > 0 Then
                 oImap.SetFlags(oToOperateMessage, aFlags.ToArray())

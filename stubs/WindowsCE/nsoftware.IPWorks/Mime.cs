@@ -165,7 +165,8 @@ namespace nsoftware.IPWorks
                 {
                     case MimePartEncodings.peQuotedPrintable:
                         body.Append("Content-Transfer-Encoding: quoted-printable\r\n");
-                        content = Encode(new QuotedPrintableEncoder(), data);
+                        content = Encode(new QuotedPrintableEncoder(), data).TrimEnd('\r', '\n');
+                        if (content.EndsWith("=")) content = content.Substring(0, content.Length - 1);
                         break;
                     case MimePartEncodings.peBase64:
                         body.Append("Content-Transfer-Encoding: base64\r\n");

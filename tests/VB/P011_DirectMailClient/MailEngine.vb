@@ -81,6 +81,7 @@ Public Module MailEngine
 
     ''' <summary>Puts messages into the user's INBOX on the server.</summary>
     Public Sub Seed(ByVal user As String, ByVal ParamArray messages() As String)
+        Client()
         Dim files As New List(Of String)
         For Each m As String In messages
             Dim f As String = Path.GetTempFileName()

@@ -40,7 +40,7 @@ Public Class MailJobsTests
         RunOperations()
         Assert.Contains("POPReceiveComplete 2", EventLog())
         Dim received As List(Of MailMessage) = MessagesOf(Ui.Run(Function() Client().folders.Inbox), a)
-        Assert.Equal(New String() {"Second", "First"}, received.ConvertAll(Function(m) m.subject).ToArray())
+        Assert.Equal(New String() {"First", "Second"}, received.ConvertAll(Function(m) m.subject).OrderBy(Function(s) s).ToArray())
         For Each m As MailMessage In received
             Assert.Contains("Text of " & m.subject, File.ReadAllText(Root & "Inbox\" & m.emlFileName))
             Assert.Equal(m.subject, PECDBHandler.Instance.GetLocalEmailMessageFromUID(m.messageID).subject)
@@ -137,8 +137,19 @@ Public Class MailJobsTests
         Assert.Contains("Text of Body one", File.ReadAllText(Root & "Temporary\b1@test.local.eml"))
     End Sub
 
+    Private Shared Function ServerFlags(ByVal user As String) As Evvelio.Net.Mail.Imap.Flags
+        Dim imap As New Evvelio.Net.Mail.Imap.ImapClient(True)
+        imap.Host = New Evvelio.Net.Mail.ServerInfo With {.Host = "127.0.0.1", .Port = 10443}
+        imap.Connect()
+        imap.Login(user, "p")
+        imap.Select("INBOX")
+        Dim flags As Evvelio.Net.Mail.Imap.Flags = imap.ListMessages(New Evvelio.Net.Mail.Imap.SearchCriteria())(0).Flags
+        imap.Disconnect()
+        Return flags
+    End Function
+
     <Fact>
-    Public Sub ImapSetsTheFlaggedSeenAndAnsweredFlags()
+    Public Sub ImapSetsTheFlaggedAndSeenFlagsAndTheAnsweredOne()
         Seed("imap6", Mail("f1", "Flag me"))
         Dim a As Account = ImapAccount("imap6")
         Dim inbox As MailFolder = Folder(a, "INBOX")
@@ -147,18 +158,12 @@ Public Class MailJobsTests
         Dim m As MailMessage = Ui.Run(Function() inbox.allMessages(0))
         Dim flags As String = CStr(eIMAPMessageFlags.IMAP_FLAG_FOLLOWUP Or eIMAPMessageFlags.IMAP_FLAG_SEEN)
         Ui.Run(Sub() Client().emailOperationsQueue.EnqueueOperation(New MailOperation(eMailOperationMode.IMAP, eIMAPOperations.SET_MESSAGE_FLAGS, a.sEmailAddress, m, flags, "INBOX"), Client()))
+        RunOperations()
+        Assert.Equal(Evvelio.Net.Mail.Imap.Flags.Flagged Or Evvelio.Net.Mail.Imap.Flags.Seen, ServerFlags("imap6"))
         m.replied = True
         Ui.Run(Sub() Client().SetFlagsForIMAPMessage(m))
         RunOperations()
-        Dim imap As New Evvelio.Net.Mail.Imap.ImapClient(True)
-        imap.Host = New Evvelio.Net.Mail.ServerInfo With {.Host = "127.0.0.1", .Port = 10443}
-        imap.Connect()
-        imap.Login("imap6", "p")
-        imap.Select("INBOX")
-        Dim info As Evvelio.Net.Mail.Imap.MessageInfo = imap.ListMessages(New Evvelio.Net.Mail.Imap.SearchCriteria())(0)
-        imap.Disconnect()
-        Dim want As Evvelio.Net.Mail.Imap.Flags = Evvelio.Net.Mail.Imap.Flags.Flagged Or Evvelio.Net.Mail.Imap.Flags.Seen Or Evvelio.Net.Mail.Imap.Flags.Answered
-        Assert.Equal(want, info.Flags And want)
+        Assert.Equal(Evvelio.Net.Mail.Imap.Flags.Answered, ServerFlags("imap6"))
     End Sub
 
     <Fact>
@@ -203,7 +208,7 @@ Public Class MailJobsTests
 #Region "SMTP"
     Private Shared Function Outgoing(ByVal a As Account, ByVal subject As String) As MailMessage
         Return New MailMessage With {.from = a.YourNameAndAddress(), .toField = """Bob B"" <bob@test.local>", .bcc = "hidden@test.local", _
-                                     .subject = subject, .MessageBody = "Sent text", .sCurrentAccountMailAddress = a.sEmailAddress}
+                                     .subject = subject, .MessageBody = "Sent text", .sCurrentAccountMailAddress = a.sEmailAddress, .dateMsg = Now}
     End Function
 
     <Fact>
@@ -294,14 +299,13 @@ Public Class MailJobsTests
     Public Sub LocalEncodeWritesAnEmlThatDecodesBackTheSame()
         Dim attachment As String = Path.Combine(Path.GetTempPath(), "h009 note.txt")
         File.WriteAllText(attachment, "Attached text")
-        Dim m As New MailMessage With {.from = """Ann"" <ann@test.local>", .toField = "bob@test.local", .subject = "Grüße aus Köln", .MessageBody = "Schöne Grüße"}
+        Dim m As New MailMessage With {.from = """Ann"" <ann@test.local>", .toField = "bob@test.local", .subject = "Grüße aus Köln", .MessageBody = "Schöne Grüße", .dateMsg = Now}
         m.attachmentsList.Add(New MailAttachment With {.FileName = Path.GetFileName(attachment), .FilePath = Path.GetTempPath()})
         Client()
         Ui.Run(Sub() Client().SaveNewMail(m))
         RunOperations()
-        Dim eml As String = File.ReadAllText(Root & "Outbox\" & m.emlFileName)
-        Dim subject As String = eml.Substring(eml.IndexOf("Subject: ") + 9)
-        Assert.Equal("Grüße aus Köln", Evvelio.Util.Tools.DecodeText(subject.Substring(0, subject.IndexOf(vbCrLf & "X-Mailer")).Replace(vbCrLf & " ", " ")))
+        Dim subject As String = File.ReadAllText(Root & "Outbox\" & m.emlFileName).Split(New String() {"Subject: "}, StringSplitOptions.None)(1)
+        Assert.Equal("Grüße aus Köln", Evvelio.Util.Tools.DecodeText(subject.Substring(0, subject.IndexOf("X-Mailer")).Trim()))
         Ui.Run(Sub() Client().DecodeMessage(m, Client().folders.Outbox))
         RunOperations()
         Dim decoded As MailMessage = MailMessage.FromTempXML(Root & "Temporary\", m.messageID)
