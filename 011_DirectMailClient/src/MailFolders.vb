@@ -173,7 +173,7 @@ Imports Microsoft.WindowsCE.Forms
 #Region "Creating, renaming, deleting"
     ''' <summary>A local folder is made at once; an IMAP one is created on the server by the agent.</summary>
     Public Function CreateNewFolder(ByVal sName As String, ByVal sAccountUID As String, ByVal eType As util.FolderType, ByVal sHierarchySeparator As String, ByVal oMailClient As MailClient) As Boolean
-        If Not util.IsValidFolderName(sName.Replace(sHierarchySeparator & "", "")) Then Return False
+        If Not util.IsValidFolderName(If(String.IsNullOrEmpty(sHierarchySeparator), sName, sName.Replace(sHierarchySeparator, ""))) Then Return False
         If eType = util.FolderType.IMAP_FOLDER Then
             Dim oAccount As Account = oMailClient.accounts.ReturnAccountBasedOnAccountUID(sAccountUID)
             If oAccount Is Nothing Then Return False
