@@ -95,7 +95,11 @@ namespace nsoftware.IPWorks
         public void DecodeFromFile()
         {
             using (Stream s = File.OpenRead(Message))
+            {
+                // a file written through a UTF-8 default code page starts with its byte order mark
+                if (!(s.ReadByte() == 0xEF && s.ReadByte() == 0xBB && s.ReadByte() == 0xBF)) s.Position = 0;
                 Decode(MimeEntity.Load(s));
+            }
         }
 
         public void DecodeFromString()

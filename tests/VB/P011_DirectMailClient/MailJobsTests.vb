@@ -45,6 +45,9 @@ Public Class MailJobsTests
             Assert.Contains("Text of " & m.subject, File.ReadAllText(Root & "Inbox\" & m.emlFileName))
             Assert.Equal(m.subject, PECDBHandler.Instance.GetLocalEmailMessageFromUID(m.messageID).subject)
         Next
+        Ui.Run(Sub() Client().DecodeMessage(received(0), Client().folders.Inbox))
+        RunOperations()
+        Assert.Equal("Text of First", MailMessage.FromTempXML(Root & "Temporary\", received(0).messageID).MessageBody.Trim())
     End Sub
 
     <Fact>
