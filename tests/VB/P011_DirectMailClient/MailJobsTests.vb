@@ -215,9 +215,10 @@ Public Class MailJobsTests
     End Function
 
     <Fact>
-    Public Sub SmtpSendsTheOutboxWithoutTheBccLineAndMovesItToSentItems()
+    Public Sub SmtpSendsTheOutboxWithoutTheBccLineAndALocalMessageGoesToSentItems()
         Dim a As Account = NewAccount("smtp1")
         a.oIMAPSettings.bActive = False
+        a.oIMAPSettings.sUserSelectedSentFolder = "Sent"
         UseAccounts(a)
         Dim m As MailMessage = Outgoing(a, "Local send")
         Ui.Run(Sub() Client().SaveNewMail(m))
@@ -314,6 +315,26 @@ Public Class MailJobsTests
         Dim decoded As MailMessage = MailMessage.FromTempXML(Root & "Temporary\", m.messageID)
         Assert.Equal("Schöne Grüße", decoded.MessageBody.Trim())
         Assert.Equal("h009 note.txt", decoded.attachmentsList.Single().FileName)
+    End Sub
+
+    <Fact>
+    Public Sub LocalConversionTurnsOldMessagesIntoEmlFiles()
+        Client()
+        Dim old As New MailMessage With {.messageID = "<old1@test.local>", .from = "ann@test.local", .toField = "bob@test.local", .subject = "Old one", .MessageBody = "From before", .dateMsg = Now}
+        Using fs As Stream = File.Create(Root & "Inbox\old1.xpml")
+            Call New Xml.Serialization.XmlSerializer(GetType(MailMessage)).Serialize(fs, old)
+        End Using
+        File.WriteAllText(Root & "Inbox\broken.xpml", "not a message")
+        Dim result As String = ""
+        Ui.Run(Sub()
+                   AddHandler Client().LOCALConversionComplete, Sub(n, invalid) result = n & " converted, " & invalid & " invalid"
+                   Client().emailOperationsQueue.EnqueueOperation(New MailOperation(eMailOperationMode.EmailClient, eLOCALOperations.ConvertLocalMessagesToNewFormat, Nothing, Nothing, Nothing, Nothing), Client())
+               End Sub)
+        RunOperations()
+        Assert.Equal("1 converted, 1 invalid", Ui.Run(Function() result))
+        Assert.Empty(Directory.GetFiles(Root & "Inbox", "*.xpml"))
+        Dim converted As MailMessage = Ui.Run(Function() Client().folders.Inbox.ReturnMessageByUID("<old1@test.local>", 0))
+        Assert.Contains("From before", File.ReadAllText(Root & "Inbox\" & converted.emlFileName))
     End Sub
 #End Region
 

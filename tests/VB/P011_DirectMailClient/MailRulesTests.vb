@@ -69,5 +69,17 @@ Public Class MailRulesTests
         Ui.Run(Sub() Client().DecodeMessage(lost, Client().folders.Inbox))
         RunOperations()
         Assert.Contains("LOCALError DECODE_MESSAGE", EventLog())
+        ' a "use SSL" account does not send in plain text to a plain server
+        Dim secured As Account = NewAccount("err4")
+        secured.oSMTPSettings.bUseSSL = True
+        UseAccounts(secured)
+        Dim before As Integer = SmtpReceived().Length
+        Dim m As New MailMessage With {.from = "err4@test.local", .toField = "bob@test.local", .subject = "Secret", .sCurrentAccountMailAddress = secured.sEmailAddress, .dateMsg = Now}
+        Ui.Run(Sub() Client().SaveNewMail(m))
+        RunOperations()
+        Ui.Run(Sub() Client().SendEmailMessage(m))
+        RunOperations()
+        Assert.Contains("SMTPError SendingMessageError", EventLog())
+        Assert.Equal(before, SmtpReceived().Length)
     End Sub
 End Class
