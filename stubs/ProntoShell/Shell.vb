@@ -48,7 +48,7 @@ Public Class Shell
         PrepareRegistry()
         For Each f As String In Directory.GetFiles(BinFolder)
             Dim target As String = program & "\" & Path.GetFileName(f)
-            If Path.GetFullPath(f) <> Path.GetFullPath(target) Then File.Copy(f, target, True)
+            If Path.GetFullPath(f) <> Path.GetFullPath(target) Then CopyFile(f, target, True)
         Next
     End Sub
 
@@ -67,12 +67,23 @@ Public Class Shell
         End Using
     End Sub
 
+    ''' <summary>Copies a changed file beside its target and then puts it in its place, so that a program
+    ''' running the old one (a loaded library) keeps it.</summary>
+    Private Shared Sub CopyFile(ByVal source As String, ByVal target As String, ByVal overwrite As Boolean)
+        If File.Exists(target) AndAlso (Not overwrite OrElse (New FileInfo(target).Length = New FileInfo(source).Length AndAlso _
+                File.GetLastWriteTimeUtc(target) >= File.GetLastWriteTimeUtc(source))) Then Return
+        Dim temp As String = target & "." & Process.GetCurrentProcess().Id
+        File.Copy(source, temp, True)
+        File.Delete(target)
+        File.Move(temp, target)
+    End Sub
+
     Private Shared Sub CopyTree(ByVal source As String, ByVal target As String, ByVal overwrite As Boolean)
         If Not Directory.Exists(source) Then Return
         For Each f As String In Directory.GetFiles(source, "*", SearchOption.AllDirectories)
             Dim dest As String = Path.Combine(target, f.Substring(source.Length + 1))
             Directory.CreateDirectory(Path.GetDirectoryName(dest))
-            If overwrite OrElse Not File.Exists(dest) Then File.Copy(f, dest, True)
+            CopyFile(f, dest, overwrite)
         Next
     End Sub
 
