@@ -10,8 +10,6 @@ Public Class RsrPeer
     Private ReadOnly Lines As New BlockingCollection(Of String)
 
     Public Sub New()
-        ' The device's keyboard layouts, which ProntoInputEx lists when it starts (every unit has them).
-        Microsoft.Win32.Registry.LocalMachine.CreateSubKey("System\CurrentControlSet\Control\Layouts\00000409").SetValue("Layout Text", "US")
         Dim script As String = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(RsrPeer).Assembly.Location), "..", "stubs", "servers", "rsr-peer", "rsr_peer.py")
         Dim info As New ProcessStartInfo("python3", """" & IO.Path.GetFullPath(script) & """ " & Port)
         info.UseShellExecute = False
