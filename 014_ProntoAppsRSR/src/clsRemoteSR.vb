@@ -10,7 +10,6 @@ Imports Pronto.StandardDialogs.MsgBox
 Imports ProntoLib
 Imports ProntoLib.SerialPort
 Imports ProntoLib.ProntoInputEx
-Imports Keyboard = Pronto.Keyboard.Keyboard
 Imports Braille = ProntoLib.Braille
 
 

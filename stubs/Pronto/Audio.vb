@@ -20,23 +20,37 @@ Namespace Pronto.Audio
 
     Public Class clsSpeaker
 
-        Public Delegate Sub SpeechCallback(ByVal notification As SpeechNotifications)
-
-        ''' <summary>What a speaker reports back on an utterance (completed, stopped, word markers).</summary>
+        ''' <summary>What a speaker reports back on an utterance: started, completed or stopped.</summary>
         Public Class SpeechNotifications
-            Public Enum enNotification
+            Public Enum NotificationTypes
+                SENT_STARTED
                 SENT_COMPLETED
                 SENT_STOPPED
-                WORD_MARKER
             End Enum
-            Public ReadOnly Callback As [Delegate]
-            Public ReadOnly WindowMessage As Object
-            Public ReadOnly ID As Integer
-            Public Notification As enNotification
-            Public Sub New(ByVal callback As [Delegate], ByVal windowMessage As Object, ByVal id As Integer)
-                Me.Callback = callback
-                Me.WindowMessage = windowMessage
-                Me.ID = id
+
+            Public Delegate Sub fnNotification(ByVal NotificationType As NotificationTypes, ByVal Cookie As Object)
+            Public Delegate Sub fnWordMarker(ByVal Position As Integer, ByVal Cookie As Object)
+
+            Private ReadOnly m_Callback As fnNotification
+            Private ReadOnly m_Cookie As Object
+
+            Public Sub New(ByVal callback As fnNotification, ByVal wordMarker As fnWordMarker, ByVal cookie As Object)
+                m_Callback = callback
+                m_Cookie = cookie
+            End Sub
+
+            ''' <summary>
+            ''' The stand-in speaks (prints) an utterance at once, so it has started and completed when
+            ''' the speak call returns: both are reported then, through the caller's context. No word
+            ''' markers are reported.
+            ''' </summary>
+            Friend Sub Spoken()
+                Dim ctx As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
+                If ctx Is Nothing Then ctx = New Threading.SynchronizationContext
+                ctx.Post(Sub(c)
+                             m_Callback(NotificationTypes.SENT_STARTED, c)
+                             m_Callback(NotificationTypes.SENT_COMPLETED, c)
+                         End Sub, m_Cookie)
             End Sub
         End Class
 
@@ -46,6 +60,7 @@ Namespace Pronto.Audio
 
         Public Sub speak(ByVal text As String, Optional ByVal notifications As SpeechNotifications = Nothing, Optional ByVal queued As Boolean = False)
             Output.Speech(text)
+            If notifications IsNot Nothing Then notifications.Spoken()
         End Sub
 
         Public Sub ShutUp()

@@ -32,18 +32,22 @@ Namespace Pronto
 
 End Namespace
 
-Namespace Pronto.Keyboard
+Namespace Pronto
 
-    Partial Public Class clsDeviceKeys
-        ''' <summary>The chord was held long.</summary>
-        Public IsPressedLong As Boolean
-        ''' <summary>How often the chord was pressed in a row.</summary>
-        Public count As Integer = 1
-    End Class
+    Partial Public Class Keyboard
 
-    Partial Public Class clsPS2Keys
-        Public Handled As Boolean
-    End Class
+        Partial Public Class clsDeviceKeys
+            ''' <summary>The chord was held long.</summary>
+            Public IsPressedLong As Boolean
+            ''' <summary>How often the chord was pressed in a row.</summary>
+            Public count As Integer = 1
+        End Class
+
+        Partial Public Class clsPS2Keys
+            Public Handled As Boolean
+        End Class
+
+End Class
 
 End Namespace
 

@@ -9,24 +9,28 @@ Namespace Pronto
 
 End Namespace
 
-Namespace Pronto.Keyboard
+Namespace Pronto
 
-    Partial Public Class clsDeviceKeys
-        ''' <summary>The chord was held very long.</summary>
-        Public IsPressedVeryLong As Boolean
-        ''' <summary>Reported while the chord is still held (the key is not released yet).</summary>
-        Public IsIntermed As Boolean
-    End Class
+    Partial Public Class Keyboard
 
-    Partial Public Class clsPS2Keys
-        ''' <summary>The key went down (a make code), not up.</summary>
-        Public IsMakeCode As Boolean = True
+        Partial Public Class clsDeviceKeys
+            ''' <summary>The chord was held very long.</summary>
+            Public IsPressedVeryLong As Boolean
+            ''' <summary>Reported while the chord is still held (the key is not released yet).</summary>
+            Public IsIntermed As Boolean
+        End Class
 
-        Public ReadOnly Property KeyCode() As Keys
-            Get
-                Return KeyData And Keys.KeyCode
-            End Get
-        End Property
-    End Class
+        Partial Public Class clsPS2Keys
+            ''' <summary>The key went down (a make code), not up.</summary>
+            Public IsMakeCode As Boolean = True
+
+            Public ReadOnly Property KeyCode() As Keys
+                Get
+                    Return KeyData And Keys.KeyCode
+                End Get
+            End Property
+        End Class
+
+End Class
 
 End Namespace
