@@ -112,6 +112,7 @@ Public Class frmConnectionConfig
 
     AddHandler Me.Deactivate, AddressOf Me.OnMyDeactivate
 
+    objConnectionConfigData = clsPhoneGlobal.objConnectionConfigData
     If objConnectionConfigData Is Nothing Then
       objConnectionConfigData = New ConnectionConfigData
     End If

@@ -1112,7 +1112,7 @@ Public Class vsclsATCommandManager
 
 
             enCommandResponsComponent_InResponsePosition2 = FindNextCommandResponsComponentPosition(intarrayPosition(enCommandResponsComponent_InResponsePosition1Para))
-            intCMGREchoPosition = FindStringPositionInText(strResponse, C_RESPONSECOMPONENT_CMGR_ECHO)
+            intCMGREchoPosition = FindStringPositionInText(strResponse.ToUpper, C_RESPONSECOMPONENT_CMGR_ECHO)
 
             Select Case enCommandResponsComponent_InResponsePosition2
 

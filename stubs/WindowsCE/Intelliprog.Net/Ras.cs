@@ -1,8 +1,11 @@
 // Stand-in for the device library Intelliprog.Net (RAS dialler of Windows CE): the phone book of RAS
-// entries is kept while the program runs, the device's dial-up modem is listed, and dialling an entry
-// goes through the connection states to Connected (no line is really dialled); Hangup disconnects.
+// entries is kept where Windows CE keeps it, in the registry under HKEY_CURRENT_USER\Comm\RasBook (one key
+// per entry; Mono keeps its registry in ~/.mono/registry), the device's dial-up modem is listed, and
+// dialling an entry goes through the connection states to Connected (no line is really dialled); Hangup
+// disconnects.
 using System;
 using System.Collections.Generic;
+using Microsoft.Win32;
 
 namespace Intelliprog.Net
 {
@@ -91,7 +94,55 @@ namespace Intelliprog.Net
 
     public static class Ras
     {
-        static readonly List<RasEntry> entries = new List<RasEntry>();
+        const string Book = @"Comm\RasBook";
+        static readonly List<RasEntry> entries = Load();
+
+        static List<RasEntry> Load()
+        {
+            List<RasEntry> list = new List<RasEntry>();
+            using (RegistryKey book = Registry.CurrentUser.CreateSubKey(Book))
+                foreach (string key in book.GetSubKeyNames())
+                    using (RegistryKey k = book.OpenSubKey(key))
+                    {
+                        RasEntry e = new RasEntry();
+                        e.Name = (string)k.GetValue("Name", key);
+                        e.PhoneNumber = (string)k.GetValue("PhoneNumber", "");
+                        e.AreaCode = (string)k.GetValue("AreaCode", "");
+                        e.CountryCode = (int)k.GetValue("CountryCode", 0);
+                        e.Options = (int)k.GetValue("Options", 0);
+                        e.DeviceName = (string)k.GetValue("DeviceName", "");
+                        e.DeviceType = (string)k.GetValue("DeviceType", "");
+                        e.DialParams.EntryName = e.Name;
+                        e.DialParams.UserName = (string)k.GetValue("UserName", "");
+                        e.DialParams.Password = (string)k.GetValue("Password", "");
+                        e.DialParams.Domain = (string)k.GetValue("Domain", "");
+                        list.Add(e);
+                    }
+            return list;
+        }
+
+        static void Save(RasEntry e)
+        {
+            using (RegistryKey k = Registry.CurrentUser.CreateSubKey(Book + "\\" + e.Name))
+            {
+                k.SetValue("Name", e.Name);
+                k.SetValue("PhoneNumber", e.PhoneNumber ?? "");
+                k.SetValue("AreaCode", e.AreaCode ?? "");
+                k.SetValue("CountryCode", e.CountryCode);
+                k.SetValue("Options", e.Options);
+                k.SetValue("DeviceName", e.DeviceName ?? "");
+                k.SetValue("DeviceType", e.DeviceType ?? "");
+                k.SetValue("UserName", e.DialParams.UserName ?? "");
+                k.SetValue("Password", e.DialParams.Password ?? "");
+                k.SetValue("Domain", e.DialParams.Domain ?? "");
+            }
+        }
+
+        static void Remove(RasEntry e)
+        {
+            using (RegistryKey book = Registry.CurrentUser.CreateSubKey(Book))
+                book.DeleteSubKeyTree(e.Name, false);
+        }
 
         /// <summary>The device's RAS devices: the Bluetooth dial-up modem.</summary>
         public static DeviceInfo[] Devices
@@ -109,16 +160,26 @@ namespace Intelliprog.Net
         {
             lock (entries)
             {
-                entries.RemoveAll(e => string.Equals(e.Name, entry.Name, StringComparison.OrdinalIgnoreCase));
+                foreach (RasEntry old in entries.FindAll(e => string.Equals(e.Name, entry.Name, StringComparison.OrdinalIgnoreCase)))
+                {
+                    entries.Remove(old);
+                    Remove(old);
+                }
                 entry.DialParams = dialParams ?? new RasDialParams();
                 entries.Add(entry);
+                Save(entry);
             }
             return entry;
         }
 
         public static bool DeleteEntry(RasEntry entry)
         {
-            lock (entries) return entries.Remove(entry);
+            lock (entries)
+            {
+                if (!entries.Remove(entry)) return false;
+                Remove(entry);
+                return true;
+            }
         }
     }
 }
