@@ -112,7 +112,7 @@ def deliver_pdus(number, text, ref):
             ud, udl, dcs = udh + pack(chunk, header * 7 - len(udh) * 8), header + len(chunk), 0
         else:
             ud, udl, dcs = udh + bytes(chunk), len(udh) + len(chunk), 8
-        tpdu = '%02X%s00%02X%s00%02X%s' % (0x44 if udh else 0x04, address(number), dcs,
+        tpdu = '%02X%s00%02X%s%02X%s' % (0x44 if udh else 0x04, address(number), dcs,
                                             semi_octets(stamp + '00'), udl, ud.hex().upper())
         pdus.append(tpdu)
     return pdus

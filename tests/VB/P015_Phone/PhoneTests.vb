@@ -1,0 +1,99 @@
+''' <summary>The phone app's calls, status, profiles and AT console, against the modem stand-in.</summary>
+<Collection("Phone")>
+Public Class PhoneTests
+
+    Private ReadOnly Modem As PhoneModem
+
+    Public Sub New(ByVal modem As PhoneModem)
+        Me.Modem = modem
+    End Sub
+
+    Private Function Call_() As Form
+        Return Ui.Run(Function() PhoneModem.Part(Of Form)(Modem.Phone, "objfrmPhoneCall"))
+    End Function
+
+    Private Sub Dial(ByVal number As String)
+        Modem.Click(Modem.Phone, "CallButton")
+        Ui.Run(Sub() PhoneModem.Part(Of TextBox)(Call_(), "PhoneNoTextBox").Text = number)
+        Modem.Click(Call_(), "PhoneCallButton")
+    End Sub
+
+    Private Sub WaitForCall(ByVal state As String)
+        Assert.True(Ui.WaitFor(Function() Modem.State()(0) = state), state)
+    End Sub
+
+    <Fact>
+    Public Sub ConnectsThroughASerialProfileEditedAndSwitchedTo()
+        Modem.ChooseProfile(0)
+        Assert.True(Ui.WaitFor(Function() Modem.Status().EndsWith("disconnected no partner profile selected")), Modem.Status())
+        Modem.UseSerialProfile(2, "serial phone")
+        Assert.True(Ui.WaitFor(Function() Modem.Status() = PhoneModem.Ready), Modem.Status())
+        Modem.WaitForInfo("ready port Serial")
+        Assert.Equal("2", Pronto.FormReader.ReadUserData("PhoneConnectionConfig.XML", "PROFILE_MANAGEMENT", "NR_ACTIVE", ""))
+        Assert.Equal("serial phone", Pronto.FormReader.ReadUserData("PhoneConnectionConfig.XML", "PROFILE_2", "strProfileName", ""))
+    End Sub
+
+    <Fact>
+    Public Sub StatusLineShowsSignalBatteryAndConnection()
+        Modem.Connected()
+        Assert.Equal("signal strength 21 of 31  Battery 85 % connected ", Modem.Status())
+    End Sub
+
+    <Fact>
+    Public Sub DialsANumberAndHangsUp()
+        Modem.Connected()
+        Dial("0301234567")
+        WaitForCall("call active 0301234567")
+        Modem.WaitForInfo("dialed 0301234567")
+        Modem.Click(Modem.Phone, "HangUpButton")
+        WaitForCall("call idle")
+    End Sub
+
+    <Fact>
+    Public Sub IncomingCallShowsTheCallerAndIsAnswered()
+        Modem.Connected()
+        Pronto.Applications.Phone.clsPhoneContacts.Contacts("+491709876543") = "Anna"
+        Modem.Tell("ring +491709876543")
+        Modem.WaitForInfo("call Anna , +491709876543")
+        Modem.Click(Modem.Phone, "AnswerButton")
+        WaitForCall("call active +491709876543")
+        Modem.Click(Modem.Phone, "HangUpButton")
+        WaitForCall("call idle")
+    End Sub
+
+    <Fact>
+    Public Sub RecentNumbersOfferTheNumbersDialled()
+        Modem.Connected()
+        Dial("0301111111")
+        Dial("0302222222")
+        Modem.Click(Modem.Phone, "HangUpButton")
+        Modem.Click(Modem.Phone, "CallButton")
+        Modem.Click(Call_(), "PhoneNoChoiceButton")
+        Ui.Run(Sub()
+                   Dim numbers As ListBox = PhoneModem.Part(Of ListBox)(PhoneModem.Part(Of Form)(Call_(), "objfrmPhoneNumbers"), "ListBoxPhoneNo")
+                   Assert.Equal("0302222222", numbers.SelectedItem)
+                   numbers.SelectedIndex = numbers.Items.IndexOf("0301111111")
+                   PhoneModem.Part(Of Button)(PhoneModem.Part(Of Form)(Call_(), "objfrmPhoneNumbers"), "OKButton").PerformClick()
+                   Assert.Equal("0301111111", PhoneModem.Part(Of TextBox)(Call_(), "PhoneNoTextBox").Text)
+                   PhoneModem.Part(Of Button)(Call_(), "CancelButton").PerformClick()
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ATConsoleSendsACommandAndShowsTheAnswer()
+        Modem.Connected()
+        Ui.Run(Sub() PhoneModem.Part(Of MenuItem)(Modem.Phone, "MI_Status").PerformClick())
+        Dim console As Form = Ui.Run(Function() PhoneModem.Part(Of Form)(Modem.Phone, "objfrmDevelopHelper"))
+        Ui.Run(Sub()
+                   PhoneModem.Part(Of CheckBox)(console, "CB_Start").Checked = True
+                   PhoneModem.Part(Of TextBox)(console, "TB_ATCommand").Text = "AT+CBC"
+                   PhoneModem.Part(Of Button)(console, "BT_SendATCommand").PerformClick()
+               End Sub)
+        Assert.True(Ui.WaitFor(Function() String.Concat(PhoneModem.Part(Of ListBox)(console, "LB_Incoming").Items.Cast(Of String)()).Contains("+CBC: 0,85")))
+        Ui.Run(Sub()
+                   Assert.Contains("AT+CBC" & vbCr, PhoneModem.Part(Of ListBox)(console, "LB_Outgoing").Items.Cast(Of String)())
+                   PhoneModem.Part(Of CheckBox)(console, "CB_Start").Checked = False
+               End Sub)
+    End Sub
+
+End Class
