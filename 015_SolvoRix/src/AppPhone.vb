@@ -1640,7 +1640,7 @@ Public Class AppPhone
             'accure, when sleep modus amd is serial
             'the serial connection is lost... delete info to display status
             If clsPhoneGlobal.objclsphoneDeviceLevel.PortSetting <> "None" Then
-                If clsPhoneGlobal.objclsPhoneSettingData.STATUSDISPLAY_CONNECTION = objclsStr.strName_ConnectionState Then
+                If clsPhoneGlobal.objclsPhoneSettingData.STATUSDISPLAY_CONNECTION = objclsStr.strName_ConnectionState & " " Then
                     OnConnectionDislayStatusChange(9)
                 End If
             End If
