@@ -31,6 +31,10 @@ Public Class PhoneTests
         Modem.WaitForInfo("ready port Serial")
         Assert.Equal("2", Pronto.FormReader.ReadUserData("PhoneConnectionConfig.XML", "PROFILE_MANAGEMENT", "NR_ACTIVE", ""))
         Assert.Equal("serial phone", Pronto.FormReader.ReadUserData("PhoneConnectionConfig.XML", "PROFILE_2", "strProfileName", ""))
+        ' The active profile edited and picked again: the phone connects anew (signal and battery asked again).
+        Modem.UseSerialProfile(2, "serial phone")
+        Assert.True(Ui.WaitFor(Function() Modem.Status() <> PhoneModem.Ready), Modem.Status())
+        Assert.True(Ui.WaitFor(Function() Modem.Status() = PhoneModem.Ready), Modem.Status())
     End Sub
 
     <Fact>

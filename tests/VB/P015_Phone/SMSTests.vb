@@ -56,6 +56,7 @@ Public Class SMSTests
 
     <Fact>
     Public Sub NewMessageIsAnnouncedAndRead()
+        Modem.Tell("store +4930000001 already there")
         Dim received As Integer = Modem.Info().Count(Function(l) l.EndsWith(" received"))
         Modem.Tell("sms +4930123456 Dinner at 8?")
         Assert.True(Ui.WaitFor(Function() Modem.Info().Count(Function(l) l.StartsWith("S M S ") AndAlso l.EndsWith(" received")) > received))
@@ -67,6 +68,10 @@ Public Class SMSTests
                                    Return list.Items.Contains("+4930123456")
                                End Function))
         Assert.Equal("Dinner at 8?", TextOf(list, "+4930123456"))
+        ' Read by its own index (not the first cell's): deleting it empties its cell.
+        Modem.Click(Dialog("objfrmSMS"), "ClearButton")
+        Assert.True(Ui.WaitFor(Function() Not Modem.State().Any(Function(l) l.Contains("+4930123456"))))
+        Assert.Contains(Modem.State(), Function(l) l.Contains("+4930000001"))
     End Sub
 
     <Fact>
