@@ -11,10 +11,11 @@ Public Class DeviceTests
                    Assert.Equal(40, b.CellCount)
                    b.SetText("abc 12")
                    Assert.Equal(New Byte() {1, 3, 9, 0, &H21, &H23, 0}, I2C.ReadPICBuffer(1, 7))
+                   ' Six dots (the default) drop the capital's dot 7 but keep the attribute's dot 8.
                    b.SetText("A", -1, Braille.enBrailleAttribute.Dot8)
-                   Assert.Equal(&HC1, I2C.ReadPICBuffer(1, 1)(0))
-                   b.BrailleStyle = Braille.enBrailleStyle.SixDot
                    Assert.Equal(&H81, I2C.ReadPICBuffer(1, 1)(0))
+                   b.BrailleStyle = Braille.enBrailleStyle.EightDot
+                   Assert.Equal(&HC1, I2C.ReadPICBuffer(1, 1)(0))
                End Sub)
     End Sub
 
@@ -53,5 +54,27 @@ Public Class DeviceTests
         info.LicenseFile = file
         info.ProductID = "PRONTO"
         Assert.False(Utilities.VerifyLicense(info))
+    End Sub
+End Class
+
+Public Class Mp3PlayerTests
+    <Fact>
+    Public Sub PlaysAFileToItsEnd()
+        ' One MPEG-1 layer III header (128 kbit/s) and 8000 bytes in all: half a second.
+        Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "P017_play.mp3")
+        Dim bytes(7999) As Byte
+        Array.Copy(New Byte() {&HFF, &HFB, &H90, 0}, bytes, 4)
+        IO.File.WriteAllBytes(file, bytes)
+        Dim log As New List(Of String)
+        Dim t As Date = Now
+        Ui.Run(Sub()
+                   Dim p As New Mp3Player()
+                   AddHandler p.OnPlayBegin, Sub() log.Add("begin")
+                   AddHandler p.OnPlayComplete, Sub() log.Add("complete")
+                   p.Play(file)
+               End Sub)
+        Assert.True(Ui.WaitFor(Function() log.Contains("complete"), 3000))
+        Assert.Equal({"begin", "complete"}, log)
+        Assert.InRange((Now - t).TotalSeconds, 0.4, 2)
     End Sub
 End Class

@@ -1,0 +1,45 @@
+Imports System.Linq
+Imports ProntoLib
+
+Public Class BluetoothTests
+    <Fact>
+    Public Sub DiscoveryFindsThePeersThatPairAndTakeAPort()
+        Dim found As Integer = -1, paired As Boolean
+        Ui.Run(Sub()
+                   AddHandler BluetoothEx.OnDiscoverDevicesEnd, Sub(n) found = n
+                   AddHandler BluetoothEx.OnPairingResult, Sub(d, ok) paired = ok
+                   BluetoothEx.DiscoverDevices()
+               End Sub)
+        Assert.True(Ui.WaitFor(Function() found >= 0))
+        Assert.Equal(3, found)
+        Dim phone As BluetoothEx.BluetoothDevice = Nothing
+        Assert.True(Ui.WaitFor(Function()
+                                   phone = BluetoothEx.Devices.Values.FirstOrDefault(Function(d) d.Name = "Phone")
+                                   Return phone IsNot Nothing
+                               End Function))
+        Assert.Equal("00803789a1b2", phone.Address.ToString)
+        Ui.Run(Sub() phone.Pair("1234"))
+        Assert.True(Ui.WaitFor(Function() paired))
+        Assert.True(BluetoothEx.CreatePort(8, BluetoothEx.ServiceTypes.Serial, phone, True, "COM"))
+        Assert.True(BluetoothEx.IsPort(8))
+        Assert.True(BluetoothEx.DestroyPort(8, "COM"))
+        Assert.False(BluetoothEx.IsPort(8))
+    End Sub
+End Class
+
+Public Class BluetoothHidTests
+    <Fact>
+    Public Sub HidConnectReportsConnectedThenDisconnected()
+        Dim states As New List(Of BluetoothEx.HID_STATE)
+        Dim kb As BluetoothEx.BluetoothDevice = Nothing
+        Ui.Run(Sub()
+                   kb = New BluetoothEx.BluetoothDevice(New BluetoothEx.BT_ADDR("001b1c2d3e4f"))
+                   AddHandler BluetoothEx.OnHIDStatusChanged, Sub(s, r) states.Add(s)
+                   BluetoothEx.HIDConnect(kb, True, True)
+               End Sub)
+        Assert.True(Ui.WaitFor(Function() states.Count > 0))
+        Ui.Run(Sub() BluetoothEx.HIDDisconnect(kb, True))
+        Assert.True(Ui.WaitFor(Function() states.Count > 1))
+        Assert.Equal(New BluetoothEx.HID_STATE() {BluetoothEx.HID_STATE.CONNECTED, BluetoothEx.HID_STATE.DISCONNECTED}, states.ToArray)
+    End Sub
+End Class
