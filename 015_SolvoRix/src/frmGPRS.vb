@@ -429,7 +429,7 @@ Public Class frmGPRS
                 ' If the key does not exist, OpenSubKey returns Nothing. SetValue then throws, the
                 ' catch below swallows it, and dialing goes on with whatever init values the
                 ' registry already holds.
-                registry_unimodem_init = Registry.LocalMachine.OpenSubKey("\Drivers\Unimodem\Init", True)
+                registry_unimodem_init = Registry.LocalMachine.OpenSubKey("Drivers\Unimodem\Init", True)
                 rassettings = New GPRSData.clsRASConnectionSettings
                 GPRSData.ResetRASConnectionSettingsExt(rassettings)
                 GPRSData.ReadRASConnectionSettingsExt(ras_conn.Name, rassettings)

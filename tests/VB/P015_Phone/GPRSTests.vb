@@ -95,6 +95,9 @@ Public Class GPRSTests
                                    Return status.Text = "Connected"
                                End Function), String.Join(", ", states))
         Assert.True(states.Count > 2, String.Join(", ", states))
+        Using init As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Drivers\Unimodem\Init")
+            Assert.Equal({"at+cgdcont=1,""IP"",""internet.test"", """",0,0" & vbCr, "ate0" & vbCr}, {init.GetValue("1"), init.GetValue("2")})
+        End Using
         Click(GPRS, "BT_Stop")
         Assert.True(Ui.WaitFor(Function() status.Text = "Disconnected"), status.Text)
         Assert.Equal("hang up", Ui.Run(Function() PhoneModem.Part(Of TextBox)(GPRS, "TB_Info").Text))
