@@ -1112,7 +1112,7 @@ Public Class vsclsATCommandManager
 
 
             enCommandResponsComponent_InResponsePosition2 = FindNextCommandResponsComponentPosition(intarrayPosition(enCommandResponsComponent_InResponsePosition1Para))
-            intCMGREchoPosition = FindStringPositionInText(strResponse, C_RESPONSECOMPONENT_CMGR_ECHO)
+            intCMGREchoPosition = FindStringPositionInText(strResponse.ToUpper, C_RESPONSECOMPONENT_CMGR_ECHO)
 
             Select Case enCommandResponsComponent_InResponsePosition2
 
@@ -1143,7 +1143,7 @@ Public Class vsclsATCommandManager
                         strws = strResponse.Substring(intCMGREchoPosition, intarrayPosition(enCommandResponsComponent_InResponsePosition2) - intCMGREchoPosition)
                         arDelimitedStrings = strws.Split(arCharsDelimiters)
 
-                        If objConnectionConfigData.ProfileActiveSMSCodeMode <> ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_PDU_MODE Then
+                        If objConnectionConfigData.ProfileActiveSMSCodeMode <> ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_TEXT Then
                             strPhoneNO = ""
                             strPhoneSoft = ""
                             strSMSCoded = ""
@@ -1173,7 +1173,7 @@ Public Class vsclsATCommandManager
 
                         arDelimitedStrings = strws.Split(arCharsDelimiters)
 
-                        If objConnectionConfigData.ProfileActiveSMSCodeMode <> ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_PDU_MODE Then
+                        If objConnectionConfigData.ProfileActiveSMSCodeMode <> ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_TEXT Then
                             strPhoneNO = ""
                             strPhoneSoft = ""
                             strSMSCoded = ""

@@ -16,8 +16,6 @@ Namespace Pronto.Controls
         ''' <summary>Whether the shell reads the content (and the label) of the box with the reading voice.</summary>
         Public UseReadingVoiceForContent As Boolean
         Public UseReadingVoiceForLabel As Boolean
-        ''' <summary>Whether the box holds no literary text (names, PINs), so it is read without contractions.</summary>
-        Public NonLiteraryContext As Boolean
     End Class
 End Namespace
 
