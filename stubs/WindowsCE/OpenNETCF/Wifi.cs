@@ -1,7 +1,6 @@
 // Stand-in for the OpenNETCF Smart Device Framework's Wi-Fi classes (OpenNETCF.Net.NetworkInformation):
-// the notetaker's internal wireless adapter "BGW1" under Wireless Zero Config. It is listed while its
-// power is on (coredll SetDevicePower/GetDevicePower of the device "BGW1", see stubs/native/coredll/
-// devicepower.c). It keeps the preferred-network list, sees the nearby access points listed in the file
+// the notetaker's internal wireless adapter "BGW1" under Wireless Zero Config. It is listed while the
+// chip's power, which ProntoLib.WLAN.Power switches, is on. It keeps the preferred-network list, sees the nearby access points listed in the file
 // AccessPoints.txt beside this assembly, and associates with the first preferred network that is nearby
 // and whose authentication and encryption fit; with the right key it gets its IP details (address and
 // gateway 127.0.0.1), with a wrong one it stays without an address. Ping hands on to .NET's Ping.
@@ -11,7 +10,6 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Net;
-using System.Runtime.InteropServices;
 
 namespace OpenNETCF.Net.NetworkInformation
 {
@@ -140,21 +138,19 @@ namespace OpenNETCF.Net.NetworkInformation
 
     public class WirelessZeroConfigNetworkInterface : WirelessNetworkInterface
     {
-        private const string DeviceClass = "{98C5250D-C29A-4985-AE5F-AFE5367E5006}\\";
         private static readonly string[] DeviceAdapters = { "BGW1" };
         private static readonly Dictionary<string, List<AccessPoint>> PreferredLists = new Dictionary<string, List<AccessPoint>>();
         private static readonly Dictionary<string, DateTime> Associated = new Dictionary<string, DateTime>();
 
-        [DllImport("coredll")]
-        private static extern int GetDevicePower(string device, int flags, out int state);
-
         private WirelessZeroConfigNetworkInterface(string name) : base(name) { }
 
-        /// <summary>The device's Wi-Fi adapters whose power is on (D0), for GetAllNetworkInterfaces.</summary>
+        /// <summary>The device's Wi-Fi adapters while the chip's power (ProntoLib.WLAN.Power) is on, for
+        /// GetAllNetworkInterfaces.</summary>
         public static INetworkInterface[] PoweredAdapters()
         {
-            return DeviceAdapters.Where(n => GetDevicePower(DeviceClass + n, 1, out int state) == 0 && state == 0)
-                .Select(n => (INetworkInterface)new WirelessZeroConfigNetworkInterface(n)).ToArray();
+            var wlan = Type.GetType("ProntoLib.WLAN, ProntoLib");
+            if (wlan != null && !(bool)wlan.GetProperty("Power").GetValue(null, null)) return new INetworkInterface[0];
+            return DeviceAdapters.Select(n => (INetworkInterface)new WirelessZeroConfigNetworkInterface(n)).ToArray();
         }
 
         internal static List<AccessPoint> ReadNearby()

@@ -59,6 +59,11 @@ Public NotInheritable Class Dev
         Ui.Run(Sub() Ctl(Of CheckBox)(f, box).CheckState = If(value, CheckState.Checked, CheckState.Unchecked))
     End Sub
 
+    ''' <summary>Picks an item of the form's menu by its text.</summary>
+    Public Shared Sub Menu(ByVal f As Form, ByVal text As String)
+        Ui.Run(Sub() f.Menu.MenuItems.Cast(Of MenuItem)().SelectMany(Function(m) m.MenuItems.Cast(Of MenuItem)()).First(Function(m) m.Text = text).PerformClick())
+    End Sub
+
     Public Shared Sub SetText(ByVal f As Form, ByVal box As String, ByVal text As String)
         Ui.Run(Sub() Ctl(Of Control)(f, box).Text = text)
     End Sub
