@@ -153,7 +153,7 @@ Public Class WifiTests
         Dim e As Edit_NWDef = Dev.Shown(Of Edit_NWDef)()
         Dev.Tick(e, "CB_AutomaticEncryptionModeSearch", False)
         For Each c As String() In {({"WPA2", "abcdefg", "WPA-key is invalid: use at least 8 characters"}),
-                                   ({"WEP", "abcdef", "WEP-key is invalid: use 5 or 13 ASCII-characters or 10 or 23 HEX-characters!"})}
+                                   ({"WEP", "abcdef", "WEP-key is invalid: use 5 or 13 ASCII-characters or 10 or 26 HEX-characters!"})}
             Dev.SelectItem(e, "LB_Encryption", c(0))
             Dev.SetText(e, "TB_SSID", "Pronto-Home")
             Dev.SetText(e, "TB_Key", c(1))
@@ -169,6 +169,17 @@ Public Class WifiTests
         Assert.Contains("key is invalid: use at least 8 characters for WPA", Ui.TakeOutput())
         Dev.Click(e, "BT_cancel")
         Assert.Empty(Dev.Items(w, "LB_NWDefinitions"))
+    End Sub
+
+    <Fact>
+    Public Sub KeyLengthDecidesTheModeTheSearchStartsWith()
+        Dim w As Wifi = OpenWifi(False)
+        For Each c As String() In {({"", "OPEN"}), ({"abcde", "WEP"}), ({"abcdefgh", "WPA2PSK"}), ({"abcdefghijklm", "WPA2PSK"})}
+            Dev.Click(w, "BT_New")
+            Define(Dev.Shown(Of Edit_NWDef)(), "Pronto-Lab", c(0))
+            Assert.Equal(c(1), Stored("EncryptionMode"))
+            Dev.Click(w, "BT_Delete")
+        Next
     End Sub
 
     <Fact>
