@@ -104,12 +104,12 @@ Public Class PhoneModem
 
     ''' <summary>Connects the phone through a serial profile unless it is connected.</summary>
     Public Sub Connected()
-        If Not Status().EndsWith("connected ") Then UseSerialProfile(1, "modem")
+        If Not Status().EndsWith(" connected ") Then UseSerialProfile(1, "modem")
         Assert.True(Ui.WaitFor(Function() Status() = Ready), Status())
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If Status().EndsWith("connected ") Then Click(Phone, "PortSwitchButton")
+        If Status().EndsWith(" connected ") Then Click(Phone, "PortSwitchButton")
         Proc.Kill()
         Proc.WaitForExit()
     End Sub
