@@ -83,11 +83,14 @@ Public Module Ui
     End Sub
 
     Private Function FindButton(ByVal text As String) As Button
-        For Each f As Form In Application.OpenForms
+        ' the newest message box is the one the user sees
+        For i As Integer = Application.OpenForms.Count - 1 To 0 Step -1
+            Dim f As Form = Application.OpenForms(i)
             If TypeOf f Is Pronto.StandardDialogs.MsgBox.MessageForm Then
                 For Each c As Control In f.Controls
                     If TypeOf c Is Button AndAlso c.Text = text Then Return DirectCast(c, Button)
                 Next
+                Return Nothing
             End If
         Next
         Return Nothing
