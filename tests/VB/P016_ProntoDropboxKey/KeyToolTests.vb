@@ -21,6 +21,16 @@ Public Class KeyToolTests
         Directory.CreateDirectory(Folder)
         Server = Process.Start(New ProcessStartInfo("/usr/bin/python3", "../stubs/servers/dropbox/dropbox.py --port 10201 --folder " & Folder & "/box --app YOUR_DROPBOX_APP_KEY YOUR_DROPBOX_APP_SECRET") With {.UseShellExecute = False, .RedirectStandardError = True})
         Server.BeginErrorReadLine()
+        ' the stand-in takes a moment to listen
+        Assert.True(Ui.WaitFor(Function()
+                                   Try
+                                       Using c As New Sockets.TcpClient("127.0.0.1", 10201)
+                                       End Using
+                                       Return True
+                                   Catch ex As Sockets.SocketException
+                                       Return False
+                                   End Try
+                               End Function))
         ' The tool finds localize/ in the current folder, as when it is started in bin/.
         Dim here As String = Environment.CurrentDirectory
         Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
