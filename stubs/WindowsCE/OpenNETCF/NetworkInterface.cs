@@ -19,7 +19,8 @@ namespace OpenNETCF.Net.NetworkInformation
         public static INetworkInterface[] GetAllNetworkInterfaces()
         {
             return System.Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces()
-                .Select(n => (INetworkInterface)new NetworkInterface(n.Name)).ToArray();
+                .Select(n => (INetworkInterface)new NetworkInterface(n.Name))
+                .Concat(WirelessZeroConfigNetworkInterface.PoweredAdapters()).ToArray();
         }
 
         public void Bind() { }

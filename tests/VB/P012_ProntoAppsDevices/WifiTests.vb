@@ -7,10 +7,6 @@ Imports ProntoAppsDevices
 ''' Pronto-Cafe (open).</summary>
 Public Class WifiTests
 
-    ''' <summary>Until the OpenNETCF stand-in's NetworkInterface.GetAllNetworkInterfaces (017's file) also lists
-    ''' WirelessZeroConfigNetworkInterface.PoweredAdapters(), the adapter BGW1 is not found.</summary>
-    Private Const WithoutAdapter As String = "NetworkInterface.GetAllNetworkInterfaces does not list the Wi-Fi adapter stand-in yet"
-
     ''' <summary>Opens Wifi, active, with the short timings a user can set in Wifi_Settings.xml, without
     ''' network definitions (and with the adapter powered on).</summary>
     Private Shared Function OpenWifi(Optional ByVal powered As Boolean = True) As Wifi
@@ -48,7 +44,7 @@ Public Class WifiTests
         Return Pronto.FormReader.ReadUserData("Wifi_Settings.xml", "ID_1", key, "")
     End Function
 
-    <Fact(Skip:=WithoutAdapter)>
+    <Fact>
     Public Sub PowerSwitchesTheAdapter()
         Dim w As Wifi = OpenWifi()
         Assert.Equal("no network defined or active", Dev.Text(w, "TB_Status"))
@@ -56,7 +52,7 @@ Public Class WifiTests
         Assert.Equal("power is off", Dev.Text(w, "TB_Status"))
     End Sub
 
-    <Fact(Skip:=WithoutAdapter)>
+    <Fact>
     Public Sub NewNetworkIsKeptWithItsKeyEncryptedAndConnects()
         Dim w As Wifi = OpenWifi()
         Dev.Click(w, "BT_New")
@@ -103,7 +99,7 @@ Public Class WifiTests
         Assert.Equal({"A", "C", "B is inactive"}, Dev.Items(w, "LB_NWDefinitions"))
     End Sub
 
-    <Fact(Skip:=WithoutAdapter)>
+    <Fact>
     Public Sub AutomaticSearchFindsTheEncryptionModeOfTheNetwork()
         Dim w As Wifi = OpenWifi()
         Dev.Click(w, "BT_New")
@@ -114,7 +110,7 @@ Public Class WifiTests
         Assert.Equal("2", Stored("AutomaticEncryptionModeSearch"))
     End Sub
 
-    <Fact(Skip:=WithoutAdapter)>
+    <Fact>
     Public Sub FoundNetworkIsUsedWithItsSettings()
         Dim w As Wifi = OpenWifi()
         Dev.Click(w, "BT_New")
@@ -130,7 +126,7 @@ Public Class WifiTests
         Assert.Equal("connected to Pronto-Cafe", Dev.WaitText(w, "TB_Status", "connected to Pronto-Cafe"))
     End Sub
 
-    <Fact(Skip:=WithoutAdapter)>
+    <Fact>
     Public Sub DetailsShowTheConnection()
         Dim w As Wifi = OpenWifi()
         Dev.Click(w, "BT_New")
