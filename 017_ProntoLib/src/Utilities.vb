@@ -46,7 +46,7 @@ Partial Public Class Utilities
         ASCM_IRDA
         ASCM_Network
         CONN_USB = ASCM_USB
-        CONN_SERIAL = ASCM_SerialCable
+        CONN_SERIAL = ASCM_Bluetooth
     End Enum
 
     Public Enum TypeOfRegSave As Integer

@@ -237,7 +237,9 @@ int DBHSaveDatabaseByID(int id, const char *src, const char *dst) { return 1; }
 
 /* ---- Bluetooth helpers ---- */
 static uint8_t sdp_record[] = { 0x35, 0x03, 0x09, 0x00, 0x00 };
-void BTHPower(int on) { }
+static int bt_power = 1;
+void BTHPower(int on) { bt_power = on != 0; }
+int BTHPowerState(void) { return bt_power; }   /* read by the btdrt stand-in */
 int BTHDoSdp(int cls, void *addr, uint8_t *channel, void **record, int *len, int *subclass, void *service)
 {
     *channel = 1;

@@ -1,8 +1,10 @@
-/* Stand-in for the Bluetooth stack's btdrt.dll that 017_ProntoLib calls. The radio is on; an inquiry
+/* Stand-in for the Bluetooth stack's btdrt.dll that 017_ProntoLib calls. The radio runs while
+ * ProntoHelpers' BTHPower has it powered (as at start); an inquiry
  * finds the peers listed in btdrt.peers beside this library ($PRONTO_BT_PEERS overrides), one per
  * line: "<address, 12 hex digits> <class of device, hex> <name>". Name and class queries answer from
  * the same list; pairing, PINs, connections, roles and link policies are kept per peer; the local
- * class, scan mask, page timeout and authentication setting keep what is written. */
+ * class, scan mask, page timeout and authentication setting keep what is written. A HID connection
+ * (the HID driver, see coredll) makes the peer's baseband link, as a real stack does. */
 #define _GNU_SOURCE
 #include <pthread.h>
 #include <stdint.h>
@@ -13,6 +15,7 @@
 
 #define ERROR_SUCCESS 0
 #define ERROR_NOT_FOUND 1168
+#define ERROR_SERVICE_NOT_ACTIVE 1062
 
 typedef struct { int32_t sap; int16_t nap, dummy; } BT_ADDR;
 typedef struct {
@@ -71,8 +74,20 @@ static peer *by_handle(uint16_t h)
     return NULL;
 }
 
-int BthReadLocalAddr(BT_ADDR *a) { if (a) *a = (BT_ADDR){ 0x01A2B3C4, 0x0016, 0 }; return ERROR_SUCCESS; }
-int BthGetHardwareStatus(int *status) { *status = 1; return ERROR_SUCCESS; }   /* HCI_HARDWARE_RUNNING */
+/* whether the radio is powered (ProntoHelpers' BTHPower) */
+static int powered(void)
+{
+    int (*state)(void) = (int (*)(void))sibling("ProntoHelpers", "BTHPowerState");
+    return !state || state();
+}
+
+int BthReadLocalAddr(BT_ADDR *a)
+{
+    if (!powered()) return ERROR_SERVICE_NOT_ACTIVE;
+    if (a) *a = (BT_ADDR){ 0x01A2B3C4, 0x0016, 0 };
+    return ERROR_SUCCESS;
+}
+int BthGetHardwareStatus(int *status) { *status = powered() ? 1 : 0; return ERROR_SUCCESS; }   /* HCI_HARDWARE_RUNNING or off */
 int BthReadCOD(int32_t *cod) { *cod = local_cod; return ERROR_SUCCESS; }
 int BthWriteCOD(int32_t cod) { local_cod = cod; return ERROR_SUCCESS; }
 int BthReadScanEnableMask(uint8_t *m) { *m = scan_mask; return ERROR_SUCCESS; }
@@ -165,5 +180,17 @@ int BthGetBasebandConnections(int max, BASEBAND_CONNECTION *c, int *n)
             c[*n].flags = 1;   /* ACL link */
             (*n)++;
         }
+    return ERROR_SUCCESS;
+}
+
+/* The HID driver's connect and disconnect (coredll's DeviceIoControl on BHI0:) make and end the
+ * peer's baseband link. */
+int BthStubHidLink(BT_ADDR *a, int up)
+{
+    int16_t h;
+    peer *p = find(a);
+    if (!p) return ERROR_NOT_FOUND;
+    if (up) return connect(a, &h);
+    p->conn = 0;
     return ERROR_SUCCESS;
 }

@@ -2,7 +2,8 @@
  * window messages (msgqueue.c, window.c). Events (CreateEvent, EventModify, waits) really block and
  * wake; WaitForMultipleObjects waits on events and queues alike. Device files ("PTO0:", "BTD0:",
  * "COM6:", ...) open as handles; the input driver PTO0: keeps what its SET controls write for the
- * matching GET, and a port made by RegisterDevice reports its RFCOMM channel. The rest answers plain
+ * matching GET, a port made by RegisterDevice reports its RFCOMM channel, and the Bluetooth HID driver
+ * BHI0: hands its connects and disconnects to the btdrt stand-in. The rest answers plain
  * success values: no process is started, no sound is played, no dial-up connection exists. */
 #define _GNU_SOURCE
 #include <errno.h>
@@ -14,6 +15,7 @@
 #include <strings.h>
 #include <time.h>
 #include <unistd.h>
+#include "sibling.h"
 
 #define WAIT_OBJECT_0 0
 #define WAIT_TIMEOUT 258
@@ -197,6 +199,10 @@ int DeviceIoControl(intptr_t h, int code, void *in, int inlen, void *out, int ou
             n = c->len < outlen ? c->len : outlen;
             memcpy(out, c->data, n);
         }
+    } else if (d && !strcmp(d->name, "BHI0:") && (code == 1 || code == 3) && in && inlen >= 8) {
+        /* the Bluetooth HID driver: connect (1) and disconnect (3) a peer, whose link the stack keeps */
+        int (*link)(void *, int) = (int (*)(void *, int))sibling("btdrt", "BthStubHidLink");
+        if (link) link(in, code == 1);
     } else if (d && code == IOCTL_BLUETOOTH_GET_RFCOMM_CHANNEL && out && outlen >= 4) {
         for (int i = 0; i < 32; i++)
             if (!strcmp(ports[i].name, d->name)) { *(int32_t *)out = ports[i].channel; n = 4; }

@@ -40,7 +40,8 @@ Public Class BluetoothManagerTests
     ''' <summary>The peer paired under its own name, as the other screens' tests need it.</summary>
     Friend Shared Sub Paired(ByVal name As String)
         Dim b As frmBluetoothDevices = Manager()
-        If Peer(name).PIN.Length = 0 Then Add(b, name, "0000")
+        Dim known As BluetoothEx.BluetoothDevice = BluetoothEx.Devices.Values.Cast(Of BluetoothEx.BluetoothDevice)().FirstOrDefault(Function(d) d.Name = name)
+        If known Is Nothing OrElse known.PIN.Length = 0 Then Add(b, name, "0000")
         Dev.Click(b, "BT_Cancel")
     End Sub
 
@@ -102,7 +103,7 @@ Public Class BluetoothManagerTests
         Next
     End Sub
 
-    <Fact(Skip:="The Bluetooth stand-in (stubs/native/btdrt, 017) makes no baseband connection when a peer is connected (HID, ports), so there is none to list")>
+    <Fact>
     Public Sub RunningConnectionIsListedAndClosed()
         Paired("Keyboard")
         InterfaceScreensTests.ConnectHid()
@@ -118,7 +119,7 @@ Public Class BluetoothManagerTests
         Dev.Click(r, "BT_OK")
     End Sub
 
-    <Fact(Skip:="The Bluetooth stand-in (stubs/native/btdrt, 017) reports the radio running whatever its power, so it never ends up switched off")>
+    <Fact>
     Public Sub StackIsSwitchedOffAndOnAgain()
         Dim b As frmBluetoothDevices = Manager()
         For Each onOff As Boolean In {False, True}

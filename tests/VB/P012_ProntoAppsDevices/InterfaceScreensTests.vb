@@ -62,6 +62,7 @@ Public Class InterfaceScreensTests
         Dev.SelectItem(a, "LB_RegisteredBluetoothDevices", "Phone")
         Dev.Click(a, "BT_StartBluetoothActiveSync")
         Assert.Same(BluetoothManagerTests.Peer("Phone"), BluetoothEx.ActiveSyncDevice)
+        Assert.Equal("BTAS", Microsoft.Win32.Registry.CurrentUser.OpenSubKey("ControlPanel\Comm").GetValue("Cnct"))
         Assert.Equal(BluetoothEx.ActiveSyncDevice.Address.ToString(), Pronto.FormReader.ReadUserData("ACTIVESYNC.XML", "", "strLastBluetoothDeviceAddress", ""))
         Dev.Menu(a, "Reset Active Sync")
         Assert.Equal("usb", Microsoft.Win32.Registry.CurrentUser.OpenSubKey("ControlPanel\Comm").GetValue("Cnct"))
