@@ -34,9 +34,13 @@ Namespace Pronto
         Private ReadOnly m_LocData As New Dictionary(Of Object, clsLocalisationData)
         Public Active As Boolean = True
 
+        ''' <summary>Every FormReader made, so the shell can hand device keys to the forms that are shown.</summary>
+        Public Shared ReadOnly Instances As New List(Of FormReader)
+
         Public Sub New(ByVal form As Form, Optional ByVal autoRead As Boolean = True)
             m_Form = form
             Hook(form)
+            Instances.Add(Me)
         End Sub
 
         Private Sub Hook(ByVal ctl As Control)
@@ -133,6 +137,12 @@ Namespace Pronto
             Get
                 If Not m_LocData.ContainsKey(ctl) Then m_LocData(ctl) = New clsLocalisationData
                 Return m_LocData(ctl)
+            End Get
+        End Property
+
+        Public ReadOnly Property Form() As Form
+            Get
+                Return m_Form
             End Get
         End Property
 

@@ -127,6 +127,15 @@ Public Class Shell
         Me.ClientSize = New Drawing.Size(400, 400)
         Tree.Dock = DockStyle.Fill
         Controls.Add(Tree)
+        ' The notetaker's device keys (e.g. "B13D2"), typed here and handed to the apps' shown forms.
+        Dim keyBox As New TextBox
+        keyBox.Dock = DockStyle.Bottom
+        Controls.Add(keyBox)
+        AddHandler keyBox.KeyDown, Sub(s, e)
+                                       If e.KeyCode <> Keys.Enter Then Return
+                                       DeviceKeys(keyBox.Text)
+                                       keyBox.Clear()
+                                   End Sub
         For Each m As Pronto.AppManager In Pronto.AppManager.Registered
             For Each mi As MenuItem In m.MenuItems
                 Tree.Nodes.Add(NodeOf(m, mi))
@@ -134,6 +143,13 @@ Public Class Shell
         Next
         AddHandler Tree.NodeMouseDoubleClick, Sub(s, e) Pick(e.Node)
         AddHandler Tree.KeyDown, Sub(s, e) If e.KeyCode = Keys.Enter AndAlso Tree.SelectedNode IsNot Nothing Then Pick(Tree.SelectedNode)
+    End Sub
+
+    ''' <summary>Hands device keys to the FormReaders of the forms that are shown.</summary>
+    Public Shared Sub DeviceKeys(ByVal keys As String)
+        For Each fr As Pronto.FormReader In Pronto.FormReader.Instances.ToArray()
+            If fr.Form.Visible Then fr.DeviceKey(New Pronto.Keyboard.clsDeviceKeys(keys))
+        Next
     End Sub
 
     Private Shared Function NodeOf(ByVal owner As Pronto.AppManager, ByVal mi As MenuItem) As TreeNode
