@@ -8,25 +8,11 @@ Public Class ImapFoldersXML
     Inherits List(Of IMAPFolderXMLEntry)
 
     Public Function Save(ByVal sPath As String) As Boolean
-        Try
-            Using fs As IO.Stream = IO.File.Create(sPath)
-                Call New XmlSerializer(GetType(ImapFoldersXML)).Serialize(fs, Me)
-            End Using
-            Return True
-        Catch ex As Exception
-            LogEC.LogIt(ex.ToString)
-            Return False
-        End Try
+        Return util.SaveXml(Me, sPath)
     End Function
 
     Public Shared Function FromFile(ByVal sPath As String) As ImapFoldersXML
-        Try
-            Using fs As IO.Stream = IO.File.OpenRead(sPath)
-                Return TryCast(New XmlSerializer(GetType(ImapFoldersXML)).Deserialize(fs), ImapFoldersXML)
-            End Using
-        Catch ex As Exception
-            Return Nothing
-        End Try
+        Return util.LoadXml(Of ImapFoldersXML)(sPath)
     End Function
 End Class
 
@@ -47,25 +33,11 @@ Public Class MarkedMessagesInfo
     Inherits List(Of MarkedMessageInfo)
 
     Public Function Save(ByVal sPath As String) As Boolean
-        Try
-            Using fs As IO.Stream = IO.File.Create(sPath)
-                Call New XmlSerializer(GetType(MarkedMessagesInfo)).Serialize(fs, Me)
-            End Using
-            Return True
-        Catch ex As Exception
-            LogEC.LogIt(ex.ToString)
-            Return False
-        End Try
+        Return util.SaveXml(Me, sPath)
     End Function
 
     Public Shared Function FromFile(ByVal sPath As String) As MarkedMessagesInfo
-        Try
-            Using fs As IO.Stream = IO.File.OpenRead(sPath)
-                Return TryCast(New XmlSerializer(GetType(MarkedMessagesInfo)).Deserialize(fs), MarkedMessagesInfo)
-            End Using
-        Catch ex As Exception
-            Return Nothing
-        End Try
+        Return util.LoadXml(Of MarkedMessagesInfo)(sPath)
     End Function
 End Class
 

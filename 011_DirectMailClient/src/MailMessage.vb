@@ -40,26 +40,16 @@ Imports System.Xml.Serialization
     Public Function SaveToTempXML(ByVal sDirectory As String) As Boolean
         Try
             IO.Directory.CreateDirectory(sDirectory)
-            Using fs As IO.Stream = IO.File.Create(IO.Path.Combine(sDirectory, util.ConvertStringToValidFileName(messageID) & ".xml"))
-                Call New XmlSerializer(GetType(MailMessage)).Serialize(fs, Me)
-            End Using
-            Return True
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
             Return False
         End Try
+        Return util.SaveXml(Me, IO.Path.Combine(sDirectory, util.ConvertStringToValidFileName(messageID) & ".xml"))
     End Function
 
     ''' <summary>The message SaveToTempXML wrote, or Nothing.</summary>
     Public Shared Function FromTempXML(ByVal sDirectory As String, ByVal sMessageID As String) As MailMessage
-        Try
-            Using fs As IO.Stream = IO.File.OpenRead(IO.Path.Combine(sDirectory, util.ConvertStringToValidFileName(sMessageID) & ".xml"))
-                Return TryCast(New XmlSerializer(GetType(MailMessage)).Deserialize(fs), MailMessage)
-            End Using
-        Catch ex As Exception
-            LogEC.LogIt(ex.ToString)
-            Return Nothing
-        End Try
+        Return util.LoadXml(Of MailMessage)(IO.Path.Combine(sDirectory, util.ConvertStringToValidFileName(sMessageID) & ".xml"))
     End Function
 End Class
 
@@ -79,15 +69,7 @@ Public Class MailAttachments
     Inherits List(Of MailAttachment)
 
     Public Function SaveAttachmentsList(ByVal sFileNameWithPath As String) As Boolean
-        Try
-            Using fs As IO.Stream = IO.File.Create(sFileNameWithPath)
-                Call New XmlSerializer(GetType(MailAttachments)).Serialize(fs, Me)
-            End Using
-            Return True
-        Catch ex As Exception
-            LogEC.LogIt(ex.ToString)
-            Return False
-        End Try
+        Return util.SaveXml(Me, sFileNameWithPath)
     End Function
 End Class
 

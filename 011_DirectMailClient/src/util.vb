@@ -236,6 +236,31 @@ Public Module util
     Public Const MAX_MESSAGE_SIZE As Integer = 10 * 1024 * 1024
 
     ''' <summary>Characters a file name cannot hold are dropped: "&lt;a/b@c&gt;" gives "ab@c".</summary>
+    ''' <summary>Writes an object to a file by XmlSerializer; False (logged) when it can't be written.</summary>
+    Public Function SaveXml(ByVal obj As Object, ByVal sPath As String) As Boolean
+        Try
+            Using fs As Stream = File.Create(sPath)
+                Call New Xml.Serialization.XmlSerializer(obj.GetType()).Serialize(fs, obj)
+            End Using
+            Return True
+        Catch ex As Exception
+            LogEC.LogIt(ex.ToString)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>The object SaveXml wrote, or Nothing (logged) when it can't be read.</summary>
+    Public Function LoadXml(Of T As Class)(ByVal sPath As String) As T
+        Try
+            Using fs As Stream = File.OpenRead(sPath)
+                Return TryCast(New Xml.Serialization.XmlSerializer(GetType(T)).Deserialize(fs), T)
+            End Using
+        Catch ex As Exception
+            LogEC.LogIt(ex.ToString)
+            Return Nothing
+        End Try
+    End Function
+
     Public Function ConvertStringToValidFileName(ByVal s As String) As String
         If String.IsNullOrEmpty(s) Then Return ""
         Dim sb As New System.Text.StringBuilder

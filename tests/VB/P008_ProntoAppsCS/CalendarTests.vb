@@ -142,6 +142,8 @@ Public Class CalendarTests
         Ui.Post(Sub() Cal.Click(rec, "BT_OK"))
         ' A pattern that does not fit the start date offers to correct it.
         If extra = "last" Then Ui.Answer("Yes")
+        ' the editor closes once the answer's modal loop has ended
+        Ui.WaitFor(Function() DirectCast(Cal.Member(edit, "TB_Recurring"), Control).Text <> "")
         Ui.Run(Sub()
                    Assert.StartsWith(text, DirectCast(Cal.Member(edit, "TB_Recurring"), Control).Text)
                    Cal.Click(edit, "BT_OK")

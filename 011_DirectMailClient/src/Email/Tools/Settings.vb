@@ -13,14 +13,7 @@ Namespace Email.Tools
         ''' <summary>Nothing when the file cannot be read; a missing file gives no accounts.</summary>
         Public Shared Function FromFile(ByVal sPath As String) As Settings
             If Not IO.File.Exists(sPath) Then Return New Settings
-            Try
-                Using fs As IO.Stream = IO.File.OpenRead(sPath)
-                    Return TryCast(New XmlSerializer(GetType(Settings)).Deserialize(fs), Settings)
-                End Using
-            Catch ex As Exception
-                LogEC.LogIt(ex.ToString)
-                Return Nothing
-            End Try
+            Return util.LoadXml(Of Settings)(sPath)
         End Function
 
         Public Sub SetXMLFile(ByVal sPath As String)
@@ -29,15 +22,7 @@ Namespace Email.Tools
 
         Public Function Save(ByVal sPath As String) As Boolean
             If String.IsNullOrEmpty(sPath) Then sPath = sXMLFile
-            Try
-                Using fs As IO.Stream = IO.File.Create(sPath)
-                    Call New XmlSerializer(GetType(Settings)).Serialize(fs, Me)
-                End Using
-                Return True
-            Catch ex As Exception
-                LogEC.LogIt(ex.ToString)
-                Return False
-            End Try
+            Return util.SaveXml(Me, sPath)
         End Function
     End Class
 
