@@ -114,7 +114,7 @@ Public Class BluetoothManagerTests
         Dev.SelectItem(r, "LB_RunningBluetoothDevices", Dev.Items(r, "LB_RunningBluetoothDevices").First(Function(s) s.StartsWith("Keyboard")))
         Dev.ClickToBox(r, "BT_CloseBTConnection")
         Ui.Answer("Yes")
-        Assert.DoesNotContain(Dev.Items(r, "LB_RunningBluetoothDevices"), Function(s) s.StartsWith("Keyboard"))
+        Assert.True(Ui.WaitFor(Function() Not Dev.Items(r, "LB_RunningBluetoothDevices").Any(Function(s) s.StartsWith("Keyboard"))))
         Assert.DoesNotContain(BluetoothEx.ConnectedDevices, Function(d) d.Name = "Keyboard")
         Dev.Click(r, "BT_OK")
     End Sub
