@@ -6,7 +6,7 @@ Public Class Loader
             Dim oApps1 As New ProntoAppsFT2.frmFMRadio
         End If
         If IO.File.Exists(Pronto.Strings.Pathes.Localize(-1) & "\" & "EmailClientLoc.xml") = True Then
-            Dim oApps1 As New DirectMailClient.frmDirectEmailClient
+            Dim oApps1 As New ProntoAppsFT2.frmDirectEmailClient
         End If
     End Sub
 End Class

@@ -23,11 +23,6 @@ Partial Public Class frmDirectEmailClient
     ''' synchronized, so use it from one thread only.
     ''' </summary>
     Public Shared listofShownForms As New List(Of String)
-    ''' <summary>
-    ''' Starts as Nothing, so no events are handled until an object is assigned; assigning another
-    ''' object moves the Handles bindings to it.
-    ''' </summary>
-    Private WithEvents oStorageMediaHandling As clsStorageMediaHandling
 
 
 End Class

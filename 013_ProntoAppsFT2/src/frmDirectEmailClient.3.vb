@@ -20,8 +20,8 @@ Partial Public Class frmDirectEmailClient
     Private WithEvents formAdvIMAPSettings As frmAdvIMAPSettings
     Private WithEvents formSearch As frmSearch
 
-    Public oStorageMediaHandling As clsStorageMediaHandling = New clsStorageMediaHandling
-    Dim currentUserOperation As DirectMailClient.util.eUSEROperations = util.eUSEROperations.None
+    Private WithEvents oStorageMediaHandling As clsStorageMediaHandling = New clsStorageMediaHandling
+    Dim currentUserOperation As DirectMailClient.util.eUSEROperations = DirectMailClient.util.eUSEROperations.None
 
 
     Private listOfCachedTextMessages As List(Of String) = New List(Of String)
@@ -259,12 +259,6 @@ Partial Public Class frmDirectEmailClient
         End If
     End Sub
 
-    Private Enum FocusedContext
-        None
-        Folders
-        EmailList
-        EmailContent
-    End Enum
     Private crtFocusedContext As FocusedContext = FocusedContext.None
 
     Private bMailToAvailable As Boolean = False

@@ -698,8 +698,8 @@ Partial Public Class frmDirectEmailClient
 
         bMailToAvailable = False
 
-        ' The method exits only when both the client and the line are missing.
-        If oMailClient Is Nothing AndAlso MailTo = "" Then
+        ' The method exits when the client or the line is missing.
+        If oMailClient Is Nothing OrElse MailTo = "" Then
             Exit Sub
         Else
 

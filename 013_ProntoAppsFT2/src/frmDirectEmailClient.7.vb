@@ -565,6 +565,9 @@ Partial Public Class frmDirectEmailClient
         If Memory.GetFreeDiskSpace(sFilepath) > CLng(oAttachment.SizeInKBytes) Then
             Try
                 StartBeeping()
+                Dim oOne As New MailAttachments
+                oOne.Add(oAttachment)
+                If Not DecodingAndEncodingHelper.SaveAttachments(oOne, sFileWithPath) Then Throw New IO.IOException(sFileWithPath)
                 StopBeeping()
 
                 MsgBox.ShowMessage(localization.msg_FileSaved, localization.msg_FileSaved, MsgBox.enMessageType.Information)

@@ -36,6 +36,11 @@ Public Module util
     End Class
 #End Region
 
+    ''' <summary>Writes a line to the mail client's error log (011's LogEC).</summary>
+    Public Sub DebugLog(ByVal sText As String)
+        LogEC.LogIt(sText)
+    End Sub
+
     ''' <summary>
     ''' Counts occurrences of one character; an empty line gives 0.
     ''' </summary>

@@ -198,6 +198,18 @@ Public Class frmFMRadio
         End If
     End Sub
 
+    Private Sub miAutomaticPreset_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Not (oFMRadio Is Nothing) Then oFMRadio.StartAutomaticStationsPreset(Nothing)
+    End Sub
+
+    Private Sub miSeekUP_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Not (oFMRadio Is Nothing) Then oFMRadio.SeekUP(Nothing)
+    End Sub
+
+    Private Sub miSeekDN_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Not (oFMRadio Is Nothing) Then oFMRadio.SeekDN(Nothing)
+    End Sub
+
     Private Sub miPRS1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miPRS1.Click
         oFMRadio.PlayPresetRadioStation(1)
     End Sub

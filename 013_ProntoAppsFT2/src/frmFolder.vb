@@ -58,7 +58,7 @@ Public Class frmFolder
         Select Case folderOperation
             'We allow folder creation only at root level for pop accounts.
             Case eFolderOperationType.NewFolder
-                If originalOrReferenceFolderInfo IsNot Nothing AndAlso originalOrReferenceFolderInfo.Type = util.FolderType.Imap Then
+                If originalOrReferenceFolderInfo IsNot Nothing AndAlso originalOrReferenceFolderInfo.Type = DirectMailClient.util.FolderType.Imap Then
                     lblSubFolderOf.Enabled = True
                     Me.lstFolders.Enabled = True
                     ' The "None" entry is a plain string, not a FolderNameInfo. Selecting it makes
@@ -128,7 +128,7 @@ Public Class frmFolder
             sTmp = oECTranslation.msg_PleaseEnterSomeText.Trim() + " " + oECTranslation.msg_In.Trim() + " " + Me.lblNewFolder.Text.Replace("&", "").Trim() + " " + oECTranslation.msg_TextField.Trim()
             Me.txtFolderName.Focus()
             Pronto.StandardDialogs.MsgBox.ShowMessage(sTmp, sTmp, Pronto.StandardDialogs.MsgBox.enMessageType.XWarning)
-        ElseIf Not util.IsValidFolderName(Me.txtFolderName.Text) Then
+        ElseIf Not DirectMailClient.util.IsValidFolderName(Me.txtFolderName.Text) Then
             sMsg = oECTranslation.msg_Error_NotAValidFolderName
             Me.txtFolderName.Focus()
             Pronto.StandardDialogs.MsgBox.ShowMessage(sMsg, sMsg, Pronto.StandardDialogs.MsgBox.enMessageType.XWarning)

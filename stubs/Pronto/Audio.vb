@@ -16,6 +16,7 @@ Namespace Pronto.Audio
         pr_low
         pr_normal
         pr_high
+        PT_0_NOTIFY
     End Enum
 
     Public Class clsSpeaker
