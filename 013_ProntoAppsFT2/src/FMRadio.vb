@@ -106,7 +106,9 @@ Public Class FMRadio
             ' and clears bAutomaticPresetOperation.
             SeekUP(Nothing)
         Else
-            ' A seek gives no station name, so the frequency text serves as the name.
+            ' A seek gives no station name, so the frequency text serves as the name. A new station
+            ' object, so that a preset slot holding the previous one keeps it.
+            CurrentRadioStation = New clsPresetFMRadioStation
             CurrentRadioStation.Name = oFMScanner.CurrentFrequency.ToString
             CurrentRadioStation.Frequency = oFMScanner.CurrentFrequency.ToString
             RaiseEvent OnRadioStationInfo(DisplayFMRadioStationInfo)
