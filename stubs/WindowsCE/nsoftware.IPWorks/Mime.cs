@@ -95,7 +95,11 @@ namespace nsoftware.IPWorks
         public void DecodeFromFile()
         {
             using (Stream s = File.OpenRead(Message))
+            {
+                // a file written through a UTF-8 default code page starts with its byte order mark
+                if (!(s.ReadByte() == 0xEF && s.ReadByte() == 0xBB && s.ReadByte() == 0xBF)) s.Position = 0;
                 Decode(MimeEntity.Load(s));
+            }
         }
 
         public void DecodeFromString()
@@ -165,7 +169,8 @@ namespace nsoftware.IPWorks
                 {
                     case MimePartEncodings.peQuotedPrintable:
                         body.Append("Content-Transfer-Encoding: quoted-printable\r\n");
-                        content = Encode(new QuotedPrintableEncoder(), data);
+                        content = Encode(new QuotedPrintableEncoder(), data).TrimEnd('\r', '\n');
+                        if (content.EndsWith("=")) content = content.Substring(0, content.Length - 1);
                         break;
                     case MimePartEncodings.peBase64:
                         body.Append("Content-Transfer-Encoding: base64\r\n");
