@@ -380,7 +380,7 @@ Public Class frmAccountSettings
     ''' </summary>
     ''' <param name="sender">The source of the event.</param>
     ''' <param name="e">The <see cref="System.EventArgs" /> instance containing the event data.</param>
-    Private Sub chkDifferentUserAndPasswordForSMTP_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkDifferentUserAndPasswordForSMTP.CheckStateChanged
+    Private Sub chkDifferentUserAndPasswordForSMTP_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkDifferentUserAndPasswordForSMTP.CheckedChanged
         ' Clearing the SMTP fields lets the SMTP repeat check in SetAccountData compare two empty
         ' strings.
         If Me.chkDifferentUserAndPasswordForSMTP.Checked = False Then
@@ -398,7 +398,7 @@ Public Class frmAccountSettings
     ''' </summary>
     ''' <param name="sender">The source of the event.</param>
     ''' <param name="e">The <see cref="System.EventArgs" /> instance containing the event data.</param>
-    Private Sub chkIncludeThisAccountWhenReceivingMessages_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkIncludeThisAccountWhenReceivingMessages.CheckStateChanged
+    Private Sub chkIncludeThisAccountWhenReceivingMessages_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkIncludeThisAccountWhenReceivingMessages.CheckedChanged
         ' Under IMAP the leave-on-server box stays disabled by EnableIMAPOrPOP.
         If Me.chkUsePOP.Checked Then
             Me.chkLeaveMessagesOnTheServer.Enabled = Me.chkIncludeThisAccountWhenReceivingMessages.Checked
@@ -442,7 +442,7 @@ Public Class frmAccountSettings
     ''' </summary>
     ''' <param name="sender">The source of the event.</param>
     ''' <param name="e">The <see cref="System.EventArgs" /> instance containing the event data.</param>
-    Private Sub chkUseImap_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkUseImap.CheckStateChanged
+    Private Sub chkUseImap_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkUseImap.CheckedChanged
         ' chkUseImap and chkUsePOP are kept opposite. Each handler sets the other box, whose
         ' handler then gives this box the value it already has, so the chain stops after one
         ' round. Unchecking IMAP therefore checks POP, which runs EnableIMAPOrPOP(False).
@@ -462,7 +462,7 @@ Public Class frmAccountSettings
     ''' </summary>
     ''' <param name="sender">The source of the event.</param>
     ''' <param name="e">The <see cref="System.EventArgs" /> instance containing the event data.</param>
-    Private Sub chkUsePOP_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkUsePOP.CheckStateChanged
+    Private Sub chkUsePOP_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkUsePOP.CheckedChanged
         If Me.chkUsePOP.Checked Then
             Me.EnableIMAPOrPOP(False)
             Me.chkUseImap.Checked = False
@@ -482,7 +482,7 @@ Public Class frmAccountSettings
     ''' </summary>
     ''' <param name="sender">The source of the event.</param>
     ''' <param name="e">The <see cref="System.EventArgs" /> instance containing the event data.</param>
-    Private Sub chkUseSSL_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkUseSSL.CheckStateChanged
+    Private Sub chkUseSSL_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkUseSSL.CheckedChanged
         If Me.chkUseSSL.Checked Then
             Me.txtIMAPPort.Text = "993"
         Else
@@ -528,7 +528,7 @@ Public Class frmAccountSettings
     ''' </summary>
     ''' <param name="sender">The source of the event.</param>
     ''' <param name="e">The <see cref="System.EventArgs" /> instance containing the event data.</param>
-    Private Sub chkCheckForNewMessages_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkCheckForNewMessages.CheckStateChanged
+    Private Sub chkCheckForNewMessages_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkCheckForNewMessages.CheckedChanged
         ' The label and list follow the check box.
         Me.lblCheckIntervalInMinutes.Enabled = Me.chkCheckForNewMessages.Checked
         Me.lstCheckEveryNMinutes.Enabled = Me.chkCheckForNewMessages.Checked
@@ -539,7 +539,7 @@ Public Class frmAccountSettings
     ''' </summary>
     ''' <param name="sender">The source of the event.</param>
     ''' <param name="e">The <see cref="System.EventArgs" /> instance containing the event data.</param>
-    Private Sub chkSMTPuseSSL_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkSMTPuseSSL.CheckStateChanged
+    Private Sub chkSMTPuseSSL_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkSMTPuseSSL.CheckedChanged
         If Me.chkSMTPuseSSL.Checked Then
             Me.txtSMTPPort.Text = "465"
         Else

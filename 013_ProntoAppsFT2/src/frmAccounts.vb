@@ -142,6 +142,7 @@ Imports DirectMailClient
    Private Sub btnAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAdd.Click
 
       Dim oAccount As New Email.Tools.Account
+      oAccount.sAccountUID = System.Guid.NewGuid.ToString("N")
       oAccount.sDefaultWord = oMailClientMessages.msg_Default
       oAccount.sIMAPWord = oMailClientMessages.msg_IMAP
       oAccount.sPOPWord = oMailClientMessages.msg_POP

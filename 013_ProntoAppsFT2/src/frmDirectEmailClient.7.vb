@@ -252,6 +252,15 @@ Partial Public Class frmDirectEmailClient
             End If
         End If
 
+        ' The original of a reply or forward is answered or forwarded now, on the server too.
+        With oOpenEmailData
+            If .originalEmailMessage IsNot Nothing Then
+                If .bReplied Then .originalEmailMessage.replied = True
+                If .bForwarded Then .originalEmailMessage.forwarded = True
+                If .originalEmailMessage.imapMessage Then oMailClient.SetFlagsForIMAPMessage(.originalEmailMessage) Else DirectMailClient.PECDBHandler.Instance.UpdateMessageData(.originalEmailMessage)
+            End If
+        End With
+
         oOpenEmailData.openEmailMessage.bSendMessage = Not bSendLater
         oOpenEmailData.openEmailMessage.folderID = oMailClient.folders.Outbox.folderID
         oOpenEmailData.openEmailMessage.dateMsg = Now

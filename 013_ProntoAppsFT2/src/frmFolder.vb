@@ -51,6 +51,7 @@ Public Class frmFolder
         ' The form is reused by hiding it, so old text and list entries from a previous request
         ' must be cleared.
         Me.txtFolderName.Text = ""
+        Me.parentPath = ""
         Me.lstFolders.Items.Clear()
         Me.lstFolders.Enabled = False
         Me.lblSubFolderOf.Enabled = False
@@ -83,8 +84,8 @@ Public Class frmFolder
 
     ' in case you have a/b/c/d, it returns d.
     Private Function ReturnFolderName(ByVal fullPath As String, ByVal separator As String) As String
-        ' With no separator, the whole path is the name and parentPath is left as it was.
-        If fullPath.LastIndexOf(separator) < 0 Then
+        ' With no separator (a local folder has none), the whole path is the name.
+        If String.IsNullOrEmpty(separator) OrElse fullPath.LastIndexOf(separator) < 0 Then
             Return fullPath
         End If
         Try
