@@ -34,7 +34,7 @@ Public Class EmailClientTests
         Activate()
         Ui.Run(Sub()
                    Dim folders As ListBox = DirectCast(Cal.Member(EmailForm(), "lstFolders"), ListBox)
-                   folders.SelectedIndex = folders.FindStringExact(f.aliasName)
+                   folders.SelectedIndex = folders.FindStringExact(If(f.type = DirectMailClient.util.FolderType.IMAP_FOLDER, f.aliasName & " - " & f.accountName, f.aliasName))
                    f.CurrentMailMessage = m
                End Sub)
         FocusOn("txtEmailMessages")
@@ -169,6 +169,19 @@ Public Class EmailClientTests
         Assert.True(MessageIn(Folder("Inbox"), "Read me").read)
         Press(Dialog("formViewEmail"), "btnClose")
         Assert.True(Ui.WaitFor(Function() EditorText() Is Nothing OrElse Not EditorText().Contains("Text of Read me")))
+    End Sub
+
+    <Fact>
+    Public Sub AnImapFolderListsItsMessagesAndOneOpens()
+        Ready()
+        SeedServer("ft2imap", MailEngine.Mail("imap1", "Imap hello", 2))
+        Dim inbox As MailFolder = Ui.Run(Function() Engine().folders.Inbox(Engine().accounts.ReturnAccountBasedOnEmailAddress("ft2imap@test.local")))
+        SelectIn(inbox, Nothing)
+        FocusOn("lstFolders")
+        Ui.Run(Sub() Cal.Click(EmailForm(), "miOpen"))
+        Assert.True(Ui.WaitFor(Function() MessageIn(inbox, "Imap hello") IsNot Nothing, 30000), Forget())
+        OpenMessage(inbox, MessageIn(inbox, "Imap hello"))
+        Assert.Contains("Text of Imap hello", EditorText())
     End Sub
 
     <Fact>
