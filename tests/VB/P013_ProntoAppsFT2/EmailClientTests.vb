@@ -7,6 +7,7 @@ Imports VBTests.FT2Mail
 
 ''' <summary>The e-mail client's jobs from the shell's item "Email Client", against the local mail servers.</summary>
 Public Class EmailClientTests
+    Implements IClassFixture(Of FT2MailServers)
 
     Private Shared Function Folder(ByVal name As String) As MailFolder
         Return Ui.Run(Function() Engine().folders.ReturnFolderBasedOnAccountAndFolderName(Nothing, name))

@@ -215,3 +215,12 @@ Public NotInheritable Class FT2Mail
     End Sub
 
 End Class
+
+''' <summary>Stops the mail servers of the e-mail client's tests when they are done.</summary>
+Public Class FT2MailServers
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        FT2Mail.RunServers("stop")
+    End Sub
+End Class
