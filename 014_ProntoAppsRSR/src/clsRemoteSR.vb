@@ -10,6 +10,7 @@ Imports Pronto.StandardDialogs.MsgBox
 Imports ProntoLib
 Imports ProntoLib.SerialPort
 Imports ProntoLib.ProntoInputEx
+Imports Braille = ProntoLib.Braille
 
 
 Public Class clsRemoteSR

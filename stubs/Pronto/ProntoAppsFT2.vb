@@ -1,35 +1,12 @@
 ' Stand-in members of the notetaker shell's API that 013_ProntoAppsFT2 (FM radio, e-mail client) calls and
-' the core stand-in lacks: the audio channel interface, timed and two-text message boxes, the save
-' dialog's filter, free disk space, the mailto request of another instance, the address book's contact
-' picker and a few declared types.
+' the core stand-in lacks: the speech parser's spelling state, timed and two-text message boxes, the save
+' dialog's folder and pattern filter, free disk space, the mailto request of another instance and the
+' address book's contact picker.
 Namespace Pronto
-
-    Partial Public Class FormReader
-        ''' <summary>The shell's file list box; declared by the e-mail client, not used.</summary>
-        Public Class clsFileListBox
-        End Class
-    End Class
 
     Partial Public Class ParserControl
         ''' <summary>The text is being spelled (read letter by letter).</summary>
         Public IsSpelling As Boolean
-    End Class
-
-End Namespace
-
-Namespace Pronto.Audio
-
-    ''' <summary>The shell's audio channels: an app requests one to play, and releases it.</summary>
-    Public Class clsAudioIfc
-        Private Shared LastChannel As Integer
-
-        Public Function request(ByVal priority As enPriority, ByVal unerasable As Boolean, ByVal wait As Boolean, ByVal cookie As Object) As Integer
-            LastChannel += 1
-            Return LastChannel
-        End Function
-
-        Public Sub released(ByVal channel As Integer, ByVal wait As Boolean)
-        End Sub
     End Class
 
 End Namespace
@@ -57,11 +34,10 @@ Namespace Pronto.StandardDialogs
     End Class
 
     Partial Public Class SaveAsDlg
-        Public Class clsFileFilter
+        Partial Public Class clsFileFilter
             Public ShowFoldersOnly As Boolean
             Public FileSearchPattern As String = "*"
         End Class
-        Public ReadOnly FileFilter As New clsFileFilter
     End Class
 
 End Namespace

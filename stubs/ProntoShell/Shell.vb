@@ -48,7 +48,7 @@ Public Class Shell
         PrepareRegistry()
         For Each f As String In Directory.GetFiles(BinFolder)
             Dim target As String = program & "\" & Path.GetFileName(f)
-            If Path.GetFullPath(f) <> Path.GetFullPath(target) Then File.Copy(f, target, True)
+            If Path.GetFullPath(f) <> Path.GetFullPath(target) Then CopyFile(f, target, True)
         Next
     End Sub
 
@@ -67,12 +67,23 @@ Public Class Shell
         End Using
     End Sub
 
+    ''' <summary>Copies a changed file beside its target and then puts it in its place, so that a program
+    ''' running the old one (a loaded library) keeps it.</summary>
+    Private Shared Sub CopyFile(ByVal source As String, ByVal target As String, ByVal overwrite As Boolean)
+        If File.Exists(target) AndAlso (Not overwrite OrElse (New FileInfo(target).Length = New FileInfo(source).Length AndAlso _
+                File.GetLastWriteTimeUtc(target) >= File.GetLastWriteTimeUtc(source))) Then Return
+        Dim temp As String = target & "." & Process.GetCurrentProcess().Id
+        File.Copy(source, temp, True)
+        File.Delete(target)
+        File.Move(temp, target)
+    End Sub
+
     Private Shared Sub CopyTree(ByVal source As String, ByVal target As String, ByVal overwrite As Boolean)
         If Not Directory.Exists(source) Then Return
         For Each f As String In Directory.GetFiles(source, "*", SearchOption.AllDirectories)
             Dim dest As String = Path.Combine(target, f.Substring(source.Length + 1))
             Directory.CreateDirectory(Path.GetDirectoryName(dest))
-            If overwrite OrElse Not File.Exists(dest) Then File.Copy(f, dest, True)
+            CopyFile(f, dest, overwrite)
         Next
     End Sub
 
@@ -116,6 +127,15 @@ Public Class Shell
         Me.ClientSize = New Drawing.Size(400, 400)
         Tree.Dock = DockStyle.Fill
         Controls.Add(Tree)
+        ' The notetaker's device keys (e.g. "B13D2"), typed here and handed to the apps' shown forms.
+        Dim keyBox As New TextBox
+        keyBox.Dock = DockStyle.Bottom
+        Controls.Add(keyBox)
+        AddHandler keyBox.KeyDown, Sub(s, e)
+                                       If e.KeyCode <> Keys.Enter Then Return
+                                       DeviceKeys(keyBox.Text)
+                                       keyBox.Clear()
+                                   End Sub
         For Each m As Pronto.AppManager In Pronto.AppManager.Registered
             For Each mi As MenuItem In m.MenuItems
                 Tree.Nodes.Add(NodeOf(m, mi))
@@ -123,6 +143,13 @@ Public Class Shell
         Next
         AddHandler Tree.NodeMouseDoubleClick, Sub(s, e) Pick(e.Node)
         AddHandler Tree.KeyDown, Sub(s, e) If e.KeyCode = Keys.Enter AndAlso Tree.SelectedNode IsNot Nothing Then Pick(Tree.SelectedNode)
+    End Sub
+
+    ''' <summary>Hands device keys to the FormReaders of the forms that are shown.</summary>
+    Public Shared Sub DeviceKeys(ByVal keys As String)
+        For Each fr As Pronto.FormReader In Pronto.FormReader.Instances.ToArray()
+            If fr.Form.Visible Then fr.DeviceKey(New Pronto.Keyboard.clsDeviceKeys(keys))
+        Next
     End Sub
 
     Private Shared Function NodeOf(ByVal owner As Pronto.AppManager, ByVal mi As MenuItem) As TreeNode
