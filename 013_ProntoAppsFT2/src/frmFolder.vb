@@ -51,6 +51,7 @@ Public Class frmFolder
         ' The form is reused by hiding it, so old text and list entries from a previous request
         ' must be cleared.
         Me.txtFolderName.Text = ""
+        Me.parentPath = ""
         Me.lstFolders.Items.Clear()
         Me.lstFolders.Enabled = False
         Me.lblSubFolderOf.Enabled = False
@@ -58,7 +59,7 @@ Public Class frmFolder
         Select Case folderOperation
             'We allow folder creation only at root level for pop accounts.
             Case eFolderOperationType.NewFolder
-                If originalOrReferenceFolderInfo IsNot Nothing AndAlso originalOrReferenceFolderInfo.Type = util.FolderType.Imap Then
+                If originalOrReferenceFolderInfo IsNot Nothing AndAlso originalOrReferenceFolderInfo.Type = DirectMailClient.util.FolderType.Imap Then
                     lblSubFolderOf.Enabled = True
                     Me.lstFolders.Enabled = True
                     ' The "None" entry is a plain string, not a FolderNameInfo. Selecting it makes
@@ -83,8 +84,8 @@ Public Class frmFolder
 
     ' in case you have a/b/c/d, it returns d.
     Private Function ReturnFolderName(ByVal fullPath As String, ByVal separator As String) As String
-        ' With no separator, the whole path is the name and parentPath is left as it was.
-        If fullPath.LastIndexOf(separator) < 0 Then
+        ' With no separator (a local folder has none), the whole path is the name.
+        If String.IsNullOrEmpty(separator) OrElse fullPath.LastIndexOf(separator) < 0 Then
             Return fullPath
         End If
         Try
@@ -128,7 +129,7 @@ Public Class frmFolder
             sTmp = oECTranslation.msg_PleaseEnterSomeText.Trim() + " " + oECTranslation.msg_In.Trim() + " " + Me.lblNewFolder.Text.Replace("&", "").Trim() + " " + oECTranslation.msg_TextField.Trim()
             Me.txtFolderName.Focus()
             Pronto.StandardDialogs.MsgBox.ShowMessage(sTmp, sTmp, Pronto.StandardDialogs.MsgBox.enMessageType.XWarning)
-        ElseIf Not util.IsValidFolderName(Me.txtFolderName.Text) Then
+        ElseIf Not DirectMailClient.util.IsValidFolderName(Me.txtFolderName.Text) Then
             sMsg = oECTranslation.msg_Error_NotAValidFolderName
             Me.txtFolderName.Focus()
             Pronto.StandardDialogs.MsgBox.ShowMessage(sMsg, sMsg, Pronto.StandardDialogs.MsgBox.enMessageType.XWarning)
