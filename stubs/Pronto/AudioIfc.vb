@@ -1,8 +1,9 @@
 ' Stand-in for the notetaker shell's audio arbiter (Pronto.Audio.clsAudioIfc, pause, Callback), which the
 ' voice recorder (010) calls: one queue of audio jobs for all apps, played one after the other. A job
 ' asked for with request gets the audio by StartAud and hands it back with released; a pause job waits
-' its milliseconds and then calls its callback. Nothing here takes the audio away from a job (no
-' PauseAud or StopAud), as there is no other sound source.
+' its milliseconds and then calls its callback. A PT_0_NOTIFY request (the FM radio's) only registers
+' to be told and does not wait in the queue. Nothing here takes the audio away from a job (no PauseAud
+' or StopAud).
 Namespace Pronto.Audio
 
     Public Delegate Sub Callback(ByVal oCookie As Object)
@@ -29,6 +30,7 @@ Namespace Pronto.Audio
 
         ''' <summary>Queues an audio job of this owner; StartAud(num) tells when it has the audio (at once when the queue is free).</summary>
         Public Function request(ByVal priority As enPriority, ByVal unerasable As Boolean, ByVal wait As Boolean, ByVal cookie As Object) As Integer
+            If priority = enPriority.PT_0_NOTIFY Then LastNum += 1 : Return LastNum
             Return Add(New Job With {.Owner = Me})
         End Function
 

@@ -103,7 +103,8 @@ int I2CHReadEEP(int16_t addr, uint8_t *data, int *err) { *data = eep[addr & 0x1F
 int I2CHWriteEEP(int16_t addr, uint8_t data, int *err) { eep[addr & 0x1FFF] = data; *err = 0; return 1; }
 
 /* ---- FM radio: 30/31 set the tune position (10 bits, 0.05 MHz steps from 64 MHz); 31 bit 7
- * seeks, bit 6 upwards, with 30/31 as the band limit. 16/17 report the position, 17 bit 3 tuned;
+ * seeks, bit 6 upwards, to 30/31 as the band limit and then on from the other end of the band
+ * (87.5-108 MHz) back to where it began. 16/17 report the position, 17 bit 3 tuned;
  * 2 reports stereo (bit 4) and field strength (bits 1-3). ---- */
 static uint8_t radio[32];
 static int radio_volume, radio_zcd;
@@ -122,14 +123,21 @@ static int stations(station *s, int max)
     return n;
 }
 
+/* steps from the start to p in the seek's direction, going round the band (470-880) once */
+static int seek_distance(int p, int cur, int limit, int up)
+{
+    int d = up ? p - cur : cur - p, far = up ? limit - cur : cur - limit;
+    return d > 0 && d <= far ? d : d + 880 - 470 + 1;
+}
+
 static void tune(int pos, int seek, int up)
 {
     station s[64];
     int n = stations(s, 64), cur = radio[16] | (radio[17] & 3) << 8, found = -1;
     for (int i = 0; i < n; i++) {
         if (!seek) { if (s[i].pos == pos) found = i; continue; }
-        if (up ? s[i].pos > cur && s[i].pos <= pos && (found < 0 || s[i].pos < s[found].pos)
-               : s[i].pos < cur && s[i].pos >= pos && (found < 0 || s[i].pos > s[found].pos)) found = i;
+        int d = seek_distance(s[i].pos, cur, pos, up);
+        if (found < 0 || d < seek_distance(s[found].pos, cur, pos, up)) found = i;
     }
     if (seek && found >= 0) pos = s[found].pos;
     if (seek && found < 0) pos = cur;

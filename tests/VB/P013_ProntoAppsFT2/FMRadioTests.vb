@@ -56,10 +56,29 @@ Public Class FMRadioTests
     End Sub
 
     <Fact>
-    Public Sub SeekUpFindsTheNextStationSeekDownBelowTheLowestFindsNone()
+    Public Sub SeekUpFindsTheNextStationSeekDownGoesRoundTheBandAndAnEmptyBandHasNone()
         Pick("miStart", "Frequency 88 MHz")
         Pick("miSeekUP", "Frequency 89.4 MHz, Stereo; True, Signal strength 50 dBµV")
-        Pick("miSeekDN", "No FM radio station found", 15000)
+        Pick("miSeekDN", "Frequency 101.7 MHz")
+        Dim empty As String = IO.Path.GetTempFileName()
+        Environment.SetEnvironmentVariable("PRONTO_RADIO_STATIONS", empty)
+        Try
+            Pick("miSeekDN", "No FM radio station found", 15000)
+        Finally
+            Environment.SetEnvironmentVariable("PRONTO_RADIO_STATIONS", Nothing)
+            IO.File.Delete(empty)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AutomaticPresetStoresTheStationsFoundAndTellsHowMany()
+        Pick("miStart", "Frequency 88 MHz")
+        Ui.Run(Sub() Cal.Click(Radio(), "miAutomaticPreset"))
+        Assert.True(Ui.WaitFor(Function() Stored(3) = "101.7", 20000), "slot 3 holds " & Stored(3))
+        Assert.Equal("89.4", Stored(1))
+        Assert.Equal("94.3", Stored(2))
+        Ui.Answer("OK")
+        Assert.Contains("speech: 3 stations found", Ui.TakeOutput())
     End Sub
 
     <Fact>

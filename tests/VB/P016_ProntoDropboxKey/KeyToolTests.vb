@@ -45,6 +45,7 @@ Public Class KeyToolTests
     Public Sub Dispose() Implements IDisposable.Dispose
         Ui.Run(Sub() Form.Close())
         Server.Kill()
+        Server.WaitForExit()
         Directory.Delete(Folder, True)
     End Sub
 

@@ -30,7 +30,7 @@ Public Class DeviceTests
         Assert.Equal(101.7, Radio.TunePosition)
         Assert.True(Radio.Stereo)
         Radio.Seek(True)
-        Assert.False(Radio.Tuned)
+        Assert.Equal(89.4, Radio.TunePosition)
         Radio.SetFrequency(100.0)
         Assert.False(Radio.Tuned)
         Assert.Equal(100.0, Radio.TunePosition)
