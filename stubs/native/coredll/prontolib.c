@@ -7,7 +7,9 @@
  * success values: no process is started, no sound is played, no dial-up connection exists. */
 #define _GNU_SOURCE
 #include <errno.h>
+#include <poll.h>
 #include <pthread.h>
+#include <signal.h>
 #include <stdint.h>
 #include <stdio.h>
 #include <stdlib.h>
@@ -81,24 +83,31 @@ static long long now_ms(void)
 
 /* Waits for an event of this file (called by WaitForSingleObject); other handles are signalled.
  * A signal to the waiting thread (the runtime's, e.g. to end the thread) ends the wait early as a
- * timeout, so that the caller returns to managed code. */
+ * timeout, so that the caller returns to managed code. Signals are held between the sleeps, so one
+ * that comes while the event is checked ends the next sleep instead of being missed. */
 int ce_wait_handle(intptr_t h, int ms)
 {
     long long end = ms < 0 ? -1 : now_ms() + ms;
+    sigset_t all, old;
+    sigfillset(&all);
+    pthread_sigmask(SIG_BLOCK, &all, &old);
     pthread_mutex_lock(&mx);
     event *e = ev(h);
-    if (!e) { pthread_mutex_unlock(&mx); return WAIT_OBJECT_0; }
     int r = WAIT_OBJECT_0;
-    while ((e = ev(h)) && !e->set) {
-        if (end >= 0 && now_ms() >= end) { r = WAIT_TIMEOUT; break; }
-        pthread_mutex_unlock(&mx);
-        int interrupted = usleep(5000) && errno == EINTR;
-        pthread_mutex_lock(&mx);
-        if (interrupted) { r = WAIT_TIMEOUT; break; }
+    if (e) {
+        while ((e = ev(h)) && !e->set) {
+            if (end >= 0 && now_ms() >= end) { r = WAIT_TIMEOUT; break; }
+            pthread_mutex_unlock(&mx);
+            struct timespec t = { 0, 5000000 };
+            int interrupted = ppoll(NULL, 0, &t, &old) < 0 && errno == EINTR;
+            pthread_mutex_lock(&mx);
+            if (interrupted) { r = WAIT_TIMEOUT; break; }
+        }
+        if (!e) r = WAIT_FAILED;
+        else if (r == WAIT_OBJECT_0 && !e->manual) e->set = 0;
     }
-    if (!e) r = WAIT_FAILED;
-    else if (r == WAIT_OBJECT_0 && !e->manual) e->set = 0;
     pthread_mutex_unlock(&mx);
+    pthread_sigmask(SIG_SETMASK, &old, NULL);
     return r;
 }
 

@@ -18,6 +18,11 @@ Public Class KeyToolTests
     Private ReadOnly Form As Form
 
     Public Sub New()
+        ' When 007's web-service client has run in this process first, Mono's System.Web.Services has put
+        ' the web configuration in place of this .config's; the key tool, a program of its own, reads its
+        ' Dropbox addresses from the .config, so the program's configuration is put back.
+        Dim manager As System.Type = System.Type.GetType("System.Configuration.ConfigurationManager, System.Configuration, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")
+        manager.GetMethod("ChangeConfigurationSystem", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, {Activator.CreateInstance(manager.Assembly.GetType("System.Configuration.ClientConfigurationSystem"), True)})
         Directory.CreateDirectory(Folder)
         Server = Process.Start(New ProcessStartInfo("/usr/bin/python3", "../stubs/servers/dropbox/dropbox.py --port 10201 --folder " & Folder & "/box --app YOUR_DROPBOX_APP_KEY YOUR_DROPBOX_APP_SECRET") With {.UseShellExecute = False, .RedirectStandardError = True})
         Server.BeginErrorReadLine()
