@@ -31,8 +31,30 @@ Public Module Ui
             t.IsBackground = True
             t.SetApartmentState(ApartmentState.STA)
             t.Start()
+            AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() StopInterface(t)
         End SyncLock
         Ready.WaitOne()
+    End Sub
+
+    ''' <summary>
+    ''' Ends the interface thread before the test domain unloads: where the unload stops it in the middle
+    ''' of painting a form, Mono leaves a half-made double buffer whose finalizer fails the unload.
+    ''' </summary>
+    Private Sub StopInterface(ByVal t As Thread)
+        Context.BeginInvoke(New Action(Sub()
+                                           Try
+                                               Dim open As New List(Of Form)
+                                               For Each f As Form In Application.OpenForms
+                                                   open.Add(f)
+                                               Next
+                                               For Each f As Form In open
+                                                   f.Dispose()
+                                               Next
+                                           Finally
+                                               Application.ExitThread()
+                                           End Try
+                                       End Sub))
+        t.Join(5000)
     End Sub
 
     ''' <summary>Runs the action on the interface thread and waits for it.</summary>
