@@ -28,7 +28,7 @@ Public Class InterfaceScreensTests
         Dim h As frmBluetoothHID = Open(Of frmBluetoothHID)("Bluetooth HID...")
         Dev.SelectItem(h, "LB_RegisteredBluetoothHIDDevices", "Keyboard")
         If Visible(h, "BT_BTHIDDeviceConnect") Then Dev.Click(h, "BT_BTHIDDeviceConnect")
-        Assert.True(Ui.WaitFor(Function() Visible(h, "BT_BTHIDDeviceDisconnect") AndAlso CStr(HidActive("Keyboard")) = "1"), "HID connected")
+        Assert.True(Ui.WaitFor(Function() Visible(h, "BT_BTHIDDeviceDisconnect") AndAlso CStr(HidActive("Keyboard")) = "1" AndAlso BluetoothHidTests.HidConnectEnded()), "HID connected")
         Return h
     End Function
 

@@ -28,6 +28,12 @@ Public Class BluetoothTests
 End Class
 
 Public Class BluetoothHidTests
+    ''' <summary>Whether HIDConnect's work on the pool thread has ended: it reports CONNECTED a moment before,
+    ''' and a disconnect in between is refused (the link stays up).</summary>
+    Friend Shared Function HidConnectEnded() As Boolean
+        Return Not CBool(GetType(BluetoothEx).GetField("hid_connecting", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing))
+    End Function
+
     <Fact>
     Public Sub HidConnectReportsConnectedThenDisconnected()
         Dim states As New List(Of BluetoothEx.HID_STATE)
@@ -37,7 +43,7 @@ Public Class BluetoothHidTests
                    AddHandler BluetoothEx.OnHIDStatusChanged, Sub(s, r) states.Add(s)
                    BluetoothEx.HIDConnect(kb, True, True)
                End Sub)
-        Assert.True(Ui.WaitFor(Function() states.Count > 0))
+        Assert.True(Ui.WaitFor(Function() states.Count > 0 AndAlso HidConnectEnded()))
         Ui.Run(Sub() BluetoothEx.HIDDisconnect(kb, True))
         Assert.True(Ui.WaitFor(Function() states.Count > 1))
         Assert.Equal(New BluetoothEx.HID_STATE() {BluetoothEx.HID_STATE.CONNECTED, BluetoothEx.HID_STATE.DISCONNECTED}, states.ToArray)
