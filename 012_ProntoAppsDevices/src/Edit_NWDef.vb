@@ -1,4 +1,3 @@
-Imports ProntoAppsDevices.Wifi
 Imports System.Runtime.InteropServices
 Imports Pronto
 Imports Pronto.StandardDialogs

@@ -168,7 +168,7 @@ Partial Public Class Wifi
                     nwPara.Authentication = OpenNETCF.Net.NetworkInformation.AuthenticationMode.Open
                     nwPara.boInfrastructureMode = True
                     nwPara.EAAPParameters.Enable8021x = False
-                    nwPara.Encr = OpenNETCF.Net.NetworkInformation.WEPStatus.WEPDisabled
+                    nwPara.Encr = OpenNETCF.Net.NetworkInformation.WEPStatus.EncryptionDisabled
                     nwPara.EAAPParameters.EapType = OpenNETCF.Net.NetworkInformation.EAPType.PEAP
 
                 Case ENUM_WLANENCRYPTIONMODE_TYP.WEP_Mode

@@ -10,7 +10,6 @@ Imports Pronto.StandardDialogs.MsgBox
 Imports ProntoLib
 Imports ProntoLib.SerialPort
 Imports ProntoLib.ProntoInputEx
-Imports Braille = ProntoLib.Braille
 
 
 Public Class clsRemoteSR

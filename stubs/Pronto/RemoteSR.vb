@@ -20,14 +20,14 @@ End Class
 
 End Namespace
 
-Namespace Pronto
+Namespace Pronto.Braille
 
-    Partial Public Class Braille
+    Partial Public Module BrailleDevices
 
-        Private Shared InternalDevice As Object
+        Private InternalDevice As Object
 
         ''' <summary>The braille display plugged to the device; the stand-in has none.</summary>
-        Public Shared Function GetExternalBrailleDevice() As Object
+        Public Function GetExternalBrailleDevice() As Object
             Return Nothing
         End Function
 
@@ -35,11 +35,11 @@ Namespace Pronto
         ''' The device's own display, a ProntoLib.Braille that the shell makes once. It is made by name,
         ''' since ProntoLib's project references this one.
         ''' </summary>
-        Public Shared Function GetInternalBrailleDevice() As Object
+        Public Function GetInternalBrailleDevice() As Object
             If InternalDevice Is Nothing Then InternalDevice = Activator.CreateInstance(Type.GetType("ProntoLib.Braille, ProntoLib", True))
             Return InternalDevice
         End Function
 
-    End Class
+    End Module
 
 End Namespace

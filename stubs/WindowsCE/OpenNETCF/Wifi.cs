@@ -14,7 +14,7 @@ using System.Net;
 namespace OpenNETCF.Net.NetworkInformation
 {
     public enum AuthenticationMode { Open = 0, Shared = 1, AutoSwitch = 2, WPA = 3, WPAPSK = 4, WPAAdHoc = 5, WPA2 = 6, WPA2PSK = 7 }
-    public enum WEPStatus { WEPEnabled = 0, WEPDisabled = 1, WEPKeyAbsent = 2, WEPNotSupported = 3, TKIPEnabled = 4, TKIPKeyAbsent = 5, AESEnabled = 6, AESKeyAbsent = 7 }
+    public enum WEPStatus { WEPEnabled = 0, WEPDisabled = 1, EncryptionDisabled = 1, WEPKeyAbsent = 2, WEPNotSupported = 3, TKIPEnabled = 4, TKIPKeyAbsent = 5, AESEnabled = 6, AESKeyAbsent = 7 }
     public enum EAPType { MD5 = 4, TLS = 13, PEAP = 25, MSCHAPv2 = 26 }
     public enum InfrastructureMode { AdHoc = 0, Infrastructure = 1, AutoUnknown = 2 }
     public enum StrengthType { NotAWirelessAdapter, NoSignal, VeryLow, Low, Good, VeryGood, Excellent }

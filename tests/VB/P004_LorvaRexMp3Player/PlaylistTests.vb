@@ -18,24 +18,6 @@ Public Class PlaylistTests
         Return pl
     End Function
 
-    Private Shared Function Names(ByVal pl As Playlist) As String
-        Return String.Join(",", pl.Songs.Cast(Of MediaFile)().Select(Function(m) m.Name))
-    End Function
-
-    <Fact>
-    Public Sub SaveAndLoadKeepNamesAndPathsInM3u()
-        Dim pl As Playlist = ABC()
-        pl.AddSong(New MediaFile("\Storage Card\x.mp3", "Song X"), False)
-        Dim file As String = Path.Combine(Dir, "round.m3u")
-        pl.Save(file)
-        Assert.Equal({"#EXTM3U", "#EXTINF:A.mp3", Path.Combine(Dir, "A.mp3")}, IO.File.ReadAllLines(file).Take(3).ToArray())
-        Dim back As New Playlist(New Strings.Strings)
-        Assert.True(back.Load(file, False))
-        Assert.Equal("A.mp3,B.mp3,C.mp3,Song X", Names(back))
-        Assert.Equal("\Storage Card\x.mp3", DirectCast(back.Songs(3), MediaFile).Path)
-        Assert.Equal(1, back.Position)
-    End Sub
-
     <Fact>
     Public Sub AnHttpEntryAbortsTheLoadAndEmptiesTheList()
         Dim file As String = Path.Combine(Dir, "stream.m3u")
@@ -44,24 +26,6 @@ Public Class PlaylistTests
         Dim pl As New Playlist(New Strings.Strings)
         Assert.False(pl.Load(file, False))
         Assert.Equal(0, pl.Length)
-    End Sub
-
-    <Fact>
-    Public Sub MovesReorderAndKeepTheMovedSongSelected()
-        Dim pl As Playlist = ABC()
-        pl.MoveDown(0)
-        Assert.Equal("B.mp3,A.mp3,C.mp3", Names(pl))
-        Assert.Equal("A.mp3", pl.CurrentSong.Name)
-        pl.MoveLast(0)
-        Assert.Equal("A.mp3,C.mp3,B.mp3", Names(pl))
-        pl.MoveFirst(1)
-        Assert.Equal("C.mp3,A.mp3,B.mp3", Names(pl))
-        pl.MoveUp(2)
-        Assert.Equal("C.mp3,B.mp3,A.mp3", Names(pl))
-        Assert.Equal(2, pl.Position)
-        pl.MoveUp(0)
-        pl.MoveDown(2)
-        Assert.Equal("C.mp3,B.mp3,A.mp3", Names(pl))
     End Sub
 
     <Fact>

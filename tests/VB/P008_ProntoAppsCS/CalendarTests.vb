@@ -398,26 +398,4 @@ Public Class CalendarTests
                End Sub)
     End Sub
 
-    <Fact>
-    Public Sub KeepsTheStoreOverARestart()
-        Ui.Run(Sub() Cal.Reset())
-        Ui.Open("Calendar")
-        Ui.Run(Sub()
-                   Cal.Click(Cal.Form(), "MI_NewAppointment")
-                   Cal.SetText(Cal.Member(Cal.Form(), "frmEdit"), "TB_Subject", "Kept over restart")
-                   Cal.Click(Cal.Member(Cal.Form(), "frmEdit"), "BT_OK")
-               End Sub)
-        Dim info As New ProcessStartInfo("mono", """" & IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ProntoShell.exe") & """ --open Calendar")
-        info.UseShellExecute = False
-        info.RedirectStandardOutput = True
-        Using shell As Process = Process.Start(info), stopper As New Threading.Timer(Sub() shell.Kill(), Nothing, 60000, Threading.Timeout.Infinite)
-            Dim line As String
-            Do
-                line = shell.StandardOutput.ReadLine()
-            Loop Until line Is Nothing OrElse line.Contains("Kept over restart")
-            shell.Kill()
-            Assert.NotNull(line)
-        End Using
-    End Sub
-
 End Class

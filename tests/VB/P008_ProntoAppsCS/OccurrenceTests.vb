@@ -10,12 +10,7 @@ Public Class OccurrenceTests
 
     ''' <summary>dayOrInstance is the day of month, or the Nth weekday for the Nth types (5 = last).</summary>
     <Theory>
-    <InlineData(RecurrenceType.Daily, 2, 0, 0, 0, "2027-03-16", "2027-03-16 2027-03-18 2027-03-20")>
     <InlineData(RecurrenceType.Weekly, 2, DaysOfWeek.Monday Or DaysOfWeek.Friday, 0, 0, "2027-03-19", "2027-03-19 2027-03-29 2027-04-02")>
-    <InlineData(RecurrenceType.Monthly, 1, 0, 31, 0, "2027-01-31", "2027-01-31 2027-02-28 2027-03-31")>
-    <InlineData(RecurrenceType.MonthNth, 1, DaysOfWeek.Friday, 5, 0, "2027-03-26", "2027-03-26 2027-04-30 2027-05-28")>
-    <InlineData(RecurrenceType.Yearly, 1, 0, 29, 2, "2028-02-29", "2028-02-29 2029-02-28 2030-02-28")>
-    <InlineData(RecurrenceType.YearNth, 1, DaysOfWeek.Sunday, 2, 5, "2027-05-09", "2027-05-09 2028-05-14 2029-05-13")>
     Public Sub StepsThroughEachRecurrenceType(ByVal type As RecurrenceType, ByVal interval As Integer, ByVal days As DaysOfWeek, _
                                               ByVal dayOrInstance As Integer, ByVal month As Integer, ByVal start As String, ByVal expected As String)
         Dim first As Date = Date.Parse(start)

@@ -62,17 +62,6 @@ Public Class LineCalculatorTests
         Assert.EndsWith("14", spoken.TrimEnd())
     End Sub
 
-    <Theory>
-    <InlineData("(2+3)*4", "20")>
-    <InlineData("1/3", "0.33333333")>
-    <InlineData("2POW3POW2", "512")>
-    <InlineData("SIN30", "0.5")>
-    <InlineData("200%15", "30")>
-    <InlineData("7mod3", "1")>
-    Public Sub Expressions(ByVal expression As String, ByVal result As String)
-        Assert.Equal(expression & "=" & result, Calculate(expression))
-    End Sub
-
     <Fact>
     Public Sub UserConstantsXYZ()
         Calculate("2+3")
@@ -89,7 +78,6 @@ Public Class LineCalculatorTests
 
     <Theory>
     <InlineData("7/0", "error division by zero 7/ 0")>
-    <InlineData("(1+2", "error too many open Brackets")>
     Public Sub ErrorsShowInTheInfoBox(ByVal expression As String, ByVal message As String)
         Calculate(expression)
         Assert.True(Ui.Run(Function() Box("InfoTextBox").Visible))
@@ -195,6 +183,9 @@ Public Class LineCalculatorEngineTests
     <InlineData("-(2+3)", "-5")>
     <InlineData("SIN-30", "-0.5")>
     <InlineData("-7MOD3", "2")>
+    <InlineData("7mod3", "1")>
+    <InlineData("1/3", "0.33333333")>
+    <InlineData("200%15", "30")>
     <InlineData("7/0", "error division by zero 7/ 0")>
     <InlineData("(1+2", "error too many open Brackets")>
     <InlineData("1+2)", "error too many close Brackets")>

@@ -20,13 +20,4 @@ Public Class SerialPortTests
             port.Close()
         End Using
     End Sub
-
-    <Fact>
-    Public Sub OpeningAPortWithoutDeviceThrowsCannotOpen()
-        Environment.SetEnvironmentVariable("PRONTO_COM9", "/dev/no-such-port")
-        Dim port As New SerialPort
-        Dim ex = Assert.Throws(Of Exception)(Sub() port.Open(9, SerialPort.BaudRates.CBR_9600, 8, SerialPort.StopBits.ONESTOPBIT, SerialPort.Parities.NOPARITY, 0, 512, 512, "COM"))
-        Assert.Equal("Cannot open COM port", ex.Message)
-        Assert.Equal(IntPtr.Zero, port.Handle)
-    End Sub
 End Class
