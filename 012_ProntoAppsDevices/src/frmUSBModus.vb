@@ -140,6 +140,7 @@ Public Class frmUSBModus
     Private Sub OnOK()
         'Settings werden hier zurückgeschreiben
         Try
+            m_strUSBModusCurrent = GetCurrentUSBModus()
             ' Index 2 (Unknown) or no selection changes nothing.
             If LB_USBModus.SelectedIndex = 0 Then
                 ' The function is switched only when it differs from the current one. The default
@@ -192,7 +193,7 @@ Public Class frmUSBModus
             Dim regKey As RegistryKey
             ' If the key is missing, OpenSubKey returns Nothing. SetValue then throws, the error
             ' is caught, and no default is saved.
-            regKey = Registry.LocalMachine.OpenSubKey("\Drivers\USB\FunctionDrivers", True)
+            regKey = Registry.LocalMachine.OpenSubKey("Drivers\USB\FunctionDrivers", True)
             regKey.SetValue("DefaultClientDriver", strModus)
             regKey.Close()
         Catch objException As Exception
@@ -203,7 +204,7 @@ Public Class frmUSBModus
         Dim ret As String = ""
         Try
             Dim regKey As RegistryKey
-            regKey = Registry.LocalMachine.OpenSubKey("\Drivers\USB\FunctionDrivers", False)
+            regKey = Registry.LocalMachine.OpenSubKey("Drivers\USB\FunctionDrivers", False)
             ret = CStr(regKey.GetValue("DefaultClientDriver"))
             regKey.Close()
         Catch

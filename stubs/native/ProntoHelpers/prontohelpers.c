@@ -266,8 +266,18 @@ int BTHRegisterSerialPortService(const char *name, int channel, intptr_t *handle
 }
 int BTHDeregisterService(intptr_t handle) { return 1; }
 int BTHRegisterAudioDevice(void *addr) { return 1; }
-int BTHActivatePANDevice(void *addr, int mode) { return 1; }
-int BTHDeactivatePANDevice(void *addr) { return 1; }
+/* A PAN connect keeps the link to its peer: the stack's baseband link (btdrt) and the network adapter
+ * BTPAN1, which the OpenNETCF stand-in lists while BTHPANLinkUp answers 1. */
+static int pan_up;
+static void pan_link(void *addr, int up)
+{
+    int (*link)(void *, int) = (int (*)(void *, int))sibling("btdrt", "BthStubLink");
+    if (link) link(addr, up);
+    pan_up = up;
+}
+int BTHActivatePANDevice(void *addr, int mode) { pan_link(addr, 1); return 1; }
+int BTHDeactivatePANDevice(void *addr) { pan_link(addr, 0); return 1; }
+int BTHPANLinkUp(void) { return pan_up; }
 int BTHForceConnectPANNetworks(void) { return 1; }
 int BTHConnectHID(void *addr, int subclass, void *rec, int len, int auth, int enc) { return 1; }
 int BTHDisconnectHID(void *addr, int remove) { return 1; }

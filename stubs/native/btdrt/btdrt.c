@@ -183,9 +183,9 @@ int BthGetBasebandConnections(int max, BASEBAND_CONNECTION *c, int *n)
     return ERROR_SUCCESS;
 }
 
-/* The HID driver's connect and disconnect (coredll's DeviceIoControl on BHI0:) make and end the
- * peer's baseband link. */
-int BthStubHidLink(BT_ADDR *a, int up)
+/* The HID driver's connect and disconnect (coredll's DeviceIoControl on BHI0:) and ProntoHelpers' PAN
+ * connect and disconnect make and end the peer's baseband link. */
+int BthStubLink(BT_ADDR *a, int up)
 {
     int16_t h;
     peer *p = find(a);

@@ -210,7 +210,7 @@ int DeviceIoControl(intptr_t h, int code, void *in, int inlen, void *out, int ou
         }
     } else if (d && !strcmp(d->name, "BHI0:") && (code == 1 || code == 3) && in && inlen >= 8) {
         /* the Bluetooth HID driver: connect (1) and disconnect (3) a peer, whose link the stack keeps */
-        int (*link)(void *, int) = (int (*)(void *, int))sibling("btdrt", "BthStubHidLink");
+        int (*link)(void *, int) = (int (*)(void *, int))sibling("btdrt", "BthStubLink");
         if (link) link(in, code == 1);
     } else if (d && code == IOCTL_BLUETOOTH_GET_RFCOMM_CHANNEL && out && outlen >= 4) {
         for (int i = 0; i < 32; i++)
@@ -252,17 +252,54 @@ int StopBluetoothNotifications(intptr_t h) { return 1; }
 uint32_t GetTickCount(void) { return (uint32_t)now_ms(); }
 void Sleep(uint32_t ms) { usleep(ms * 1000); }
 int GetLastError(void) { return last_error; }
-intptr_t FindWindow(const void *cls, const void *title) { return 0; }
 int GwesPowerOffSystem(void) { return 1; }
 int CeRunAppAtEvent(const char *app, int ev) { return 1; }
 int RasEnumConnections(void *conns, int *cb, int *count) { if (count) *count = 0; return 0; }
 int RasHangUp(intptr_t h) { return 0; }
 
 typedef struct { intptr_t hProcess, hThread; int32_t pid, tid; } PROCESS_INFORMATION;
-/* Device programs (repllog.exe, rnaapp.exe) are not on this machine: the start is answered. */
-int CreateProcessW(const void *app, const void *cmd, void *pa, void *ta, int inherit, int flags,
+/* ActiveSync (repllog.exe) runs as a thread with its window "ReplLog" until that gets WM_CLOSE; the
+ * OpenNETCF stand-in lists its link. Other device programs (rnaapp.exe) are not on this machine: their
+ * start is answered. */
+intptr_t CreateMessageWindow(void *proc, int notice);
+int PeekMessage(void *m, intptr_t hwnd, int32_t min, int32_t max, int32_t remove);
+intptr_t DispatchMessage(void *m);
+int DestroyWindow(intptr_t hwnd);
+int IsWindow(intptr_t hwnd);
+static intptr_t repllog_wnd;
+
+static intptr_t repllog_proc(intptr_t hwnd, int32_t msg, intptr_t w, intptr_t l)
+{
+    if (msg == 0x10) DestroyWindow(hwnd);   /* WM_CLOSE */
+    return 0;
+}
+
+static void *repllog(void *started)
+{
+    intptr_t m[8], hwnd = CreateMessageWindow(repllog_proc, 0);
+    __atomic_store_n((intptr_t *)started, hwnd, __ATOMIC_RELEASE);
+    while (IsWindow(hwnd)) {
+        while (PeekMessage(m, 0, 0, 0, 1)) DispatchMessage(m);
+        usleep(20000);
+    }
+    return NULL;
+}
+
+intptr_t FindWindow(const char *cls, const void *title)
+{
+    return cls && !strcmp(cls, "ReplLog") && IsWindow(repllog_wnd) ? repllog_wnd : 0;
+}
+
+int CreateProcessW(const char *app, const void *cmd, void *pa, void *ta, int inherit, int flags,
                    void *env, void *dir, void *si, PROCESS_INFORMATION *pi)
 {
+    pthread_t t;
+    intptr_t hwnd = 0;
+    if (app && !strcasecmp(app, "repllog.exe") && !pthread_create(&t, NULL, repllog, &hwnd)) {
+        pthread_detach(t);
+        while (!__atomic_load_n(&hwnd, __ATOMIC_ACQUIRE)) usleep(1000);
+        repllog_wnd = hwnd;
+    }
     if (pi) *pi = (PROCESS_INFORMATION){ 0x58001, 0x58002, 1, 1 };
     return 1;
 }

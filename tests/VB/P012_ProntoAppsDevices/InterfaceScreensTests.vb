@@ -48,10 +48,13 @@ Public Class InterfaceScreensTests
         Dev.SelectItem(p, "LB_RegisteredBluetoothPANDevices", "Phone")
         Dev.Click(p, "BT_Connect")
         Assert.Same(BluetoothManagerTests.Peer("Phone"), BluetoothEx.PANDevice)
-        Assert.True(Visible(p, "BT_Disconnect"))
         Assert.True(Ui.Run(Function() Dev.Ctl(Of CheckBox)(p, "CB_PANActive").Checked))
+        Open(Of frmBluetoothPAN)("Bluetooth PAN...")
+        Assert.True(Visible(p, "BT_Disconnect"))
+        Assert.Equal("Current IP address 127.0.0.1", Dev.Text(p, "TB_Status"))
         Dev.Click(p, "BT_Disconnect")
         Assert.True(Visible(p, "BT_Connect"))
+        Assert.DoesNotContain(BluetoothEx.ConnectedDevices, Function(d) d.Name = "Phone")
         Dev.Click(p, "BT_OK")
     End Sub
 
@@ -64,21 +67,48 @@ Public Class InterfaceScreensTests
         Assert.Same(BluetoothManagerTests.Peer("Phone"), BluetoothEx.ActiveSyncDevice)
         Assert.Equal("BTAS", Microsoft.Win32.Registry.CurrentUser.OpenSubKey("ControlPanel\Comm").GetValue("Cnct"))
         Assert.Equal(BluetoothEx.ActiveSyncDevice.Address.ToString(), Pronto.FormReader.ReadUserData("ACTIVESYNC.XML", "", "strLastBluetoothDeviceAddress", ""))
+        Assert.True(Visible(a, "BT_StopBluetoothActiveSync"))
+        Dev.Click(a, "BT_StopBluetoothActiveSync")
+        Assert.True(Visible(a, "BT_StartBluetoothActiveSync"))
+        Assert.Equal("usb", Microsoft.Win32.Registry.CurrentUser.OpenSubKey("ControlPanel\Comm").GetValue("Cnct"))
+        Dev.Click(a, "BT_StartBluetoothActiveSync")
         Dev.Menu(a, "Reset Active Sync")
+        Assert.True(Visible(a, "BT_StartBluetoothActiveSync"))
         Assert.Equal("usb", Microsoft.Win32.Registry.CurrentUser.OpenSubKey("ControlPanel\Comm").GetValue("Cnct"))
         Dev.Click(a, "BT_OK")
     End Sub
 
+    ''' <summary>Once activated, the screen is picked again from the menu (shown without being activated anew).</summary>
     <Fact>
     Public Sub UsbModeSwitchesBetweenActiveSyncAndHidBraille()
-        For Each c As String() In {({"HID", "HID_Braille_Device"}), ({"Active Sync", "Serial_Class"})}
-            Dim u As frmUSBModus = Open(Of frmUSBModus)("USB Modus...")
+        Dim u As frmUSBModus = Open(Of frmUSBModus)("USB Modus...")
+        For Each c As String() In {({"HID", "HID_Braille_Device"}), ({"Active Sync", "Serial_Class"}), ({"HID", "HID_Braille_Device"})}
+            Ui.Open("USB Modus...")
             Dev.SelectItem(u, "LB_USBModus", c(0))
             Dev.Click(u, "BT_OK")
             Dim client As String = ""
             USB.GetCurrentClient(client)
             Assert.Equal(c(1), client)
         Next
+    End Sub
+
+    ''' <summary>With "make default on change" in its user file, the screen (built as the start builds it)
+    ''' writes the chosen function as the default client driver.</summary>
+    <Fact>
+    Public Sub UsbModeChangeBecomesTheDefaultWhenSetSo()
+        Dim key As String = "Drivers\USB\FunctionDrivers"
+        Ui.Run(Sub() Microsoft.Win32.Registry.LocalMachine.OpenSubKey(key, True).DeleteValue("DefaultClientDriver", False))
+        Pronto.FormReader.WriteUserData("USBMODUS.XML", "", "MakeUSBModusToDefaultOnChange", "1")
+        Dim u As frmUSBModus = Ui.Run(Function() New frmUSBModus())
+        Try
+            Ui.Run(Sub() u.Show())
+            Dev.SelectItem(u, "LB_USBModus", "HID")
+            Dev.Click(u, "BT_OK")
+            Assert.Equal("HID_Braille_Device", Microsoft.Win32.Registry.LocalMachine.OpenSubKey(key).GetValue("DefaultClientDriver"))
+        Finally
+            Pronto.FormReader.WriteUserData("USBMODUS.XML", "", "MakeUSBModusToDefaultOnChange", "0")
+            Ui.Run(Sub() u.Dispose())
+        End Try
     End Sub
 
     <Fact>
