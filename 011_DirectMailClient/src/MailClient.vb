@@ -315,6 +315,7 @@ Public Class MailClient
             ' currentOperation is never cleared by the exit path.
             oDirectMUA.EnableRaisingEvents = True
             If oDirectMUA.Start = False Then
+                oDirectMUA = Nothing
                 ' Uses currentOperation, which emailOperationsQueue_PerformOperation sets before
                 ' calling here.
                 MAHandleOperationError(currentOperation, eMailClientErrors.CANNOT_START_IMAP_OPERATION, 1)
@@ -325,6 +326,7 @@ Public Class MailClient
             Dim startMessage = Microsoft.WindowsCE.Forms.Message.Create(Me.Hwnd, UWM_MA_STARTED, IntPtr.Zero, IntPtr.Zero)
             MessageWindow.PostMessage(startMessage)
         Catch ex As Exception
+            oDirectMUA = Nothing
             MAHandleOperationError(currentOperation, eMailClientErrors.CANNOT_START_IMAP_OPERATION, 1)
         End Try
     End Sub
@@ -483,12 +485,14 @@ Public Class MailClient
 
             oDirectMUA.EnableRaisingEvents = True
             If oDirectMUA.Start = False Then
+                oDirectMUA = Nothing
                 MAHandleOperationError(currentOperation, eMailClientErrors.CANNOT_START_POP_OPERATION, 1)
                 Return
             End If
             Dim startMessage = Microsoft.WindowsCE.Forms.Message.Create(Me.Hwnd, UWM_MA_STARTED, IntPtr.Zero, IntPtr.Zero)
             MessageWindow.PostMessage(startMessage)
         Catch ex As Exception
+            oDirectMUA = Nothing
             MAHandleOperationError(currentOperation, eMailClientErrors.CANNOT_START_POP_OPERATION, 1)
         End Try
     End Sub
@@ -595,12 +599,14 @@ Public Class MailClient
 
             oDirectMUA.EnableRaisingEvents = True
             If oDirectMUA.Start = False Then
+                oDirectMUA = Nothing
                 MAHandleOperationError(currentOperation, eMailClientErrors.CANNOT_START_IMAP_OPERATION, 1)
                 Return
             End If
             Dim startMessage = Microsoft.WindowsCE.Forms.Message.Create(Me.Hwnd, UWM_MA_STARTED, IntPtr.Zero, IntPtr.Zero)
             MessageWindow.SendMessage(startMessage)
         Catch ex As Exception
+            oDirectMUA = Nothing
             MAHandleOperationError(currentOperation, eMailClientErrors.CANNOT_START_IMAP_OPERATION, 1)
         End Try
 
@@ -621,12 +627,14 @@ Public Class MailClient
 
             oDirectMUA.EnableRaisingEvents = True
             If oDirectMUA.Start = False Then
+                oDirectMUA = Nothing
                 MAHandleOperationError(currentOperation, eMailClientErrors.UNKNOWN_ERROR, 1)
                 Return
             End If
             Dim startMessage = Microsoft.WindowsCE.Forms.Message.Create(Me.Hwnd, UWM_MA_STARTED, IntPtr.Zero, IntPtr.Zero)
             MessageWindow.SendMessage(startMessage)
         Catch ex As Exception
+            oDirectMUA = Nothing
             MAHandleOperationError(currentOperation, eMailClientErrors.UNKNOWN_ERROR, 1)
         End Try
 
@@ -853,9 +861,9 @@ Public Class MailClient
 
             Dim oMailMessage As New MailMessage()
 
-            ' A non-null attachment collection marks the message as having attachments, whatever
-            ' its length.
-            If .Attachements IsNot Nothing Then oMailMessage.hasAttachments = True
+            ' The XML from the agent gives an empty attachment collection where the message has
+            ' none, so only a collection with attachments marks the message.
+            If .Attachements IsNot Nothing AndAlso .Attachements.Count > 0 Then oMailMessage.hasAttachments = True
             If .Envelope.ReplyTo IsNot Nothing Then oMailMessage.replyTo = .Envelope.ReplyTo.ToString
             If .Envelope.Sender IsNot Nothing Then oMailMessage.sender = .Envelope.Sender.ToString
             If .Envelope.From IsNot Nothing Then oMailMessage.from = .Envelope.From.ToString
@@ -909,13 +917,14 @@ Public Class MailClient
             Else
                 ' Names are wrapped in double quotes so a mailbox name with spaces stays one
                 ' command-line argument. Empty values become "0", so the agent always receives
-                ' seven arguments.
-                .sMailBoxName = """" + .sMailBoxName + """"
+                ' seven arguments. A trailing backslash is doubled, so it does not escape the
+                ' closing quote.
+                .sMailBoxName = """" + .sMailBoxName + IIf(.sMailBoxName.EndsWith("\"), "\", "") + """"
             End If
             If String.IsNullOrEmpty(.sMessagePartID_or_sMailBoxName2) Then
                 .sMessagePartID_or_sMailBoxName2 = "0"
             Else
-                .sMessagePartID_or_sMailBoxName2 = """" + .sMessagePartID_or_sMailBoxName2 + """"
+                .sMessagePartID_or_sMailBoxName2 = """" + .sMessagePartID_or_sMailBoxName2 + IIf(.sMessagePartID_or_sMailBoxName2.EndsWith("\"), "\", "") + """"
             End If
         End With
 

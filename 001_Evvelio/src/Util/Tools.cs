@@ -269,17 +269,27 @@ namespace Evvelio.Util
             String hex;
             StringBuilder sb;
             int res;
+            Encoding enc;
+            try
+            {
+                // An unknown code page falls back to Encoding.Default.
+                enc = Encoding.GetEncoding(codePage);
+            }
+            catch (Exception)
+            {
+                enc = Encoding.Default;
+            }
 
             switch (encType)
             {
                 case ENCODE_TYPE.CODED_PRINTABLE:
                     sb = new StringBuilder();
-                    for (int i = 0; i < text.Length; i++)
+                    byte[] bytes = enc.GetBytes(text);
+                    for (int i = 0; i < bytes.Length; i++)
                     {
-                        res = Convert.ToInt32(text[i]);
-                        // Control characters, '=' (61) and anything above '~' are escaped. For
-                        // example, '=' becomes "=3D" and a tab becomes "=09". Characters above 255
-                        // give more than two hex digits.
+                        res = bytes[i];
+                        // Control bytes, '=' (61) and anything above '~' are escaped. For
+                        // example, '=' becomes "=3D" and a tab becomes "=09".
                         if (res < 32 || res == 61 || res > 126)
                         {
                             hex = res.ToString("X").ToUpper();
@@ -292,22 +302,11 @@ namespace Evvelio.Util
                         }
                         else
                         {
-                            sb.Append(text[i]);
+                            sb.Append((char)res);
                         }
                     }
                     return sb.ToString();
                 case ENCODE_TYPE.BASE64:
-                    Encoding enc;
-                    try
-                    {
-                        // An unknown code page falls back to Encoding.Default.
-                        enc = Encoding.GetEncoding(codePage);
-                    }
-                    catch (Exception)
-                    {
-                        enc = Encoding.Default;
-                    }
-
                     string res2 = Convert.ToBase64String(enc.GetBytes(text));
                     return res2;
                 default:

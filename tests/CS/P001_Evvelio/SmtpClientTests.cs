@@ -12,9 +12,9 @@ namespace CSTests.P001_Evvelio
         private static readonly string Received = Path.Combine(MailServers.Folder, "smtp");
 
         /// <summary>
-        /// Sends the test .eml from zoe to bob; returns what the server saved, or null.
+        /// Sends the test .eml (or the given one) from zoe to bob; returns what the server saved, or null.
         /// </summary>
-        private static string Send(int port, string user, string password, ServerInfo.SecurityMode security)
+        private static string Send(int port, string user, string password, ServerInfo.SecurityMode security, string eml = null)
         {
             foreach (string old in Directory.GetFiles(Received))
             {
@@ -24,7 +24,7 @@ namespace CSTests.P001_Evvelio
             to.Add(new Address { MailboxName = "bob", Host = "example.org" });
             SmtpClient smtp = new SmtpClient { Username = user, Password = password };
             smtp.Host = new ServerInfo { Host = "localhost", Port = port, Security = security };
-            smtp.Send(new Address { MailboxName = "zoe", Host = "example.org" }, to, MailServers.Eml("smtp@test"));
+            smtp.Send(new Address { MailboxName = "zoe", Host = "example.org" }, to, eml ?? MailServers.Eml("smtp@test"));
             return File.ReadAllText(Directory.GetFiles(Received)[0]);
         }
 
@@ -40,6 +40,14 @@ namespace CSTests.P001_Evvelio
         public void SendsWithAuthLogin()
         {
             Assert.Contains("Message-ID: <smtp@test>", Send(10126, "user", "secret", ServerInfo.SecurityMode.None));
+        }
+
+        [Fact]
+        public void ALineThatStartsWithADotArrivesAsWritten()
+        {
+            string eml = Path.Combine(Path.GetTempPath(), "evvelio-dots.eml");
+            File.WriteAllText(eml, "From: zoe@example.org\r\nTo: bob@example.org\r\nSubject: Dots\r\n\r\n.signature\r\n.\r\nlast line\r\n");
+            Assert.Contains("\r\n\r\n.signature\r\n.\r\nlast line\r\n", Send(10125, null, null, ServerInfo.SecurityMode.None, eml));
         }
 
         [Fact]

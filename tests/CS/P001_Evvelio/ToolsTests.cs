@@ -30,6 +30,12 @@ namespace CSTests.P001_Evvelio
         }
 
         [Fact]
+        public void QuotedPrintableEscapesTheBytesOfTheCharset()
+        {
+            Assert.Equal("Gr=C3=BC=C3=9Fe =E2=82=AC", Tools.ToQuotedPrintableOrBase64("Grüße €", "utf-8", Tools.ENCODE_TYPE.CODED_PRINTABLE));
+        }
+
+        [Fact]
         public void KeepsMessageSequencesSortedAsRanges()
         {
             MessageSequence sequence = new MessageSequence("5 3 1 2 8 9");

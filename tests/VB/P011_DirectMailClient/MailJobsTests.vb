@@ -140,6 +140,17 @@ Public Class MailJobsTests
         Assert.Contains("Text of Body one", File.ReadAllText(Root & "Temporary\b1@test.local.eml"))
     End Sub
 
+    <Fact>
+    Public Sub ImapMarksOnlyTheMessageWithAnAttachment()
+        Seed("imap9", Mail("n1", "No file"), "From: ann@test.local" & vbLf & "To: bob@test.local" & vbLf & "Subject: One file" & vbLf & "Message-ID: <n2@test.local>" & vbLf & _
+             "MIME-Version: 1.0" & vbLf & "Content-Type: multipart/mixed; boundary=""b""" & vbLf & vbLf & "--b" & vbLf & "Content-Type: text/plain" & vbLf & vbLf & "See it." & vbLf & _
+             "--b" & vbLf & "Content-Type: application/pdf; name=""a.pdf""" & vbLf & vbLf & "PDF" & vbLf & "--b--" & vbLf)
+        Dim inbox As MailFolder = Folder(ImapAccount("imap9"), "INBOX")
+        Ui.Run(Sub() Client().FetchFirstMessagesinfo(inbox))
+        RunOperations()
+        Assert.Equal(New String() {"No file False", "One file True"}, Ui.Run(Function() inbox.allMessages.ConvertAll(Function(m) m.subject & " " & m.hasAttachments).OrderBy(Function(t) t).ToArray()))
+    End Sub
+
     Private Shared Function ServerFlags(ByVal user As String) As Evvelio.Net.Mail.Imap.Flags
         Dim imap As New Evvelio.Net.Mail.Imap.ImapClient(True)
         imap.Host = New Evvelio.Net.Mail.ServerInfo With {.Host = "127.0.0.1", .Port = 10443}

@@ -21,6 +21,27 @@ Public Class MailRulesTests
     End Sub
 
     <Fact>
+    Public Sub AFailedAgentStartIsReportedAndTheNextOperationRuns()
+        Dim m As New MailMessage With {.messageID = "<start1@test.local>", .subject = "Started", .MessageBody = "After a failed start", .dateMsg = Now}
+        Ui.Run(Sub() Client().folders.Inbox.AddMailMessage(m, True, Client(), False))
+        RunOperations()
+        Dim agent As String = Pronto.Strings.Pathes.ProgramFolder() & "\MailAgent.exe"
+        File.Move(agent, agent & ".away")
+        Try
+            Ui.Run(Sub()
+                       Client().DecodeMessage(m, Client().folders.Inbox)
+                       Client().emailOperationsQueue.RunNextOperation(Client())
+                   End Sub)
+        Finally
+            File.Move(agent & ".away", agent)
+        End Try
+        Assert.Contains("LOCALError DECODE_MESSAGE", EventLog())
+        Ui.Run(Sub() Client().DecodeMessage(m, Client().folders.Inbox))
+        RunOperations()
+        Assert.Equal("After a failed start", MailMessage.FromTempXML(Root & "Temporary\", m.messageID).MessageBody.Trim())
+    End Sub
+
+    <Fact>
     Public Sub MimeHelpersSplitAddressesNameContentTypesAndEncodeHeaders()
         Dim list As List(Of clsEmailAddress) = DecodingAndEncodingHelper.SplitEmailLine("""Doe, John"" <jd@x.test>; a@b.c, not an address")
         Assert.Equal(New String() {"Doe, John|jd@x.test", "|a@b.c"}, list.ConvertAll(Function(a) a.DisplayName & "|" & a.EmailAddress).ToArray())

@@ -30,6 +30,14 @@ Public Class EmailClientTests
         Assert.True(Outcome("Operation completed. " & messages.Length & " messages"), "received " & Forget())
     End Sub
 
+    ''' <summary>A message to the POP account with a text part and this text file attached.</summary>
+    Private Shared Function WithFile(ByVal id As String, ByVal subject As String, ByVal fileName As String, ByVal content As String) As String
+        Return "From: ann@test.local" & vbLf & "To: ft2pop@test.local" & vbLf & "Subject: " & subject & vbLf & "Date: Tue, 1 Dec 2020 09:00:00 +0000" & vbLf & _
+               "Message-ID: <" & id & "@test.local>" & vbLf & "MIME-Version: 1.0" & vbLf & "Content-Type: multipart/mixed; boundary=""b""" & vbLf & vbLf & _
+               "--b" & vbLf & "Content-Type: text/plain" & vbLf & vbLf & "See the file." & vbLf & "--b" & vbLf & "Content-Type: text/plain; name=""" & fileName & """" & vbLf & _
+               "Content-Disposition: attachment; filename=""" & fileName & """" & vbLf & vbLf & content & vbLf & "--b--" & vbLf
+    End Function
+
     ''' <summary>Shows the local folder with this message current; the message line has the focus.</summary>
     Private Shared Sub SelectIn(ByVal f As MailFolder, ByVal m As MailMessage)
         Activate()
@@ -188,10 +196,7 @@ Public Class EmailClientTests
     <Fact>
     Public Sub ListTheAttachmentsOfAMessageAndSaveOne()
         Ready()
-        Receive("From: ann@test.local" & vbLf & "To: ft2pop@test.local" & vbLf & "Subject: With a file" & vbLf & "Date: Tue, 1 Dec 2020 09:00:00 +0000" & vbLf & _
-                "Message-ID: <att1@test.local>" & vbLf & "MIME-Version: 1.0" & vbLf & "Content-Type: multipart/mixed; boundary=""b""" & vbLf & vbLf & _
-                "--b" & vbLf & "Content-Type: text/plain" & vbLf & vbLf & "See the file." & vbLf & "--b" & vbLf & _
-                "Content-Type: text/plain; name=""ft2-list.txt""" & vbLf & "Content-Disposition: attachment; filename=""ft2-list.txt""" & vbLf & vbLf & "Milk, bread" & vbLf & "--b--" & vbLf)
+        Receive(WithFile("att1", "With a file", "ft2-list.txt", "Milk, bread"))
         OpenMessage(Folder("Inbox"), MessageIn(Folder("Inbox"), "With a file"))
         Dim view As Form = Dialog("formViewEmail")
         Assert.Equal("ft2-list.txt", Ui.Run(Function() CStr(DirectCast(Cal.Member(view, "lstAttachments"), ListBox).SelectedItem)))
@@ -250,6 +255,24 @@ Public Class EmailClientTests
         Press(f, "btnSend")
         Assert.True(Outcome("Operation completed. 1 of 1 messages"), Forget())
         Assert.Contains("carol@test.local", Sent("Subject: Fw: Answer me"))
+    End Sub
+
+    <Fact>
+    Public Sub ForwardAMessageWithItsAttachment()
+        Ready()
+        Receive(WithFile("fwd1", "Pass it on", "ft2-fwd.txt", "Eggs, flour"))
+        SelectIn(Folder("Inbox"), MessageIn(Folder("Inbox"), "Pass it on"))
+        Forget()
+        Ui.Run(Sub() Cal.Click(EmailForm(), "miForward"))
+        Dim f As Form = Dialog("formNewEmail")
+        Assert.True(Ui.WaitFor(Function() f.Visible AndAlso Shown(f, "txtSubject") = "Fw: Pass it on", 30000), Forget())
+        TypeInto(f, "txtTo", "carol@test.local")
+        TypeInto(f, "txtCc", "")
+        Press(f, "btnSend")
+        Assert.True(Outcome("Operation completed. 1 of 1 messages"), Forget())
+        Dim mail As String = Sent("Subject: Fw: Pass it on")
+        Assert.Contains("ft2-fwd.txt", mail)
+        Assert.Contains(Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("Eggs, flour")), mail)
     End Sub
 
     <Fact>

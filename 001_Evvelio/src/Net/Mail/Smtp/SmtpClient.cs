@@ -169,6 +169,7 @@ namespace Evvelio.Net.Mail.Smtp
 
 
             byte[] buffer = new byte[1024];
+            bool lineStart = true;
             using (FileStream fs = new FileStream(messageFile, FileMode.Open, FileAccess.Read))
             {
                 int read;
@@ -182,7 +183,19 @@ namespace Evvelio.Net.Mail.Smtp
                             break;
                         }
 
-                        stream.Write(buffer, 0, read);
+                        // A dot that starts a line is sent twice, so the server does not
+                        // take it for the end of the data (RFC 5321 4.5.2).
+                        int start = 0;
+                        for (int i = 0; i < read; i++)
+                        {
+                            if (lineStart && buffer[i] == '.')
+                            {
+                                stream.Write(buffer, start, i + 1 - start);
+                                start = i;
+                            }
+                            lineStart = buffer[i] == '\n';
+                        }
+                        stream.Write(buffer, start, read - start);
                     }
                     catch (Exception ex)
                     {
