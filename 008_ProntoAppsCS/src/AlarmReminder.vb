@@ -340,6 +340,7 @@ Public Class AlarmReminder
         UpdListbox_lastUpdateMinute = -1
         Me.Focus()
         LB_Reminders.Focus()
+        ActiveControl = LB_Reminders
         Me.Visible = True
         Me.Show()
     End Sub

@@ -43,6 +43,7 @@ Public Class CategoryList
         Next
         If CLB_Categories.Items.Count > 0 Then CLB_Categories.SelectedIndex = 0
         CLB_Categories.Focus()
+        ActiveControl = CLB_Categories
         MyBase.Show()
     End Sub
 

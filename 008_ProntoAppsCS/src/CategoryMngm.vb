@@ -58,6 +58,7 @@ Public Class CategoryMngm
         Categories = Calendar.sett.GetCategoryList()
         FillList(0)
         LB_Categories.Focus()
+        ActiveControl = LB_Categories
         MyBase.Show()
     End Sub
 

@@ -33,6 +33,7 @@ Public Class CategoryNew
         ' Cleared on every Show so that a name typed earlier is not offered again.
         TB_NewCategory.Text = ""
         TB_NewCategory.Focus()
+        ActiveControl = TB_NewCategory
         MyBase.Show()
     End Sub
 

@@ -79,6 +79,7 @@ Public Class CleanUp
     Public Overloads Sub Show()
         fillcontrols()
         TB_Date.Focus()
+        ActiveControl = TB_Date
         MyBase.Show()
     End Sub
 

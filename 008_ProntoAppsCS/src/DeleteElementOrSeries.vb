@@ -42,6 +42,7 @@ Public Class DeleteElementOrSeries
         mycallback = callback
         mycookie = cookie
         BT_ThisElement.Focus()
+        ActiveControl = BT_ThisElement
         MyBase.Show()
     End Sub
 

@@ -149,6 +149,7 @@ Public Class EditAppointment
         fill_lines(app_edit, RecurrenceText)
 
         TB_Subject.Focus()
+        ActiveControl = TB_Subject
 
         ' Set after fill_lines because filling the end fields runs their TextChanged handlers,
         ' which reset this flag.

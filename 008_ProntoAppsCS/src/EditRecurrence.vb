@@ -118,6 +118,7 @@ Public Class EditRecurrence
 
         Me.Focus()
         Me.LB_Type.Focus()
+        Me.ActiveControl = Me.LB_Type
         MyBase.Show()
     End Sub
 

@@ -82,6 +82,7 @@ Partial Public Class Export
     Overloads Sub Show()
         fillcontrols()
         TB_Date1.Focus()
+        ActiveControl = TB_Date1
         MyBase.Show()
     End Sub
     Private Sub Bt_OK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BT_OK.Click

@@ -42,6 +42,7 @@ Public Class Filter
         CB_HideCategories.Checked = p.HideSpecifiedCategories
         TB_HiddenCategories.Text = p.HiddenCategories
         CB_ShowAll.Focus()
+        ActiveControl = CB_ShowAll
         MyBase.Show()
     End Sub
 

@@ -80,6 +80,7 @@ Public Class Import
     Public Shadows Sub Show()
         fillcontrols()
         CB_Delete.Focus()
+        ActiveControl = CB_Delete
         MyBase.Show()
     End Sub
 

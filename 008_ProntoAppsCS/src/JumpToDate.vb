@@ -32,6 +32,7 @@ Public Class JumpToDate
         TB_Date.Text = Date2Str(InitDate)
         Me.Focus()
         TB_Date.Focus()
+        ActiveControl = TB_Date
         MyBase.Show()
     End Sub
 

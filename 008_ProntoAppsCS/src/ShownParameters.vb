@@ -164,6 +164,7 @@ Public Class ShownParameters
 
     Public Overloads Sub Show()
         LB_Items.Focus()
+        ActiveControl = LB_Items
         MyBase.Show()
     End Sub
 

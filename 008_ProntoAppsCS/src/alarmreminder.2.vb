@@ -104,6 +104,7 @@ Partial Public Class ReminderSettings
     Me.CB_RemindWithSound.Enabled = Me.CB_Remind.Checked
     Me.Focus()
     Me.CB_Remind.Focus()
+    Me.ActiveControl = Me.CB_Remind
     MyBase.Show()
   End Sub
 

@@ -33,6 +33,7 @@ Public Class Find
         CB_backwards.Checked = p.backw
         Focus()
         TB_SearchFor.Focus()
+        ActiveControl = TB_SearchFor
         MyBase.Show()
     End Sub
 

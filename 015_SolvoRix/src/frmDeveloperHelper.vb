@@ -187,7 +187,7 @@ Public Class frmDeveloperHelper
 		Me.ATMacro_Cancel()
 	End Sub
 
-	Private Sub CB_Start_CheckStateChanged(ByVal sender As Object, ByVal e As EventArgs) Handles CB_Start.CheckStateChanged
+	Private Sub CB_Start_CheckStateChanged(ByVal sender As Object, ByVal e As EventArgs) Handles CB_Start.CheckedChanged
 
 		Try
 
@@ -246,7 +246,7 @@ Public Class frmDeveloperHelper
 	''' Mirrors the Start handler, so the log file is open only while both Start and LogFile are
 	''' checked, whichever box changes last.
 	''' </summary>
-	Private Sub CB_Dump_AT_CheckStateChanged(ByVal sender As Object, ByVal e As EventArgs) Handles CB_LogFile.CheckStateChanged
+	Private Sub CB_Dump_AT_CheckStateChanged(ByVal sender As Object, ByVal e As EventArgs) Handles CB_LogFile.CheckedChanged
 
 		Try
 

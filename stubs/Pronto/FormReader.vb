@@ -47,6 +47,7 @@ Namespace Pronto
             If ctl IsNot m_Form Then
                 AddHandler ctl.GotFocus, AddressOf Control_GotFocus
                 AddHandler ctl.KeyDown, AddressOf Control_KeyDown
+                If TypeOf ctl Is ListBox Then AddHandler DirectCast(ctl, ListBox).SelectedIndexChanged, AddressOf List_SelectedIndexChanged
             End If
             AddHandler ctl.ControlAdded, AddressOf Control_ControlAdded
             For Each child As Control In ctl.Controls
@@ -60,6 +61,12 @@ Namespace Pronto
 
         Private Sub Control_GotFocus(ByVal sender As Object, ByVal e As EventArgs)
             Announce(DirectCast(sender, Control))
+        End Sub
+
+        ''' <summary>A focused list is read again when its selection moves (by the keys or by the app).</summary>
+        Private Sub List_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+            Dim lb As ListBox = DirectCast(sender, ListBox)
+            If lb.Focused AndAlso lb.SelectedIndex >= 0 Then Announce(lb)
         End Sub
 
         Private Sub Control_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)

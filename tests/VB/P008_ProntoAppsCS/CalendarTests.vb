@@ -313,6 +313,7 @@ Public Class CalendarTests
                    reminder = DirectCast(Cal.Member(Cal.Form(), "AlarmReminder"), Form)
                End Sub)
         Assert.True(Ui.WaitFor(Function() reminder.Visible, 15000), "reminder shown")
+        Assert.Contains("Call Anna in", Ui.TakeOutput())
         Ui.Run(Sub()
                    Dim list As ListBox = DirectCast(Cal.Member(reminder, "LB_Reminders"), ListBox)
                    Assert.Contains("Call Anna in", list.Items(0).ToString())
@@ -346,6 +347,25 @@ Public Class CalendarTests
         Ui.Answer("Yes")
         Assert.True(Ui.WaitFor(Function() Cal.Items().Count = 1))
         Assert.True(Ui.WaitFor(Function() Ui.TakeOutput().Contains("1 appointments and 1 series deleted.")))
+    End Sub
+
+    ''' <summary>A dialog opens with the field its code focuses, and reads it (the first button took the focus under Mono).</summary>
+    <Fact>
+    Public Sub DialogsOpenOnTheFieldTheyFocus()
+        Ui.Run(Sub() Cal.Reset())
+        Ui.Open("Calendar")
+        Ui.Run(Sub() Cal.JumpTo(Day1))
+        Ui.TakeOutput()
+        For Each s As String In {"MI_JumpTo frmInputDate TB_Date", "MI_NewAppointment frmEdit TB_Subject", "MI_Find frmFind TB_SearchFor"}
+            Dim item() As String = s.Split(" "c)
+            Ui.Run(Sub()
+                       Cal.Click(Cal.Form(), item(0))
+                       Dim dialog As Form = DirectCast(Cal.Member(Cal.Form(), item(1)), Form)
+                       Assert.Same(Cal.Member(dialog, item(2)), dialog.ActiveControl)
+                       Cal.Click(dialog, "BT_Cancel")
+                   End Sub)
+        Next
+        Assert.Contains("speech: date: " & Pronto.DateTime.Date2Str(Day1), Ui.TakeOutput())
     End Sub
 
     <Fact>

@@ -100,4 +100,24 @@ Public Class PhoneTests
                End Sub)
     End Sub
 
+    ''' <summary>The AT console's macro (its settings default to start and log) writes what it sends and gets to the card's log.</summary>
+    <Fact>
+    Public Sub ATConsoleMacroWritesTheLog()
+        Dim log As String = Pronto.Strings.Pathes.StorageCard & "\Pronto_Phone_Log_ATCommands.txt"
+        IO.File.Delete(log)
+        Pronto.FormReader.WriteUserData("PHONE_ATCOMMAND_MACRO.XML", "ATCommands_Macro", "Text_ATCommand_0", "AT+CBC")
+        Pronto.FormReader.WriteUserData("PHONE_ATCOMMAND_MACRO.XML", "ATCommands_Macro", "WaitTime_Response_ATCommand_0", "500")
+        ' the name the macro checks for; the device's file system does not tell the two spellings apart
+        IO.File.Copy(Pronto.Strings.Pathes.User() & "\PHONE_ATCOMMAND_MACRO.XML", Pronto.Strings.Pathes.User() & "\Phone_ATCommand_Macro.xml", True)
+        Modem.Connected()
+        Ui.Run(Sub()
+                   PhoneModem.Part(Of MenuItem)(Modem.Phone, "MI_Status").PerformClick()
+                   PhoneModem.Part(Of MenuItem)(PhoneModem.Part(Of Form)(Modem.Phone, "objfrmDevelopHelper"), "MI_StartATMacro").PerformClick()
+               End Sub)
+        ' The macro ends after its last command's wait and closes the log.
+        Assert.True(Ui.WaitFor(Function() IO.File.Exists(log) AndAlso IO.File.ReadAllText(log).Contains("Log End")), "log")
+        Assert.Contains("Out_Start AT+CBC", IO.File.ReadAllText(log))
+        Assert.Contains("+CBC: 0,85", IO.File.ReadAllText(log))
+    End Sub
+
 End Class
