@@ -91,14 +91,22 @@ Public Class clsConnectionTCP
 End Class
 
 ''' <summary>
-''' ActiveSync gives the PC an address (192.168.55.100 by default) and the link is TCP to it.
+''' ActiveSync gives the PC an address (192.168.55.100 by default) and the link is TCP to it. The
+''' machine's setting PRONTO_ACTIVESYNC ("host:port", environment, as for ProntoLib's RemoteBraille)
+''' names the PC's host instead, e.g. this machine; the port stays the user's.
 ''' </summary>
 Public Class clsConnectionActiveSync
     Inherits clsConnectionTCP
 
     Public Sub New(ByVal ip As String, ByVal port As Integer)
-        MyBase.New(ip, port)
+        MyBase.New(Host(ip), port)
     End Sub
+
+    Private Shared Function Host(ByVal ip As String) As String
+        Dim s As String = Environment.GetEnvironmentVariable("PRONTO_ACTIVESYNC")
+        If String.IsNullOrEmpty(s) Then Return ip
+        Return s.Split(":"c)(0)
+    End Function
 
 End Class
 

@@ -103,7 +103,8 @@ Public Class PDUSMSCoding
     End Function
 
     ''' <summary>
-    ''' Decodes a PDU read from the phone: number (with "+" when international), date "YY,MM,dd,HH,mm,ss"
+    ''' Decodes a PDU read from the phone: number (its digits, also when international: a reply puts the
+    ''' setting PHONENOPREFIX in front), date "YY,MM,dd,HH,mm,ss"
     ''' (empty for a stored outgoing SMS), text (GSM codes in 7-bit), coding, True for a received SMS,
     ''' and for a part of a concatenated SMS its reference, number of parts and part number.
     ''' </summary>
@@ -123,7 +124,6 @@ Public Class PDUSMSCoding
             strNumber = TransformSpecialSMSCharStringToPCCharString(UnpackSeptets(bytPDU, intPos + 2, 0, intAddressLength * 4 \ 7))
         Else
             strNumber = SwapSemiOctets(BitConverter.ToString(bytPDU, intPos + 2, intAddressOctets).Replace("-", "")).Substring(0, intAddressLength)
-            If (intAddressType And &H70) = &H10 Then strNumber = "+" & strNumber
         End If
         intPos += 2 + intAddressOctets + 1                      ' address and protocol identifier
         Dim intDCS As Integer = bytPDU(intPos)

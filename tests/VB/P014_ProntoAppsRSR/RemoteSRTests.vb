@@ -122,4 +122,27 @@ Public Class RemoteSRTests
         Assert.True(Ui.Run(Function() DirectCast(Member(RsrForm(), "MIConnect"), MenuItem).Enabled))
     End Sub
 
+    ''' <summary>ActiveSync reaches the host of the machine's setting PRONTO_ACTIVESYNC at the port the user set.</summary>
+    <Fact>
+    Public Sub ConnectsOverActiveSyncToTheHostOfTheSetting()
+        Dim before As String = Environment.GetEnvironmentVariable("PRONTO_ACTIVESYNC")
+        Environment.SetEnvironmentVariable("PRONTO_ACTIVESYNC", "127.0.0.1:45312")
+        Try
+            Ui.Open("Remote Screen Reader")
+            Ui.Run(Sub()
+                       Click(RsrForm(), "MIConnectionSettings")
+                       Dim dlg As Object = Member(RsrForm(), "formConnectionSettings")
+                       DirectCast(Member(dlg, "lstConnectionType"), ListBox).SelectedIndex = 0
+                       DirectCast(Member(dlg, "txtPort"), Control).Text = RsrPeer.Port.ToString()
+                       Click(dlg, "btnOK")
+                       Click(RsrForm(), "MIConnect")
+                   End Sub)
+            Peer.Expect("connected")
+            Peer.Expect("speech params")
+            Disconnect(Peer)
+        Finally
+            Environment.SetEnvironmentVariable("PRONTO_ACTIVESYNC", before)
+        End Try
+    End Sub
+
 End Class

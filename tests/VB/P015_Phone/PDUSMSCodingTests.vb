@@ -57,7 +57,7 @@ Public Class PDUSMSCodingTests
         Dim pdu As String = Codec.CodeOutgoingPDUConcatenatedSMS("+491701234567", "second part", 0, 42, 3, 2)
         Assert.StartsWith("0051000C919471103254760000AA12" & "0500032A0302", pdu)
         Dim d As Decoded = Decode(pdu)
-        Assert.Equal({"+491701234567", "second part", "42"}, {d.Number, d.Text, d.ID})
+        Assert.Equal({"491701234567", "second part", "42"}, {d.Number, d.Text, d.ID})
         Assert.Equal({3, 2}, {d.Parts, d.Part})
         d = Decode(Codec.CodeOutgoingPDUConcatenatedSMS("+491701234567", "Привет", 8, 42, 2, 1))
         Assert.Equal({"Привет", "42"}, {d.Text, d.ID})

@@ -65,9 +65,9 @@ Public Class SMSTests
         Assert.True(Ui.WaitFor(Function()
                                    PhoneModem.Part(Of MenuItem)(Modem.Phone, "MI_ShowReadSMSDialog").PerformClick()
                                    list = PhoneModem.Part(Of ListBox)(Dialog("objfrmSMS"), "SMSPhoneNoListBox")
-                                   Return list.Items.Contains("+4930123456")
+                                   Return list.Items.Contains("4930123456")
                                End Function))
-        Assert.Equal("Dinner at 8?", TextOf(list, "+4930123456"))
+        Assert.Equal("Dinner at 8?", TextOf(list, "4930123456"))
         ' Read by its own index (not the first cell's): deleting it empties its cell.
         Modem.Click(Dialog("objfrmSMS"), "ClearButton")
         Assert.True(Ui.WaitFor(Function() Not Modem.State().Any(Function(l) l.Contains("+4930123456"))))
@@ -78,20 +78,33 @@ Public Class SMSTests
     Public Sub ReadsTheListAndOneMessageIn7BitAndUCS2()
         Modem.Tell("store +4930111111 Grüße aus Köln")
         Modem.Tell("store +4930222222 Привет, мир")
-        Dim list As ListBox = ReadAll("+4930222222")
-        Assert.Contains("+4930111111", list.Items.Cast(Of String)())
-        Assert.Equal("Grüße aus Köln", TextOf(list, "+4930111111"))
-        Assert.Equal("Привет, мир", TextOf(list, "+4930222222"))
+        Dim list As ListBox = ReadAll("4930222222")
+        Assert.Contains("4930111111", list.Items.Cast(Of String)())
+        Assert.Equal("Grüße aus Köln", TextOf(list, "4930111111"))
+        Assert.Equal("Привет, мир", TextOf(list, "4930222222"))
     End Sub
 
     <Fact>
     Public Sub DeletesOneMessage()
         Modem.Tell("store +4930333333 delete me")
-        Dim list As ListBox = ReadAll("+4930333333")
-        TextOf(list, "+4930333333")
+        Dim list As ListBox = ReadAll("4930333333")
+        TextOf(list, "4930333333")
         Modem.Click(Dialog("objfrmSMS"), "ClearButton")
-        Assert.True(Ui.WaitFor(Function() Not list.Items.Contains("+4930333333")))
+        Assert.True(Ui.WaitFor(Function() Not list.Items.Contains("4930333333")))
         Assert.DoesNotContain(Modem.State(), Function(l) l.Contains("+4930333333"))
+    End Sub
+
+    ''' <summary>A reply goes to the sender's digits behind the prefix setting PHONENOPREFIX ("00").</summary>
+    <Fact>
+    Public Sub RepliesToAnInternationalSender()
+        Modem.Tell("store +491709998877 Call me back")
+        Dim list As ListBox = ReadAll("491709998877")
+        TextOf(list, "491709998877")
+        Ui.Run(Sub() PhoneModem.Part(Of TextBox)(Dialog("objfrmSMS"), "SMSTextTextBox").Text = "On my way")
+        Modem.Click(Dialog("objfrmSMS"), "SendButton")
+        Assert.Equal("00491709998877", Ui.Run(Function() PhoneModem.Part(Of TextBox)(Dialog("objfrmSendSMS"), "TextBoxPhoneNo").Text))
+        Modem.Click(Dialog("objfrmSendSMS"), "OKButton")
+        Assert.True(Ui.WaitFor(Function() Modem.State().Contains("sent 00491709998877 1 On my way"), 20000))
     End Sub
 
 End Class
