@@ -301,11 +301,11 @@ Partial Public Class Utilities
     (ByVal KeyHandle As IntPtr, ByVal Index As Integer, ByVal ValueName As String, _
     ByRef ValBufSize As Integer, ByRef Reserved As Integer, ByRef DataType As Integer, _
     ByRef Data As Int16, ByRef DataBufSize As Integer) As Integer
-    Private Declare Function RegSetValueExW Lib "coredll.dll" _
+    Private Declare Unicode Function RegSetValueExW Lib "coredll.dll" _
     (ByVal KeyHandle As IntPtr, ByVal ValueName As String, ByVal Reserved As Integer, _
     ByVal DataType As Integer, ByVal DataBytes() As Char, _
     ByVal DataBufSize As Integer) As Integer
-    Private Declare Function RegQueryValueEx Lib "CoreDLL.DLL" ( _
+    Private Declare Unicode Function RegQueryValueEx Lib "CoreDLL.DLL" ( _
         ByVal KeyHandle As IntPtr, ByVal ValueName As String, _
         ByRef Reserved As Integer, ByRef Type As Integer, _
         ByVal Data() As Char, ByRef DataLen As Integer) As Integer
@@ -470,7 +470,7 @@ Partial Public Class Utilities
 
     Private Shared USER_DIR As String = "\Flashdisk\User"
     Private Const PRONTO_DIR As String = "\Flashdisk\Pronto"
-    Private Const LICENSE_DIR As String = "\FlashDisk\Pronto\Licenses"
+    Private Const LICENSE_DIR As String = "\Flashdisk\Pronto\Licenses"
 
     Public Shared Sub StartActiveSync(ByVal ConnectionMode As ActiveSyncConnectionMode, _
         Optional ByVal RFCChannel As Integer = 0)

@@ -1,6 +1,7 @@
 /* Stand-in for coredll's window messages: PostMessage, SendMessage (also WM_COPYDATA), GetMessage,
- * PeekMessage, TranslateMessage, DispatchMessage, IsWindow, DestroyWindow, SetWindowPos and
- * RegisterWindowMessage. Messages are really delivered, within a process and between processes.
+ * PeekMessage, TranslateMessage, DispatchMessage, IsWindow, DestroyWindow, SetWindowPos,
+ * RegisterWindowMessage, GetWindowThreadProcessId and GetForegroundWindow. Messages are really
+ * delivered, within a process and between processes.
  * A window handle is (pid << 8) | n, so it names its process. Each process binds a datagram socket
  * /tmp/ntwm/<pid>; a message for a window of another process goes there, that process's listener
  * thread queues it for the window's thread, and the answer to a SendMessage comes back the same way.
@@ -48,7 +49,7 @@ typedef struct item {
     COPYDATASTRUCT cds;         /* WM_COPYDATA from another process: the copied block */
 } item;
 struct tq { pthread_cond_t cond; item *head; };
-typedef struct { intptr_t hwnd; tq *q; wndproc_t proc; int notice; } win;
+typedef struct { intptr_t hwnd; tq *q; wndproc_t proc; int notice, tid; } win;
 
 enum { POST = 1, SEND, REPLY, QUERY };
 typedef struct { int32_t kind, pid, msg; uint32_t id, dwData, cbData; intptr_t hwnd, w, l, result; } pkt;
@@ -281,7 +282,7 @@ intptr_t CreateMessageWindow(wndproc_t proc, int notice)
         if (!wins[n].hwnd) {
             lastslot = n;
             hwnd = ((intptr_t)getpid() << 8) | n;
-            wins[n] = (win){ hwnd, thisq(), proc, notice };
+            wins[n] = (win){ hwnd, thisq(), proc, notice, gettid() };
         }
     }
     pthread_mutex_unlock(&mx);
@@ -435,6 +436,21 @@ intptr_t DispatchMessage(MSG *m)
 }
 
 int TranslateMessage(MSG *m) { return 1; }
+
+/* The thread that created a window of this process, and the process its handle names. */
+int GetWindowThreadProcessId(intptr_t hwnd, int32_t *pid)
+{
+    hwnd = (int32_t)hwnd;
+    pthread_mutex_lock(&mx);
+    win *w = find(hwnd);
+    int tid = w ? w->tid : 0;
+    pthread_mutex_unlock(&mx);
+    if (w && pid) *pid = pidof(hwnd);
+    return tid;
+}
+
+/* The windows here are message windows, which are never in front: no foreground window is known. */
+intptr_t GetForegroundWindow(void) { return 0; }
 
 int SetWindowPos(intptr_t hwnd, intptr_t after, int x, int y, int cx, int cy, int flags) { return 1; }
 

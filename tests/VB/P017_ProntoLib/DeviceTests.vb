@@ -55,6 +55,34 @@ Public Class DeviceTests
         info.ProductID = "PRONTO"
         Assert.False(Utilities.VerifyLicense(info))
     End Sub
+
+    <Fact>
+    Public Sub LicencesFolderIsMadeInTheProgramFolder()
+        Try
+            Assert.Equal(Pronto.Strings.Pathes.ProgramFolder() & "\Licenses", Utilities.GetLicensesDirectory())
+        Finally
+            ' a second spelling of the device folder would take the start's new files from then on
+            If IO.Directory.GetDirectories("/").Contains("/FlashDisk") Then IO.Directory.Delete("/FlashDisk", True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RegistryValuesAreSharedWithTheFrameworksRegistry()
+        Const Key As String = "ControlPanel\P017"
+        Ui.Run(Sub()
+                   Dim u As New Utilities()
+                   Dim type As Integer
+                   u.RegWriteValue("HKEY_CURRENT_USER\" & Key, "Greeting", "Grüße & <more>")
+                   Assert.Equal("Grüße & <more>", u.RegReadValue("HKEY_CURRENT_USER\" & Key, "Greeting", type))
+                   Using k As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(Key, True)
+                       Assert.Equal("Grüße & <more>", k.GetValue("Greeting"))
+                       k.SetValue("Greeting", "Hallo")
+                   End Using
+                   Assert.Equal("Hallo", u.RegReadValue("HKEY_CURRENT_USER\" & Key, "Greeting", type))
+                   Assert.Equal(1, type)
+                   u.Dispose()
+               End Sub)
+    End Sub
 End Class
 
 Public Class Mp3PlayerTests
