@@ -18,6 +18,9 @@ Namespace Pronto
         ''' <summary>Every AppManager that registered a menu item, in the order of registration.</summary>
         Public Shared ReadOnly Registered As New List(Of AppManager)
 
+        ''' <summary>Every AppManager made, so that the shell can hand device keys and files to every app.</summary>
+        Public Shared ReadOnly Instances As New List(Of AppManager)
+
         Public ReadOnly Owner As Form
         Public ReadOnly MenuItems As New List(Of MenuItem)
 
@@ -32,6 +35,7 @@ Namespace Pronto
 
         Public Sub New(ByVal owner As Form)
             Me.Owner = owner
+            Instances.Add(Me)
         End Sub
 
         Public Function AddMenuItem(ByVal text As String, ByVal section As MenuSection, ByVal priority As Integer) As MenuItem

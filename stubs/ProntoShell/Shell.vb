@@ -1,6 +1,8 @@
 ' Stand-in for the notetaker's shell program, the start of the suite: it prepares the device folders,
 ' calls every part's Loader.load(), lists the registered menu items in a window and raises
-' On_MenuItemClick of the AppManager that owns the picked item (or the item named by --open <text>).
+' On_MenuItemClick of the AppManager that owns the picked item (or the item named by --open <text>). It
+' hands the device keys typed below the list to the apps, offers a file to them (--offer <file>) and hands
+' another instance's mailto line to the e-mail client (--mailto <line>).
 Imports System.IO
 Imports System.Reflection
 
@@ -24,10 +26,12 @@ Public Class Shell
         LoadParts()
         Dim shell As New Shell
         For i As Integer = 0 To args.Length - 2
-            If args(i) = "--open" Then
-                Dim name As String = args(i + 1)
-                AddHandler shell.Shown, Sub() Open(name)
-            End If
+            Dim arg As String = args(i + 1)
+            Select Case args(i)
+                Case "--open" : AddHandler shell.Shown, Sub() Open(arg)
+                Case "--offer" : AddHandler shell.Shown, Sub() Offer(arg)
+                Case "--mailto" : AddHandler shell.Shown, Sub() Pronto.Applications.EmailClient.Mailto(arg)
+            End Select
         Next
         Application.Run(shell)
     End Sub
@@ -145,12 +149,29 @@ Public Class Shell
         AddHandler Tree.KeyDown, Sub(s, e) If e.KeyCode = Keys.Enter AndAlso Tree.SelectedNode IsNot Nothing Then Pick(Tree.SelectedNode)
     End Sub
 
-    ''' <summary>Hands device keys to the FormReaders of the forms that are shown.</summary>
+    ''' <summary>Hands device keys to the apps' global key handlers and, unless one consumes them, to the
+    ''' FormReaders of the forms that are shown.</summary>
     Public Shared Sub DeviceKeys(ByVal keys As String)
+        Dim consumed As Boolean
+        For Each m As Pronto.AppManager In Pronto.AppManager.Instances.ToArray()
+            If Not m.Owner.IsDisposed Then m.GlobalKey(New Pronto.Keyboard.clsDeviceKeys(keys), consumed)
+            If consumed Then Return
+        Next
         For Each fr As Pronto.FormReader In Pronto.FormReader.Instances.ToArray()
             If fr.Form.Visible Then fr.DeviceKey(New Pronto.Keyboard.clsDeviceKeys(keys))
         Next
     End Sub
+
+    ''' <summary>Offers a file (by its full name) to the apps until one takes it.</summary>
+    Public Shared Function Offer(ByVal file As String) As Boolean
+        Dim consumed As Boolean
+        For Each m As Pronto.AppManager In Pronto.AppManager.Instances.ToArray()
+            If Not m.Owner.IsDisposed Then m.FileOffered(New FileInfo(file).FullName, consumed)
+            If consumed Then Return True
+        Next
+        Console.WriteLine("shell: no app takes " & file)
+        Return False
+    End Function
 
     Private Shared Function NodeOf(ByVal owner As Pronto.AppManager, ByVal mi As MenuItem) As TreeNode
         Console.WriteLine("shell: menu item " & mi.Text)

@@ -56,12 +56,7 @@ Public Class BrailleDisplayTests
                 Dim dots() As Byte = Enumerable.Range(1, 40).Select(Function(i) CByte(2 * i)).ToArray()
                 host.Send(New Byte() {&H1B, 1}.Concat(dots).ToArray())
                 Assert.True(Ui.WaitFor(Function() ProntoLib.I2C.ReadPICBuffer(1, 40).SequenceEqual(dots)))
-                Dim owner As Pronto.AppManager = Pronto.AppManager.Registered.Find(Function(m) m.Owner Is Form())
-                Dim consumed As Boolean
-                Assert.True(Ui.Run(Function()
-                                       owner.GlobalKey(New Pronto.Keyboard.clsDeviceKeys("B13"), consumed)
-                                       Return consumed
-                                   End Function))
+                Ui.Run(Sub() ProntoShell.Shell.DeviceKeys("B13"))
                 Assert.StartsWith("B13|", Listed())
             Finally
                 Click("MI_Stop")

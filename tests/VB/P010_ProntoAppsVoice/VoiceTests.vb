@@ -97,17 +97,8 @@ Public Class VoiceTests
         Try
             OpenFree(1500)
             Dim plays As Func(Of Integer) = CountPlays()
-            Dim owner As Pronto.AppManager = Pronto.AppManager.Registered.Find(Function(m) m.Owner Is Form())
-            Assert.False(Ui.Run(Function()
-                                    Dim consumed As Boolean
-                                    owner.FileOffered(Path.ChangeExtension(offered, ".mp3"), consumed)
-                                    Return consumed
-                                End Function))
-            Assert.True(Ui.Run(Function()
-                                   Dim consumed As Boolean
-                                   owner.FileOffered(offered, consumed)
-                                   Return consumed
-                               End Function))
+            Assert.False(Ui.Run(Function() ProntoShell.Shell.Offer(Path.ChangeExtension(offered, ".mp3"))))
+            Assert.True(Ui.Run(Function() ProntoShell.Shell.Offer(offered)))
             Assert.Equal("VoiceOffered.wav", Selected())
             Assert.True(Ui.WaitFor(Function() Status() = "free"))
             Assert.Equal(1, plays())
