@@ -98,7 +98,8 @@ Namespace Pronto
                     End If
                 Next
             End If
-            If best IsNot Nothing Then Return best.Text
+            ' a label's mnemonic "&" is not read ("&&" is one "&")
+            If best IsNot Nothing Then Return If(best.UseMnemonic, System.Text.RegularExpressions.Regex.Replace(best.Text, "&(.?)", "$1"), best.Text)
             Return ""
         End Function
 

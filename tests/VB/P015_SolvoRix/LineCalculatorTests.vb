@@ -164,9 +164,12 @@ Public Class LineCalculatorTests
         End Try
     End Sub
 
-    ''' <summary>Sets decimals and comma output in the options dialog and confirms it.</summary>
+    ''' <summary>Sets decimals and comma output in the options dialog and confirms it; the dialog reads its
+    ''' first field with its label (without the label's mnemonic).</summary>
     Private Sub SetOptions(ByVal decimals As Integer, ByVal comma As Boolean)
+        Ui.TakeOutput()
         Click("MI_settings")
+        Assert.Contains("speech: decimal places ", Ui.TakeOutput())
         Ui.Run(Sub()
                    Dim dlg As Form = Application.OpenForms.Cast(Of Form).First(Function(f) f.Name = "frmLineCalculatorSettings")
                    DirectCast(dlg.Controls("PostDecimalPositionsNumericUpDown"), NumericUpDown).Value = decimals
