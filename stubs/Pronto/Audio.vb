@@ -14,8 +14,6 @@ Namespace Pronto.Audio
 
     Public Enum enPriority
         pr_low
-        pr_normal
-        pr_high
         PT_0_NOTIFY
     End Enum
 
@@ -62,9 +60,6 @@ Namespace Pronto.Audio
         Public Sub speak(ByVal text As String, Optional ByVal notifications As SpeechNotifications = Nothing, Optional ByVal queued As Boolean = False)
             Output.Speech(text)
             If notifications IsNot Nothing Then notifications.Spoken()
-        End Sub
-
-        Public Sub ShutUp()
         End Sub
 
     End Class

@@ -75,10 +75,7 @@ Namespace Pronto.Applications.Connection
     ''' has no address book with e-mail addresses, so the picker offers none.</summary>
     Public Class AppConnectionContactData
 
-        Public Shared Receiver As Del_ContactData
-
         Public Shared Sub RegisterContactData(ByVal receiver As Del_ContactData)
-            AppConnectionContactData.Receiver = receiver
         End Sub
 
         Public Shared Sub ContactData(ByVal field As String, ByVal filter As String, ByVal typ As Integer, ByRef intProcessState As Integer)

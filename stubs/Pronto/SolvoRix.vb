@@ -54,13 +54,11 @@ Namespace Pronto.Applications.Connection
     ''' <summary>Dials (or opens the call or SMS dialog for) a number: number, shown name, dial type, returned state.</summary>
     Public Delegate Sub Del_Dial(ByVal strDialTo As String, ByVal strShow As String, ByVal DialTyp As Integer, ByRef intProcessState As Integer)
 
-    ''' <summary>The shell's dial service: the phone app registers how it dials, other apps dial through it.</summary>
+    ''' <summary>The shell's dial service: the phone app registers how it dials, for other apps to dial through
+    ''' it; no app here dials through it.</summary>
     Public Class AppConnectionDial
 
-        Public Shared Dial As Del_Dial
-
         Public Shared Sub RegisterDial(ByVal dialer As Del_Dial)
-            Dial = dialer
         End Sub
 
     End Class

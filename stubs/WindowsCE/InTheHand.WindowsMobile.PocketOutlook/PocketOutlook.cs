@@ -12,7 +12,7 @@ namespace InTheHand.WindowsMobile.PocketOutlook
 
     public enum Sensitivity { Normal = 0, Private = 2 }
 
-    public enum MeetingStatus { NotMeeting = 0, Meeting = 1 }
+    public enum MeetingStatus { Meeting = 1 }
 
     /// <summary>The store's identity of an item: ordered, and equal for the same item.</summary>
     public sealed class ItemId : IComparable
@@ -60,11 +60,10 @@ namespace InTheHand.WindowsMobile.PocketOutlook
         public static PimItem FromItemId(ItemId itemId) { return Store.Find(itemId); }
     }
 
-    public class OutlookSession : IDisposable
+    public class OutlookSession
     {
         private readonly AppointmentFolder appointments = new AppointmentFolder();
         public AppointmentFolder Appointments { get { return appointments; } }
-        public void Dispose() { }
     }
 
     public class AppointmentFolder

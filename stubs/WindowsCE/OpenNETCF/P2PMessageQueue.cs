@@ -30,7 +30,7 @@ namespace OpenNETCF.WindowsCE.Messaging
         public bool IsAlert { get; set; }
     }
 
-    public class P2PMessageQueue : IDisposable
+    public class P2PMessageQueue
     {
         public const int InfiniteTimeout = -1;
         const int PollMs = 10;
@@ -55,8 +55,6 @@ namespace OpenNETCF.WindowsCE.Messaging
             }
         }
 
-        public P2PMessageQueue(bool readAccess) : this(readAccess, null, 4096, 0) { }
-        public P2PMessageQueue(bool readAccess, string name) : this(readAccess, name, 4096, 0) { }
         public P2PMessageQueue(bool readAccess, string name, int maxMessageLength, int maxMessages)
         {
             bool created;
@@ -94,10 +92,6 @@ namespace OpenNETCF.WindowsCE.Messaging
         public string QueueName { get; private set; }
         public IntPtr Handle { get; private set; }
         public bool CreatedNew { get; private set; }
-        public bool CanRead { get { return readAccess; } }
-        public bool CanWrite { get { return !readAccess; } }
-        public int MaxMessageLength { get { return maxMessageLength; } }
-        public int MaxMessagesAllowed { get { return maxMessages; } }
 
         string[] Pending()
         {
@@ -111,8 +105,6 @@ namespace OpenNETCF.WindowsCE.Messaging
         {
             get { try { return Directory.GetFiles(Path.Combine(dir, "readers")).Length; } catch (IOException) { return 0; } }
         }
-
-        public int CurrentWriters { get { return 0; } }
 
         /// Raised on a background thread while a reader's queue holds messages.
         public event EventHandler DataOnQueueChanged
@@ -156,7 +148,6 @@ namespace OpenNETCF.WindowsCE.Messaging
         static long seq;
 
         public ReadWriteResult Send(Message msg) { return Send(msg, InfiniteTimeout); }
-        public ReadWriteResult Send(Message msg, TimeSpan timeout) { return Send(msg, (int)timeout.TotalMilliseconds); }
         public ReadWriteResult Send(Message msg, int timeoutMs)
         {
             if (closed) return ReadWriteResult.InvalidHandle;
@@ -211,7 +202,5 @@ namespace OpenNETCF.WindowsCE.Messaging
             closed = true;
             if (readerMark != null) try { File.Delete(readerMark); } catch (IOException) { }
         }
-
-        public void Dispose() { Close(); }
     }
 }

@@ -84,7 +84,6 @@ namespace OpenNETCF.Net.NetworkInformation
 
         public WirelessNetworkInterface AssociatedAdapter { get { return m_Adapter; } }
         public int Count { get { return m_List.Count; } }
-        public AccessPoint this[int index] { get { return m_List[index]; } }
         public IEnumerator GetEnumerator() { return m_List.ToArray().GetEnumerator(); }
 
         public void Refresh()

@@ -6,7 +6,6 @@ namespace nsoftware.IPWorks
 {
     public class Htmlmailer
     {
-        public Htmlmailer() { }
         public Htmlmailer(string runtimeLicense) { }
 
         public string MessageHTML { get; set; }

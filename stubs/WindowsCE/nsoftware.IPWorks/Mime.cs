@@ -11,7 +11,7 @@ using MimeKit.Encodings;
 
 namespace nsoftware.IPWorks
 {
-    public enum MimePartEncodings { pe7Bit, peQuotedPrintable, peBase64, pe8Bit, peBinary, peUUEncode }
+    public enum MimePartEncodings { pe7Bit, peQuotedPrintable, peBase64, pe8Bit }
 
     /// <summary>A property indexed by part number (IPWorks' PartXxx(i)).</summary>
     public class PartProperty<T>
@@ -39,7 +39,6 @@ namespace nsoftware.IPWorks
         private List<Part> parts = new List<Part>();
         private bool includeHeaders;
 
-        public Mime() { }
         public Mime(string runtimeLicense) { }
 
         /// <summary>The message body, or the file that DecodeFromFile reads and EncodeToFile writes.</summary>

@@ -1,17 +1,15 @@
 // Stand-in for nsoftware IPWorks' Netcode component, of which the mail client only uses
 // quoted-printable encoding (DecodedData -> EncodedData), handing on to MimeKit's encoder. The
 // characters of DecodedData are taken as bytes of the default code page.
-using System;
 using System.Text;
 using MimeKit.Encodings;
 
 namespace nsoftware.IPWorks
 {
-    public enum NetcodeFormats { fmtUUEncode, fmtBase64, fmtQP, fmtURL }
+    public enum NetcodeFormats { fmtQP }
 
     public class Netcode
     {
-        public Netcode() { }
         public Netcode(string runtimeLicense) { }
 
         public string DecodedData { get; set; }
@@ -21,10 +19,7 @@ namespace nsoftware.IPWorks
         public void EncodeToString()
         {
             byte[] data = Encoding.Default.GetBytes(DecodedData ?? "");
-            IMimeEncoder encoder;
-            if (Format == NetcodeFormats.fmtQP) encoder = new QuotedPrintableEncoder();
-            else if (Format == NetcodeFormats.fmtBase64) encoder = new Base64Encoder();
-            else throw new NotSupportedException(Format.ToString());
+            var encoder = new QuotedPrintableEncoder();
             var output = new byte[encoder.EstimateOutputLength(data.Length)];
             int n = encoder.Flush(data, 0, data.Length, output);
             EncodedData = Encoding.ASCII.GetString(output, 0, n).TrimEnd('\r', '\n');

@@ -9,7 +9,7 @@ using MailKit.Security;
 
 namespace nsoftware.IPWorks
 {
-    public enum PopAuthMechanisms { amNormal, amAPOP }
+    public enum PopAuthMechanisms { amNormal }
 
     public class PopTransferEventArgs : EventArgs
     {
@@ -20,7 +20,7 @@ namespace nsoftware.IPWorks
 
     public delegate void OnTransferHandler(object sender, PopTransferEventArgs e);
 
-    public class Pop : IDisposable
+    public class Pop
     {
         private readonly Pop3Client client = new Pop3Client();
         private IList<int> sizes = new List<int>();
@@ -28,7 +28,6 @@ namespace nsoftware.IPWorks
 
         public event OnTransferHandler OnTransfer;
 
-        public Pop() { }
         public Pop(string runtimeLicense) { }
 
         public string MailServer { get; set; }
@@ -59,8 +58,6 @@ namespace nsoftware.IPWorks
         public void Connect()
         {
             client.Connect(MailServer, MailPort, SecureSocketOptions.None);
-            if (AuthMechanism == PopAuthMechanisms.amAPOP)
-                client.AuthenticationMechanisms.RemoveWhere(m => m != "APOP");
             client.Authenticate(User, Password);
             MessageCount = client.Count;
             sizes = MessageCount > 0 ? client.GetMessageSizes() : new List<int>();
@@ -125,11 +122,6 @@ namespace nsoftware.IPWorks
             headers = headers.TrimEnd('\r', '\n');
             MessageHeaders = headers + "\r\n";
             fields = new HeaderFields(headers);
-        }
-
-        public void Dispose()
-        {
-            client.Dispose();
         }
     }
 

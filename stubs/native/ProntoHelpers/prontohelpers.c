@@ -23,7 +23,6 @@ static uint8_t pic[256] = { [255] = 0x50 };
 static uint8_t picbuf[4096];
 
 int I2CHInit(void) { return 1; }
-void I2CHTerminate(void) { }
 int I2CHReadPIC(uint8_t reg, uint8_t *data) { *data = pic[reg]; return 1; }
 int I2CHWritePIC(uint8_t reg, uint8_t data) { if (reg != 255) pic[reg] = data; return 1; }
 
@@ -208,7 +207,6 @@ int USBHChangeCurrentClientEx(const char *name, int force)
     snprintf(usb_client, sizeof usb_client, "%s", name);
     return 1;
 }
-int USBHChangeCurrentClient(const char *name) { return USBHChangeCurrentClientEx(name, 0); }
 int USBHGetCurrentClient(char *name, int max)
 {
     if (max > 0) snprintf(name, max, "%s", usb_client);
@@ -235,8 +233,6 @@ int MHRegisterInputClient(int hwnd) { return 1; }
 int MHUnregisterInputClient(int hwnd) { return 1; }
 int MHSaveRegistryKey(intptr_t key) { return 0; }
 int MHGetFlashID(void) { return 0x00EC0001; }
-int HKInstallHooks(int hwnd) { return 1; }
-int HKUninstallHooks(void) { return 1; }
 int HKRegisterClient(int hwnd) { return 1; }
 int HKUnregisterClient(int hwnd) { return 1; }
 int LHVerifyLicense(const char *product, const char *file) { return 0; }
@@ -257,7 +253,6 @@ int BTHDoSdp(int cls, void *addr, uint8_t *channel, void **record, int *len, int
     return 0;
 }
 int BTHFreeSdpRecord(void *record) { return 1; }
-int BTHUpdateHidRegistry(int cls, void *addr, int active, int auth, int enc, int subclass, void *rec, int len) { return 1; }
 int BTHRegisterSerialPortService(const char *name, int channel, intptr_t *handle)
 {
     static intptr_t next = 0x5B001;
@@ -269,5 +264,3 @@ int BTHRegisterAudioDevice(void *addr) { return 1; }
 int BTHActivatePANDevice(void *addr, int mode) { return 1; }
 int BTHDeactivatePANDevice(void *addr) { return 1; }
 int BTHForceConnectPANNetworks(void) { return 1; }
-int BTHConnectHID(void *addr, int subclass, void *rec, int len, int auth, int enc) { return 1; }
-int BTHDisconnectHID(void *addr, int remove) { return 1; }

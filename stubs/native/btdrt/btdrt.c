@@ -2,8 +2,8 @@
  * ProntoHelpers' BTHPower has it powered (as at start); an inquiry
  * finds the peers listed in btdrt.peers beside this library ($PRONTO_BT_PEERS overrides), one per
  * line: "<address, 12 hex digits> <class of device, hex> <name>". Name and class queries answer from
- * the same list; pairing, PINs, connections, roles and link policies are kept per peer; the local
- * class, scan mask, page timeout and authentication setting keep what is written. A HID connection
+ * the same list; pairing, PINs, connections, roles and link policies are kept per peer; the scan
+ * mask and authentication setting keep what is written. A HID connection
  * (the HID driver, see coredll) makes the peer's baseband link, as a real stack does. */
 #define _GNU_SOURCE
 #include <pthread.h>
@@ -87,19 +87,15 @@ int BthReadLocalAddr(BT_ADDR *a)
     if (a) *a = (BT_ADDR){ 0x01A2B3C4, 0x0016, 0 };
     return ERROR_SUCCESS;
 }
-int BthGetHardwareStatus(int *status) { *status = powered() ? 1 : 0; return ERROR_SUCCESS; }   /* HCI_HARDWARE_RUNNING or off */
 int BthReadCOD(int32_t *cod) { *cod = local_cod; return ERROR_SUCCESS; }
-int BthWriteCOD(int32_t cod) { local_cod = cod; return ERROR_SUCCESS; }
 int BthReadScanEnableMask(uint8_t *m) { *m = scan_mask; return ERROR_SUCCESS; }
 int BthWriteScanEnableMask(uint8_t m) { scan_mask = m; return ERROR_SUCCESS; }
 int BthReadAuthenticationEnable(uint8_t *ae) { *ae = auth_enable; return ERROR_SUCCESS; }
 int BthWriteAuthenticationEnable(uint8_t ae) { auth_enable = ae; return ERROR_SUCCESS; }
 int BthReadPageTimeout(int16_t *t) { *t = page_timeout; return ERROR_SUCCESS; }
-int BthWritePageTimeout(int16_t t) { page_timeout = t; return ERROR_SUCCESS; }
 int BthActivatePAN(int on) { return ERROR_SUCCESS; }
 int BthSetSecurityUI(intptr_t ev, int store, int proc) { return ERROR_SUCCESS; }
 int BthGetPINRequest(BT_ADDR *a) { return ERROR_NOT_FOUND; }   /* no peer asks for a PIN by itself */
-int BthCancelInquiry(void) { return ERROR_SUCCESS; }
 
 int BthPerformInquiry(int lap, uint8_t length, uint8_t max, int cbuf, int *found, BTHINQUIRYRESULT *list)
 {
@@ -143,7 +139,6 @@ int BthSetPIN(BT_ADDR *a, int len, const uint8_t *pin) { return find(a) ? ERROR_
 int BthRefusePINRequest(BT_ADDR *a) { return ERROR_SUCCESS; }
 int BthRevokePIN(BT_ADDR *a) { return ERROR_SUCCESS; }
 int BthRevokeLinkKey(BT_ADDR *a) { peer *p = find(a); if (p) p->paired = 0; return ERROR_SUCCESS; }
-int BthAuthenticate(BT_ADDR *a) { peer *p = find(a); if (!p) return ERROR_NOT_FOUND; p->paired = 1; return ERROR_SUCCESS; }
 
 static int connect(BT_ADDR *a, int16_t *handle)
 {
@@ -155,18 +150,8 @@ static int connect(BT_ADDR *a, int16_t *handle)
     pthread_mutex_unlock(&mx);
     return p ? ERROR_SUCCESS : ERROR_NOT_FOUND;
 }
-int BthCreateACLConnection(BT_ADDR *a, int16_t *handle) { return connect(a, handle); }
-int BthCreateSCOConnection(BT_ADDR *a, int16_t *handle) { return connect(a, handle); }
 int BthCloseConnection(uint16_t h) { peer *p = by_handle(h); if (!p) return ERROR_NOT_FOUND; p->conn = 0; return ERROR_SUCCESS; }
 int BthTerminateIdleConnections(void) { load(); for (int i = 0; i < npeers; i++) peers[i].conn = 0; return ERROR_SUCCESS; }
-
-int BthGetAddress(uint16_t h, BT_ADDR *a)
-{
-    peer *p = by_handle(h);
-    if (!p) return ERROR_NOT_FOUND;
-    *a = (BT_ADDR){ (int32_t)(uint32_t)p->addr, (int16_t)(p->addr >> 32), 0 };
-    return ERROR_SUCCESS;
-}
 
 int BthGetBasebandConnections(int max, BASEBAND_CONNECTION *c, int *n)
 {

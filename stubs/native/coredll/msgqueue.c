@@ -1,5 +1,5 @@
 /* Stand-in for coredll's point-to-point message queues: CreateMsgQueue, WriteMsgQueue, ReadMsgQueue,
- * GetMsgQueueInfo, CloseMsgQueue, and WaitForSingleObject on a queue handle. Messages are really
+ * CloseMsgQueue, and WaitForSingleObject on a queue handle. Messages are really
  * passed, also between processes: a named queue is a folder /tmp/ntmq/<name> with one file per
  * message, taken oldest first. The queue lives while any process holds a handle of that name (each
  * handle holds a shared flock on /tmp/ntmq/<name>.lock); the first handle clears what an earlier run
@@ -33,10 +33,6 @@
 #define ERROR_TIMEOUT 1460
 
 typedef struct { uint32_t dwSize, dwFlags, dwMaxMessages, cbMaxMessage; int32_t bReadAccess; } MSGQUEUEOPTIONS;
-typedef struct {
-    uint32_t dwSize, dwFlags, dwMaxMessages, cbMaxMessage, dwCurrentMessages, dwMaxQueueMessages;
-    uint16_t wNumReaders, wNumWriters;
-} MSGQUEUEINFO;
 typedef struct { int used, closed, waiters, read, lockfd, ino, wake; uint32_t max, maxlen; char dir[256]; } queue;
 
 int ce_wait_handle(intptr_t h, int ms) __attribute__((weak));
@@ -246,21 +242,6 @@ int ReadMsgQueue(intptr_t h, void *buf, uint32_t size, uint32_t *nread, int32_t 
     if (!ok) errno = ERROR_TIMEOUT;
     leave(q);
     return ok;
-}
-
-int GetMsgQueueInfo(intptr_t h, MSGQUEUEINFO *info)
-{
-    queue *q = enter(h);
-    if (!q) return 0;
-    info->dwFlags = 0;
-    info->dwMaxMessages = q->max;
-    info->cbMaxMessage = q->maxlen;
-    info->dwCurrentMessages = (uint32_t)count(q, NULL);
-    info->dwMaxQueueMessages = info->dwCurrentMessages;
-    info->wNumReaders = (uint16_t)q->read;
-    info->wNumWriters = (uint16_t)!q->read;
-    leave(q);
-    return 1;
 }
 
 /* A reader's handle is signalled while a message waits, a writer's while there is room. */

@@ -254,9 +254,6 @@ void Sleep(uint32_t ms) { usleep(ms * 1000); }
 int GetLastError(void) { return last_error; }
 intptr_t FindWindow(const void *cls, const void *title) { return 0; }
 int GwesPowerOffSystem(void) { return 1; }
-int CeRunAppAtEvent(const char *app, int ev) { return 1; }
-int RasEnumConnections(void *conns, int *cb, int *count) { if (count) *count = 0; return 0; }
-int RasHangUp(intptr_t h) { return 0; }
 
 typedef struct { intptr_t hProcess, hThread; int32_t pid, tid; } PROCESS_INFORMATION;
 /* Device programs (repllog.exe, rnaapp.exe) are not on this machine: the start is answered. */
@@ -267,14 +264,9 @@ int CreateProcessW(const void *app, const void *cmd, void *pa, void *ta, int inh
     return 1;
 }
 
-intptr_t CreateMutexW(void *attr, int owner, const void *name) { return 0x59001; }
-int ReleaseMutex(intptr_t h) { return 1; }
-
 /* ---- sound ---- */
-static uint32_t wave_volume = 0xFFFFFFFF;
 int PlaySound(const void *name, intptr_t module, int flags) { return 1; }
-int waveOutSetVolume(intptr_t hwo, uint32_t v) { wave_volume = v; return 0; }
-int waveOutGetVolume(intptr_t hwo, uint32_t *v) { if (v) *v = wave_volume; return 0; }
+int waveOutSetVolume(intptr_t hwo, uint32_t v) { return 0; }
 
 /* ---- keyboard ---- */
 typedef struct { int32_t delay, rate, ndelays, nrates; } KBDI_AUTOREPEAT_INFO;
@@ -291,7 +283,6 @@ int KeybdGetDeviceInfo(int id, KBDI_AUTOREPEAT_INFO *info)
 void NotifyWinUserSystem(int ev) { }
 
 /* ---- C runtime ---- */
-void wprintf(const char *s) { if (s) fputs(s, stdout); }
 uint16_t *_wcsdup(const char *s)
 {
     size_t n = strlen(s);

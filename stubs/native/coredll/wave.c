@@ -136,12 +136,10 @@ static int set(intptr_t h, int what, int value)
 }
 
 static int prepare(WAVEHDR *hdr) { hdr->dwFlags |= WHDR_PREPARED; return MMSYSERR_NOERROR; }
-static int unprepare(WAVEHDR *hdr) { hdr->dwFlags &= ~WHDR_PREPARED; return MMSYSERR_NOERROR; }
 
 int waveOutOpen(intptr_t *h, uint32_t dev, const WAVEFORMATEX *fmt, uintptr_t cb, uintptr_t inst, uint32_t flags) { return open_dev(h, fmt, 0); }
 int waveOutClose(intptr_t h) { return close_dev(h); }
 int waveOutPrepareHeader(intptr_t h, WAVEHDR *hdr, uint32_t size) { return prepare(hdr); }
-int waveOutUnprepareHeader(intptr_t h, WAVEHDR *hdr, uint32_t size) { return unprepare(hdr); }
 int waveOutWrite(intptr_t h, WAVEHDR *hdr, uint32_t size) { return add(h, hdr); }
 int waveOutPause(intptr_t h) { return set(h, 1, 1); }
 int waveOutRestart(intptr_t h) { return set(h, 1, 0); }
@@ -151,8 +149,6 @@ int waveOutSetPlaybackRate(intptr_t h, uint32_t rate) { return set(h, 3, (int)ra
 int waveInOpen(intptr_t *h, uint32_t dev, const WAVEFORMATEX *fmt, uintptr_t cb, uintptr_t inst, uint32_t flags) { return open_dev(h, fmt, 1); }
 int waveInClose(intptr_t h) { return close_dev(h); }
 int waveInPrepareHeader(intptr_t h, WAVEHDR *hdr, uint32_t size) { return prepare(hdr); }
-int waveInUnprepareHeader(intptr_t h, WAVEHDR *hdr, uint32_t size) { return unprepare(hdr); }
 int waveInAddBuffer(intptr_t h, WAVEHDR *hdr, uint32_t size) { return add(h, hdr); }
 int waveInStart(intptr_t h) { return set(h, 0, 1); }
-int waveInStop(intptr_t h) { return set(h, 0, 0); }
 int waveInReset(intptr_t h) { return set(h, 2, 0); }
