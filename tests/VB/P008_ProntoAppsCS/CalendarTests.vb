@@ -322,9 +322,9 @@ Public Class CalendarTests
                    Cal.Click(reminder, "BT_RemindThisAgain")
                    Assert.False(reminder.Visible)
                End Sub)
-        ' The snooze is at least half a minute (the time is rounded to the minute).
+        ' The snooze ends 30 to 90 s on (the time is rounded to the minute).
         Assert.False(Ui.WaitFor(Function() reminder.Visible, 25000), "reminder shown before the snooze ends")
-        Assert.True(Ui.WaitFor(Function() reminder.Visible, 60000), "reminder shown again")
+        Assert.True(Ui.WaitFor(Function() reminder.Visible, 70000), "reminder shown again")
         Ui.Run(Sub() Cal.Click(reminder, "BT_CloseAll"))
     End Sub
 
