@@ -26,7 +26,8 @@ Public Class Shell
         For i As Integer = 0 To args.Length - 2
             If args(i) = "--open" Then
                 Dim name As String = args(i + 1)
-                AddHandler shell.Shown, Sub() Open(name)
+                ' Opened after the shell's own activation, so the app's form is the one left in front with the keyboard.
+                AddHandler shell.Shown, Sub() shell.BeginInvoke(New MethodInvoker(Sub() Open(name)))
             End If
         Next
         Application.Run(shell)
