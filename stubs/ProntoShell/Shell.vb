@@ -27,11 +27,14 @@ Public Class Shell
         Dim shell As New Shell
         For i As Integer = 0 To args.Length - 2
             Dim arg As String = args(i + 1)
+            Dim job As MethodInvoker = Nothing
             Select Case args(i)
-                Case "--open" : AddHandler shell.Shown, Sub() Open(arg)
-                Case "--offer" : AddHandler shell.Shown, Sub() Offer(arg)
-                Case "--mailto" : AddHandler shell.Shown, Sub() Pronto.Applications.EmailClient.Mailto(arg)
+                Case "--open" : job = Sub() Open(arg)
+                Case "--offer" : job = Sub() Offer(arg)
+                Case "--mailto" : job = Sub() Pronto.Applications.EmailClient.Mailto(arg)
             End Select
+            ' Run after the shell's own activation, so an app's form is the one left in front with the keyboard.
+            If job IsNot Nothing Then AddHandler shell.Shown, Sub() shell.BeginInvoke(job)
         Next
         Application.Run(shell)
     End Sub
