@@ -301,7 +301,7 @@ Public Class frmDeveloperHelper
 		Try
 
 
-			Me.m_FilePath_Macro_Pronto_Phone_ATCommandsXML = Pronto.Strings.Pathes.User() & "\Phone_ATCommand_Macro.xml"
+			Me.m_FilePath_Macro_Pronto_Phone_ATCommandsXML = Pronto.Strings.Pathes.User() & "\" & C_XML_MACROATCOMMAND
 
 			If File.Exists(Me.m_FilePath_Macro_Pronto_Phone_ATCommandsXML) = False Then
 				Pronto.StandardDialogs.MsgBox.Show("Error macro file not found : " & Me.m_FilePath_Macro_Pronto_Phone_ATCommandsXML, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.Second, AddressOf MB_MacroFileNotFound)

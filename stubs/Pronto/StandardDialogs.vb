@@ -79,8 +79,9 @@ Namespace Pronto.StandardDialogs
             End Select
             Output.Speech(speech)
             Dim result As DialogResult
+            ' Owned by the form that was active when it opened, which gets the keyboard back when it closes.
             Using dlg As New MessageForm(text, results, CInt(defaultButton))
-                result = dlg.ShowDialog()
+                result = dlg.ShowDialog(Form.ActiveForm)
             End Using
             If result = DialogResult.None Then result = results(results.Length - 1)
             If callback IsNot Nothing Then callback(result)

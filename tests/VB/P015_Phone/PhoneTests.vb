@@ -107,8 +107,6 @@ Public Class PhoneTests
         IO.File.Delete(log)
         Pronto.FormReader.WriteUserData("PHONE_ATCOMMAND_MACRO.XML", "ATCommands_Macro", "Text_ATCommand_0", "AT+CBC")
         Pronto.FormReader.WriteUserData("PHONE_ATCOMMAND_MACRO.XML", "ATCommands_Macro", "WaitTime_Response_ATCommand_0", "500")
-        ' the name the macro checks for; the device's file system does not tell the two spellings apart
-        IO.File.Copy(Pronto.Strings.Pathes.User() & "\PHONE_ATCOMMAND_MACRO.XML", Pronto.Strings.Pathes.User() & "\Phone_ATCommand_Macro.xml", True)
         Modem.Connected()
         Ui.Run(Sub()
                    PhoneModem.Part(Of MenuItem)(Modem.Phone, "MI_Status").PerformClick()
