@@ -116,6 +116,26 @@ static int wait1(intptr_t h, int ms)
     return WaitForSingleObject ? WaitForSingleObject(h, ms) : ce_wait_handle(h, ms);
 }
 
+/* Runs with signals held; they are let in only while it sleeps, as in ce_wait_handle. */
+static int wait_many(int n, intptr_t *h, int all, long long end, sigset_t *sleep_mask)
+{
+    for (;;) {
+        int done = 0;
+        for (int i = 0; i < n; i++) {
+            int r = wait1(h[i], 0);
+            if (r == WAIT_FAILED) return WAIT_FAILED;
+            if (r == WAIT_OBJECT_0) {
+                if (!all) return WAIT_OBJECT_0 + i;
+                done++;
+            }
+        }
+        if (all && done == n) return WAIT_OBJECT_0;
+        if (end >= 0 && now_ms() >= end) return WAIT_TIMEOUT;
+        struct timespec t = { 0, 10000000 };
+        if (ppoll(NULL, 0, &t, sleep_mask) < 0 && errno == EINTR) return WAIT_TIMEOUT;   /* interrupted, as above */
+    }
+}
+
 /* Handles come as an array of pointer-sized or of 32-bit values (both are declared). */
 int WaitForMultipleObjects(int n, void *handles, int all, int32_t ms)
 {
@@ -124,26 +144,10 @@ int WaitForMultipleObjects(int n, void *handles, int all, int32_t ms)
     int narrow = n > 1 && (wide[0] >> 32) != 0;
     if (n > 64) n = 64;
     for (int i = 0; i < n; i++) h[i] = narrow ? ((int32_t *)handles)[i] : (intptr_t)wide[i];
-    long long end = ms < 0 ? -1 : now_ms() + ms;
-    /* signals are held between the sleeps, as in ce_wait_handle */
     sigset_t sigs, old;
     sigfillset(&sigs);
     pthread_sigmask(SIG_BLOCK, &sigs, &old);
-    int r = -2;   /* none yet */
-    while (r == -2) {
-        int done = 0;
-        for (int i = 0; i < n && r == -2; i++) {
-            int w = wait1(h[i], 0);
-            if (w == WAIT_FAILED) r = WAIT_FAILED;
-            else if (w == WAIT_OBJECT_0 && !all) r = WAIT_OBJECT_0 + i;
-            else if (w == WAIT_OBJECT_0) done++;
-        }
-        struct timespec t = { 0, 10000000 };
-        if (r != -2) break;
-        if (all && done == n) r = WAIT_OBJECT_0;
-        else if (end >= 0 && now_ms() >= end) r = WAIT_TIMEOUT;
-        else if (ppoll(NULL, 0, &t, &old) < 0 && errno == EINTR) r = WAIT_TIMEOUT;   /* interrupted, as above */
-    }
+    int r = wait_many(n, h, all, ms < 0 ? -1 : now_ms() + ms, &old);
     pthread_sigmask(SIG_SETMASK, &old, NULL);
     return r;
 }
