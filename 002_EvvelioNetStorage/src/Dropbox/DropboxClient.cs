@@ -76,12 +76,13 @@ namespace Evvelio.Net.Storage.Dropbox
             request.GetAsync(Operation.Connect, uri,
                 delegate(Operation op, DropboxRequestResult result, object meta)
                 {
-                    // State returns to Connected before the result is checked, so a failed connect
-                    // still leaves the provider in the Connected state.
+                    // State returns to Connected before the result is checked, and a failed connect
+                    // sets it back to Idle.
                     State = StorageProviderState.Connected;
                     
                     if (!result.Succeeded())
                     {
+                        State = StorageProviderState.Idle;
                         FireError(op, result, meta);
                         return;
                     }

@@ -133,10 +133,10 @@ namespace CSTests.P002_EvvelioNetStorage
         [Fact]
         public void A_bad_token_an_existing_folder_and_a_missing_file_are_errors()
         {
-            var e = new Session(StorageProviderType.Dropbox);
-            e.Do(p => p.Connect(new DropboxCredentials { Token = new OAuthToken { Token = "x", Secret = "y" }, AppKey = "appkey", AppSecret = "appsecret", Culture = new CultureInfo("de-DE") }));
-            Assert.Equal(Error.Unauthorized, e.Failed(Operation.Connect).Error);
+            Connect(new OAuthToken { Token = "x", Secret = "y" });
+            Assert.Equal(Error.Unauthorized, s.Failed(Operation.Connect).Error);
 
+            // The same provider connects again after the failed connect.
             File.WriteAllText(server.Remote("gone.txt"), "x");
             Entry root = Connect();
             File.Delete(server.Remote("gone.txt"));
