@@ -172,10 +172,10 @@ namespace Evvelio.Net.Storage.Dropbox
                         ProcessResponseData(Operation.Download, r, doneCallback);
                     }
                 }
-                catch (IOException ex)
+                catch (Exception ex) when (ex is IOException || ex is UnauthorizedAccessException)
                 {
-                    // Covers errors opening or writing the local file as well as reading the
-                    // stream.
+                    // Covers errors opening or writing the local file, access denied included, as
+                    // well as reading the stream.
                     if (control.InvokeRequired)
                     {
                         control.Invoke(new Action(() => {
@@ -356,8 +356,8 @@ namespace Evvelio.Net.Storage.Dropbox
         private void ProcessResponseData(Operation operation, HttpWebResponse response, Action<Operation, DropboxRequestResult, object> doneCallback)
         {
             string data = "";
-            // The body is read as ASCII, so non-ASCII characters in the JSON are not preserved.
-            using (StreamReader reader = new StreamReader(response.GetResponseStream(), Encoding.ASCII))
+            // The body is read as UTF-8, so non-ASCII characters in the JSON are preserved.
+            using (StreamReader reader = new StreamReader(response.GetResponseStream(), Encoding.UTF8))
             {
                 data = reader.ReadToEnd();
                 reader.Close();
