@@ -118,6 +118,8 @@ namespace CSTests.P002_EvvelioNetStorage
             File.WriteAllText(server.Remote("gone.txt"), "x");
             Entry root = Connect();
             File.Delete(server.Remote("gone.txt"));
+            s.Do(p => p.DownloadFile(Session.Child(root, "gone.txt"), server.Local));
+            Assert.Equal(Error.FileUnavailable, s.Failed(Operation.Download).Error);
             s.Do(p => p.DeleteEntry(Session.Child(root, "gone.txt")));
             Assert.Equal(Error.FileUnavailable, s.Failed(Operation.DeleteEntry).Error);
         }

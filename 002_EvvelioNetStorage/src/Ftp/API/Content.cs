@@ -38,6 +38,7 @@ namespace Evvelio.Net.Storage.Ftp.API
                     // Inverted flag: true means the transfer was not cancelled, and it is set to
                     // false when the user cancels.
                     bool canceled = true;
+                    bool retrStarted = false;
 
                     // open connection
                     var result = connection.OpenDataConnection(out dataConnection);
@@ -63,6 +64,8 @@ namespace Evvelio.Net.Storage.Ftp.API
                             if (response.Id != 150 && 
                                 response.Id != 125)
                                 result = FtpResult.Error("bad RETR response", response);
+                            else
+                                retrStarted = true;
 
                             if (result.Succeeded())
                             {
@@ -113,16 +116,19 @@ namespace Evvelio.Net.Storage.Ftp.API
                     // the server only sends its completion reply once the data channel ends.
                     dataConnection.Close();
 
-                    // This reply is read even when RETR was rejected or the download failed; only
-                    // a null reply overrides an earlier error.
-                    FtpResponse lastResponse = connection.ReadResponse();
+                    // This reply is read only when RETR was accepted, even if the download failed;
+                    // only a null reply overrides an earlier error.
+                    if (retrStarted)
+                    {
+                        FtpResponse lastResponse = connection.ReadResponse();
 
-                    // A missing final reply overrides both a cancel and any earlier error message.
-                    if (lastResponse == null)
-                        result = FtpResult.Error("Error downloading ");
+                        // A missing final reply overrides both a cancel and any earlier error message.
+                        if (lastResponse == null)
+                            result = FtpResult.Error("Error downloading ");
 
-                    else if (!canceled)
-                        result = FtpResult.CanceledByUser("Download Canceled by user");
+                        else if (!canceled)
+                            result = FtpResult.CanceledByUser("Download Canceled by user");
+                    }
 
                     return result;
                 }, doneCallback, progressCallback);
@@ -172,13 +178,17 @@ namespace Evvelio.Net.Storage.Ftp.API
                                 //  Close data connection
                                 dataConnection.Close();
 
-                                // Read final response
-                                FtpResponse lastResponse = connection.ReadResponse();
+                                if (command.Id == 150 || command.Id == 125)
+                                {
+                                    // Read final response
+                                    FtpResponse lastResponse = connection.ReadResponse();
 
-                                // Check result
-                                ftpResponse = FtpResponse.IsCompletedOK(lastResponse)
-                                    ? FtpResult.OK
-                                    : FtpResult.Error("Error Uploading: ", lastResponse);
+                                    // Check result
+                                    if (ftpResponse.Succeeded())
+                                        ftpResponse = FtpResponse.IsCompletedOK(lastResponse)
+                                            ? FtpResult.OK
+                                            : FtpResult.Error("Error Uploading: ", lastResponse);
+                                }
                             }
 
                             fs.Close();
