@@ -265,7 +265,7 @@ namespace Evvelio.Net.Storage.Ftp
         }
 
         /// <summary>
-        /// Lists only the single named file and replaces the folder's contents with the result.
+        /// Lists only the single named file and adds the result to the folder's contents.
         /// </summary>
         private void ListEntry(Operation operation, string fileName)
         {
@@ -509,7 +509,7 @@ namespace Evvelio.Net.Storage.Ftp
             base.UploadFile(localPath);
 
             // unicode strins are not supported
-            if (Evvelio.Net.Storage.Tools.StringTools.ContainsUnicodeCharacter(localPath))
+            if (Evvelio.Net.Storage.Tools.StringTools.ContainsUnicodeCharacter(Path.GetFileName(localPath)))
             {
                 if (!this.connection.Encoding.Equals(Encoding.UTF8))
                 {
@@ -561,7 +561,7 @@ namespace Evvelio.Net.Storage.Ftp
                             return;
                         }
 
-                        // Only the uploaded file is listed, and that listing replaces the folder's
+                        // Only the uploaded file is listed, and that listing is added to the folder's
                         // contents.
                         ListEntry(Operation.Upload, Path.GetFileName(localPath));
                     },
