@@ -59,6 +59,8 @@ namespace IPCControl
 		{
 			if( disposing )
 			{
+				if ( RxerThread != null )
+					Disconnect();
 				if( components != null )
 					components.Dispose();
 			}
@@ -114,6 +116,7 @@ namespace IPCControl
 
 			RxedMsgFunc = new RxedMsg( rxedMsgFunc );
 			RxerThread = new Thread( new ThreadStart( RxerFunc ) );
+			RxerThread.IsBackground = true;
 			// The receiver thread starts only once QRx has been created, so its wait has a handle
 			// to block on.
 			RxerThread.Start();
@@ -196,9 +199,9 @@ namespace IPCControl
 			// A timeout of -1 waits forever. The loop ends only when the wait fails or the queue
 			// has been closed.
 			while ( qRx.WaitOn( -1 ) ) {
-				if ( RxedMsgFunc != null ) {
+				RxedMsg func = RxedMsgFunc;
+				if ( func != null ) {
 					string msg = qRx.Receive();
-					RxedMsg func = RxedMsgFunc;
 					// BeginInvoke runs the callback on the control's interface thread. EndInvoke
 					// holds this thread until the callback returns, so messages are delivered one
 					// at a time and in order.
