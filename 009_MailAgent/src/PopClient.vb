@@ -189,6 +189,7 @@ Public Class PopClient
         bLineByLine = bLineByLineMode
         Me.bHasAttachments = False
         Dim errorType As util.eMailClientErrors = util.eMailClientErrors.NoError
+        Dim bAddedToList As Boolean = False
 
         Try
             ' A value of 0 sets no line limit, so Retrieve gets the whole message.
@@ -211,14 +212,14 @@ Public Class PopClient
             sDownloadedFilePath = DirectMailClient.EmailClientAppSettings.Instance.RootDirectoryPath & "Inbox\" & sDownloadedFileName
 
             If oAcc.oPOPSettings.bLeaveReceivedMessagesOnTheServer = True Then
-                ' The duplicate check is bypassed in line-by-line mode because the failed
-                ' in-memory attempt has already added this message to the list, so the check would
-                ' otherwise skip it.
+                ' The duplicate check is bypassed in line-by-line mode, which only retries a message
+                ' that the in-memory attempt found not yet received.
                 If CheckEmailAlreadyReceived() = True AndAlso bLineByLineMode = False Then
                     bAlreadyReceived = True
                     Return util.eMailClientErrors.NoError
                 Else
-                    If AddToListOfMessagesLeftOnServer() = False Then
+                    bAddedToList = AddToListOfMessagesLeftOnServer()
+                    If bAddedToList = False Then
                         errorType = util.eMailClientErrors.ErrorAddingEMessageOnListOfMsgsLeftOnServer
                     End If
                 End If
@@ -286,8 +287,10 @@ Public Class PopClient
         End Try
 
         ' Reached only after an exception, because every other path returns inside the Try. It
-        ' deletes the partly written .eml so no broken message stays in the Inbox.
+        ' deletes the partly written .eml so no broken message stays in the Inbox, and takes the
+        ' message off the list again so a later run receives it.
         Try
+            If bAddedToList Then oHandlerMessagesLeftOnServer.CurrentMessagesList.RemoveAt(oHandlerMessagesLeftOnServer.CurrentMessagesList.Count - 1)
             If String.IsNullOrEmpty(sDownloadedFilePath) = False Then
                 If IO.File.Exists(sDownloadedFilePath) = True Then
                     IO.File.Delete(sDownloadedFilePath)

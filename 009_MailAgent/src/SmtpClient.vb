@@ -160,16 +160,18 @@ Public Class SmtpClient
         ' Order matters here. The draft is removed and the drafts counts are reported first. Then
         ' the local file is uploaded to the sent folder and those counts are reported. The local
         ' file is deleted only after the upload, because UploadToIMAPFolder reads it from
-        ' sMessagePath. The return values of these IMAP calls are not checked, so completion is
-        ' posted either way.
+        ' sMessagePath; a failed upload moves it to local Sent Items instead. The other IMAP
+        ' calls' return values are not checked, so completion is posted either way.
         If altArgs Then
             Me.DeleteFromIMAPFolder(Me.oAcc, _
                                     Me.sMessageUID, _
                                     Me.oAcc.oIMAPSettings.sUserSelectedDraftsFolder)
             Me.SendFolderInfo(Me.oAcc.oIMAPSettings.sUserSelectedDraftsFolder)
-            Me.UploadToIMAPFolder(Me.oAcc, _
-                                  sMessagePath, _
-                                  Me.oAcc.oIMAPSettings.sUserSelectedSentFolder)
+            If Not Me.UploadToIMAPFolder(Me.oAcc, _
+                                         sMessagePath, _
+                                         Me.oAcc.oIMAPSettings.sUserSelectedSentFolder) Then
+                File.Move(sMessagePath, EmailClientAppSettings.Instance.RootDirectoryPath & "Sent Items\" & emlFileName)
+            End If
             Me.SendFolderInfo(Me.oAcc.oIMAPSettings.sUserSelectedSentFolder)
             Dim AlertMsg_Dispach As Microsoft.WindowsCE.Forms.Message = Microsoft.WindowsCE.Forms.Message.Create(Me.clientWnd, _
                                                                                                                   util.UWM_MA_SMTP_SEND_COMPLETE, _

@@ -1174,9 +1174,9 @@ Public Class DecodingAndEncodingHelper
 
         For iPos As Integer = 0 To EmailLine.Length - 1
             Select Case EmailLine.Chars(iPos)
-                ' Both quote characters toggle the same flag and are dropped from the output, so
-                ' an apostrophe inside a name also switches quoted mode.
-                Case """"c, "'"c
+                ' A double quote toggles quoted mode and is dropped from the output; an apostrophe,
+                ' as in a name like O'Brien, is kept as an ordinary character.
+                Case """"c
                     'a quote char is found: toggle quote mode
                     bInQuotes = Not bInQuotes
                 Case "<"c

@@ -778,9 +778,9 @@ Public Class MailClient
 
     Private Sub oMAP2PMessageQueue_DataOnQueueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles oMAP2PMessageQueue.DataOnQueueChanged
 
-        ' Data that arrives after the operation was cleared by an error, exit or cancel is ignored
-        ' rather than filed into a folder.
-        If currentOperation Is Nothing Then Return 'if data was received in meantime and operation has been canceled
+        ' Data that arrives after the operation was cleared by an error, exit or cancel is read and
+        ' dropped rather than filed into a folder, so the one-entry queue is free again.
+        If currentOperation Is Nothing Then oMAP2PMessageQueue.Receive(New OpenNETCF.WindowsCE.Messaging.Message()) : Return 'if data was received in meantime and operation has been canceled
 
         Try
 

@@ -55,6 +55,17 @@ Public Class MailJobsTests
         Dim a As Account = NewAccount("pop2")
         UseAccounts(a)
         Seed("pop2", Mail("k1", "Kept one"), Mail("k2", "Kept two"))
+        ' a receive that cannot write into the Inbox puts nothing on the skip list
+        Directory.Move(Root & "Inbox", Root & "Inbox.away")
+        Try
+            File.WriteAllText(Root & "Inbox", "")
+            Ui.Run(Sub() Client().ReceiveMessages())
+            RunOperations()
+            Assert.Contains("POPErrorReceiving ReceiveMessageError", EventLog())
+        Finally
+            File.Delete(Root & "Inbox")
+            Directory.Move(Root & "Inbox.away", Root & "Inbox")
+        End Try
         Ui.Run(Sub() Client().ReceiveMessages())
         RunOperations()
         Assert.Contains("POPReceiveComplete 2", EventLog())
@@ -264,6 +275,17 @@ Public Class MailJobsTests
         Assert.Contains("SMTPSendCompleted 1/1", EventLog())
         Assert.Equal(1, Folder(a, "Sent").numberOfMessagesOnServer)
         Assert.False(File.Exists(Root & "Outbox\" & m.emlFileName))
+        ' a sent copy that the server does not take stays in the local Sent Items
+        a.oIMAPSettings.sIMAPPass = "wrong"
+        UseAccounts(a)
+        Dim kept As MailMessage = Outgoing(a, "Imap send kept")
+        kept.imapMessage = True
+        Ui.Run(Sub() Client().SaveNewMail(kept))
+        RunOperations()
+        Ui.Run(Sub() Client().SendAllEmailMessages())
+        RunOperations()
+        Assert.Contains("SMTPSendCompleted 1/1", EventLog())
+        Assert.True(File.Exists(Root & "Sent Items\" & kept.emlFileName))
     End Sub
 #End Region
 
@@ -361,6 +383,11 @@ Public Class MailJobsTests
         Assert.Equal("saved@test.local", back.sEmailAddress)
         Assert.Equal("Sent", back.oIMAPSettings.sUserSelectedSentFolder)
         Assert.Equal("10410", back.oPOPSettings.sPOPPort)
+        Dim longer As Account = NewAccount("xsaved")
+        s.Accounts.Items.Insert(0, New Account())
+        s.Accounts.Items.Add(longer)
+        Assert.Same(longer, s.Accounts.ReturnAccountBasedOnEmailAddress("xsaved@test.local"))
+        Assert.Same(a, s.Accounts.ReturnAccountBasedOnEmailAddress("saved@test.local"))
         Assert.True(EmailClientAppSettings.Instance.Save())
         Assert.Equal(EmailClientAppSettings.Instance.RootDirectoryPath, EmailClientAppSettings.FromFile().RootDirectoryPath)
     End Sub

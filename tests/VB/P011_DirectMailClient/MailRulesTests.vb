@@ -45,6 +45,8 @@ Public Class MailRulesTests
     Public Sub MimeHelpersSplitAddressesNameContentTypesAndEncodeHeaders()
         Dim list As List(Of clsEmailAddress) = DecodingAndEncodingHelper.SplitEmailLine("""Doe, John"" <jd@x.test>; a@b.c, not an address")
         Assert.Equal(New String() {"Doe, John|jd@x.test", "|a@b.c"}, list.ConvertAll(Function(a) a.DisplayName & "|" & a.EmailAddress).ToArray())
+        list = DecodingAndEncodingHelper.SplitEmailLine("Sean O'Brien <sob@x.ie>, a@b.c")
+        Assert.Equal(New String() {"Sean O'Brien|sob@x.ie", "|a@b.c"}, list.ConvertAll(Function(a) a.DisplayName & "|" & a.EmailAddress).ToArray())
         Assert.Equal("application/pdf", DecodingAndEncodingHelper.GetContentTypeFromFileName("x.pdf"))
         Assert.Equal("text/plain", DecodingAndEncodingHelper.GetContentTypeFromFileName("README"))
         Assert.Equal(".jpg", DecodingAndEncodingHelper.GetFileExtensionByContentType("image/jpeg"))
@@ -64,6 +66,15 @@ Public Class MailRulesTests
         Assert.False(back.EmailIsAlreadyReceived("Hi", "Tue, 1 Dec 2020", "u2"))
         Assert.False(back.EmailIsAlreadyReceived("Hello", "Tue, 1 Dec 2020", "u1"))
         Assert.Null(clsListOfMessagesLeftOnServer.ReturnMessagesListFromFile(path & ".missing"))
+    End Sub
+
+    <Fact>
+    Public Sub AQueueEntryWithNoOperationCurrentIsTakenOffTheQueue()
+        Client()
+        Dim q As New OpenNETCF.WindowsCE.Messaging.P2PMessageQueue(False, "maP2PDQ", 131072, 1)
+        Assert.Equal(OpenNETCF.WindowsCE.Messaging.ReadWriteResult.Success, q.Send(New OpenNETCF.WindowsCE.Messaging.Message(Text.Encoding.UTF8.GetBytes("<MailMessage />"))))
+        Assert.True(Threading.SpinWait.SpinUntil(Function() q.MessagesInQueueNow = 0, 3000))
+        q.Close()
     End Sub
 
     <Fact>

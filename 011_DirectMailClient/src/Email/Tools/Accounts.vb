@@ -368,7 +368,7 @@ Namespace Email.Tools
             If String.IsNullOrEmpty(sAccountEmailAddress) Then Return Nothing
             If oAccs.Count > 0 Then
                 For Each o As Account In oAccs
-                    If sAccountEmailAddress.IndexOf(o.sEmailAddress) > -1 Then Return o
+                    If o.sEmailAddress = sAccountEmailAddress Then Return o
                 Next
             End If
             Return Nothing
