@@ -288,9 +288,11 @@ Partial Public Class Edit_NWDef
             boAutomaticEncrytionModeSearchVisibility = False
         End If
 
-        ' Setting the check state raises CheckStateChanged when the value changes (under Mono only
-        ' CheckState does), and that reapplies the enabled state of the lists and the key box.
+        ' Setting the check state raises CheckStateChanged only when the value changes (under Mono
+        ' only CheckState does), so the enabled state of the lists and the key box is reapplied here
+        ' as well, over what Fill_LB_Encr left.
         CB_AutomaticEncryptionModeSearch.CheckState = If(boAutomaticEncrytionModeSearchVisibility, CheckState.Checked, CheckState.Unchecked)
+        SetVisibilityAutomaticEncrytionModeSearch(boAutomaticEncrytionModeSearchVisibility)
 
         m_Detectet_Values_Exist = boDetectedSettings
         If m_Detectet_Values_Exist Then

@@ -117,10 +117,11 @@ Public Class ProfileBrailleDeviceContainer
                 End If
             Next intFor
 
-            ' A new ID stores the passed object itself. Init only reloads sections ID_0 to
-            ' ID_(ProfileCount-1), so a new ID must stay below the new count to be found on the
-            ' next start.
-            aryLiProfileBrailleDevices.Add(objProfileBrailleDevicePara)
+            ' A new ID stores the passed object itself, at the position of its ID, so a reused gap
+            ' is filled and GetFirstFreeProfileID does not report it again. Init only reloads
+            ' sections ID_0 to ID_(ProfileCount-1), so a new ID must stay below the new count to be
+            ' found on the next start.
+            aryLiProfileBrailleDevices.Insert(Math.Min(objProfileBrailleDevicePara.ID, aryLiProfileBrailleDevices.Count), objProfileBrailleDevicePara)
             Pronto.FormReader.WriteUserData(objProfileBrailleDevicePara, C_PROFILEBRAILLEDEVICES_USERFILE, "ID_" & objProfileBrailleDevicePara.ID.ToString)
             ' The count is rewritten only when a profile is added. Deleting never lowers it.
             objclsGeneralSettings.ProfileCount = aryLiProfileBrailleDevices.Count

@@ -162,7 +162,7 @@ Partial Public Class Wifi
         ' Setting Checked can raise CheckStateChanged, which writes the settings just read
         ' straight back.
         Me.CB_NotifyBackgroundStatusChangesAsSystemMsg.Checked = objclsWifiSettings.boBackgroundStatusChangeAsSystemMsg
-        Me.TimerPing.Interval = objclsWifiSettings.TimerPingInMilliSeconds
+        If objclsWifiSettings.TimerPingInMilliSeconds <> 0 Then Me.TimerPing.Interval = objclsWifiSettings.TimerPingInMilliSeconds
         ' An interval of zero switches the ping timer off.
         If objclsWifiSettings.TimerPingInMilliSeconds = 0 Then
             Me.TimerPing.Enabled = False

@@ -339,8 +339,8 @@ Partial Public Class Wifi
 
                 Return strWebPage
             End If
-            Dim sTemp As String = strWebPage.ToLower
-            If Not sTemp.StartsWith("http") Then
+            Dim sTemp As String = strWebPage
+            If Not sTemp.ToLower.StartsWith("http") Then
                 If Not strWebPage.StartsWith(":") Then
                     If Not strWebPage.StartsWith("//") Then
                         sTemp = "http://" + strWebPage

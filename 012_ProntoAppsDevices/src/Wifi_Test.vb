@@ -277,6 +277,8 @@ Private Shared Function LocalAlloc(ByVal uFlags As Integer, _
             End Try
             ' Synchronous: MyEnumWindowProc runs once per top-level window before this returns.
             EnumWindows(WindowPtr, 0)
+            ' Only the pointer goes to EnumWindows, so the delegate is kept alive until it returns.
+            GC.KeepAlive(ep)
         Catch ex As Exception
             strChildWindows = "Error"
         End Try

@@ -234,6 +234,8 @@ Public Class clsLog
          End Try
 
          EnumWindows(CallbackPtr, 0)
+         ' Only the pointer goes to EnumWindows, so the delegate is kept alive until it returns.
+         GC.KeepAlive(Callback)
 
       Catch ex As Exception
          strChildWindows = "Error"

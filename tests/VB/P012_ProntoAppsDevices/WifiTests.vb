@@ -172,10 +172,37 @@ Public Class WifiTests
         Dim w As Wifi = OpenWifi(False)
         For Each c As String() In {({"", "OPEN"}), ({"abcde", "WEP"}), ({"abcdefgh", "WPA2PSK"}), ({"abcdefghijklm", "WPA2PSK"})}
             Dev.Click(w, "BT_New")
-            Define(Dev.Shown(Of Edit_NWDef)(), "Pronto-Lab", c(0))
+            Dim e As Edit_NWDef = Dev.Shown(Of Edit_NWDef)()
+            ' The search is on, so the key box is open, also after the form last showed a WEP network.
+            Assert.True(Ui.Run(Function() Dev.Ctl(Of Control)(e, "TB_Key").Enabled), "key box before " & c(1))
+            Define(e, "Pronto-Lab", c(0))
             Assert.Equal(c(1), Stored("EncryptionMode"))
+            ' Shown for editing, the form is left at the network's mode.
+            Dev.Click(w, "BT_Edit")
+            Dev.Click(e, "BT_cancel")
             Dev.Click(w, "BT_Delete")
         Next
+    End Sub
+
+    ''' <summary>A ping interval of 0 in Wifi_Settings.xml switches the ping off; the screen is built as the
+    ''' start builds it, and the running one gets its shared state back. A web page address keeps its case.</summary>
+    <Fact>
+    Public Sub ZeroPingIntervalAndWebPageAddressAreTakenAsGiven()
+        Dim statics As FieldInfo() = GetType(Wifi).GetFields(BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).Where(Function(f) Not f.IsLiteral AndAlso Not f.IsInitOnly).ToArray()
+        Dim saved As Object() = statics.Select(Function(f) f.GetValue(Nothing)).ToArray()
+        Pronto.FormReader.WriteUserData(Wifi.XML_USERDEFS, Wifi.XML_USERDEFS_SECTION_SETTINGS, "TimerPingInMilliSeconds", "0")
+        Dim w As Wifi = Nothing
+        Try
+            w = Ui.Run(Function() New Wifi())
+            Assert.False(Ui.Run(Function() CType(GetType(Wifi).GetProperty("TimerPing", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(w), Windows.Forms.Timer).Enabled))
+            Assert.Equal("http://Example.org/Page?Id=AbC", GetType(Wifi).GetMethod("CheckWebPageString", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(w, {"http://Example.org/Page?Id=AbC"}))
+        Finally
+            Pronto.FormReader.WriteUserData(Wifi.XML_USERDEFS, Wifi.XML_USERDEFS_SECTION_SETTINGS, "TimerPingInMilliSeconds", "2000")
+            For i As Integer = 0 To statics.Length - 1
+                statics(i).SetValue(Nothing, saved(i))
+            Next
+            If w IsNot Nothing Then Ui.Run(Sub() w.Dispose())
+        End Try
     End Sub
 
     <Fact>
