@@ -238,11 +238,11 @@ Module RichEdSrv
 
         Private Function GetFreeRamKb() As Integer
             Dim vfree, vtotal, pfree, ptotal As Long
-            Pronto.Tools.Memory.PhysicalRam(pfree, ptotal)
-            Pronto.Tools.Memory.VirtualRam(vfree, vtotal)
-            ' Both totals are divided by 1024 with integer division, e.g. 67,108,864 bytes gives
-            ' 65,536 KB. The smaller of physical and virtual total is reported.
-            Return System.Convert.ToInt32(System.Math.Min(ptotal, vtotal) \ 1024)
+            Pronto.Tools.Memory.PhysicalRam(ptotal, pfree)
+            Pronto.Tools.Memory.VirtualRam(vtotal, vfree)
+            ' Both give the total and then the free memory, in KB. The smaller of physical and
+            ' virtual free memory is reported.
+            Return System.Convert.ToInt32(System.Math.Min(pfree, vfree))
         End Function
 
         ''' <summary>

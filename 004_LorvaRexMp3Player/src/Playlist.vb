@@ -104,7 +104,7 @@ Public Class Playlist
             Me.Clear()
         End If
 
-        arSongs.Clear()
+        Clear()
 
         Dim bRet As Boolean = True
         While sLine IsNot Nothing

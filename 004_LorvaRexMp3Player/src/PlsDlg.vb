@@ -229,7 +229,11 @@ Public Class PlsDlg
                     sLastPlaylsitPath = oFileDlg.Directory
 
                     oPlaylist.Clear()
-                    oPlaylist.Load(fullname, False)
+                    Try
+                        oPlaylist.Load(fullname, False)
+                    Catch ioe As IO.IOException
+                        sPlaylistStatus = ioe.Message
+                    End Try
                     oPlaylist.SelectFirst()
             End Select
         End If

@@ -144,7 +144,7 @@ Public Class clsRemoteSR
     End Sub
 
     Public Sub oConnection_OnConnected() Handles oConnection.OnConnected
-        oControl.IsAuthenticated = True
+        oControl.IsAuthenticated = False
         AddHandler OnScanCode, AddressOf pi_OnScanCode
         ScanCodeNotification = True
         ManageOutputs()
@@ -211,6 +211,7 @@ Public Class clsRemoteSR
 
     Private Sub oControl_OnAuthenticationSuccessfull() Handles oControl.OnAuthenticationSuccessfull
         oRemoteSpeaker.SpeakInternal(oRSRMessages.msg_AuthenticationSuccessfull)
+        SetRemoteMode(True)
     End Sub
 
     Private Sub oRemoteBraille_OnBrailleCommandToSend(ByRef CommandBuff() As Byte) Handles oRemoteBraille.OnBrailleCommandToSend

@@ -128,7 +128,8 @@ Public Class RichEdSrvTests
         Assert.Equal(count + 1, Msg(M.MESSAGE_GET_INSTANCE_CNT, 0, 0))
         Assert.Equal(1, Msg(M.MESSAGE_DESTROYCONTROL, edit, 0))
         Assert.Equal(count, Msg(M.MESSAGE_GET_INSTANCE_CNT, 0, 0))
-        Assert.True(Msg(M.MESSAGE_GETFREERAM, 0, 0) > 0)
+        Dim free As Long = Pronto.Tools.Memory.FreeRamInKb()
+        Assert.InRange(Msg(M.MESSAGE_GETFREERAM, 0, 0), free - 65536, free + 65536)
     End Sub
 
     <Fact>

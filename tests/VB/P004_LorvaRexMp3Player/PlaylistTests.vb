@@ -29,6 +29,19 @@ Public Class PlaylistTests
     End Sub
 
     <Fact>
+    Public Sub LoadTellsTheScreenTheOldSongsAreGoneAndSelectsTheFirstNewOne()
+        Dim pl As Playlist = ABC()
+        pl.SelectFirst()
+        Dim cleared As Boolean = False
+        AddHandler pl.Cleared, Sub() cleared = True
+        Dim file As String = Path.Combine(Dir, "other.m3u")
+        IO.File.WriteAllLines(file, {"#EXTM3U", "#EXTINF:D", Path.Combine(Dir, "D.mp3")})
+        Assert.True(pl.Load(file, False))
+        Assert.True(cleared)
+        Assert.Equal("D", pl.CurrentSong.Name)
+    End Sub
+
+    <Fact>
     Public Sub RandomPlaysEverySongOnceBeforeAnyRepeats()
         Dim pl As Playlist = ABC()
         Dim picked As New List(Of Integer)

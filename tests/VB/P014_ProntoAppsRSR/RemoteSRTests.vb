@@ -52,10 +52,12 @@ Public Class RemoteSRTests
         Connect(Peer)
         Try
             Assert.True(Ui.WaitFor(Function() Ui.TakeOutput().Contains("speech: Connected")))
+            Assert.False(Ui.Run(Function() InRemoteMode()))
             Peer.Send("auth ask")
             Peer.Expect("password pc-secret")
             Peer.Send("auth ok")
             Assert.True(Ui.WaitFor(Function() Ui.TakeOutput().Contains("speech: Authentication successfull")))
+            Assert.True(Ui.Run(Function() InRemoteMode()))
         Finally
             Disconnect(Peer)
         End Try
@@ -75,6 +77,7 @@ Public Class RemoteSRTests
     Public Sub SpeaksWhatThePCSendsAndReportsTheEnd()
         Connect(Peer)
         Try
+            Authenticate(Peer)
             Ui.TakeOutput()
             Peer.Send("say 7 Hello from the PC")
             Peer.Expect("speech end 7")
@@ -88,6 +91,7 @@ Public Class RemoteSRTests
     Public Sub ShowsThePCsDotsAndSendsTheDeviceKeys()
         Connect(Peer)
         Try
+            Authenticate(Peer)
             Peer.Send("braille on")
             Peer.Expect("braille id Evvelio Pronto")
             Peer.Expect("braille cells 40")

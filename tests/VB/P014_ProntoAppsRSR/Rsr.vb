@@ -77,6 +77,18 @@ Public Module Rsr
         peer.Expect("speech params")
     End Sub
 
+    ''' <summary>The PC asks for the password and accepts it; the remote mode starts.</summary>
+    Public Sub Authenticate(ByVal peer As RsrPeer)
+        peer.Send("auth ask")
+        peer.Expect("password pc-secret")
+        peer.Send("auth ok")
+        Assert.True(Ui.WaitFor(Function() InRemoteMode()))
+    End Sub
+
+    Public Function InRemoteMode() As Boolean
+        Return DirectCast(Member(RsrForm(), "RemoteSR"), clsRemoteSR).RemoteMode
+    End Function
+
     Public Sub Disconnect(ByVal peer As RsrPeer)
         Ui.Run(Sub() If DirectCast(Member(RsrForm(), "MIDisconnect"), MenuItem).Enabled Then Click(RsrForm(), "MIDisconnect"))
         peer.Expect("disconnected")
