@@ -231,8 +231,8 @@ Public Class PlsDlg
                     oPlaylist.Clear()
                     Try
                         oPlaylist.Load(fullname, False)
-                    Catch ioe As IO.IOException
-                        sPlaylistStatus = ioe.Message
+                    Catch ex As Exception
+                        sPlaylistStatus = ex.Message
                     End Try
                     oPlaylist.SelectFirst()
             End Select

@@ -122,6 +122,11 @@ Public Class PlaylistEditorTests
             Pick("PlaylistTestMix.m3u")
             Assert.Equal(Order(first, 0, 1, 2), Shown())
             Assert.Equal(1, Position())
+            ' a damaged playlist is reported, not a crash
+            File.WriteAllLines(saved, {"#EXTM3U", "#EXTINF:", "a" & ChrW(0) & ".mp3"})
+            Menu("miPlOpen")
+            Pick("PlaylistTestMix.m3u")
+            Assert.NotEqual("", Ui.Run(Function() Dlg().PlaylistStatus))
         Finally
             File.Delete(saved)
         End Try
