@@ -365,7 +365,7 @@ Partial Class frmAccountSettings
         Me.txtIMAPPort.Name = "txtIMAPPort"
         Me.txtIMAPPort.Size = New System.Drawing.Size(40, 18)
         Me.txtIMAPPort.TabIndex = 7
-        Me.txtIMAPPort.Text = "110"
+        Me.txtIMAPPort.Text = "143"
         '
         'lblIMAPPort
         '

@@ -108,13 +108,13 @@ Public Class frmAccountSettings
         ' These are filled after the protocol box is set, so the stored ports replace the defaults
         ' that EnableIMAPOrPOP put in. Setting the IMAP port also runs txtIMAPPort_TextChanged, so
         ' a stored "993" checks chkUseSSL and "143" clears it. The stored IMAP bUseSSL is not read
-        ' back here.
+        ' back here. The SMTP port likewise follows its SSL box, whose handler puts in 465 or 25.
         Me.txtIMAPPort.Text = oMailAccount.oIMAPSettings.sIMAPPort
         Me.txtPOPAddress.Text = oMailAccount.oPOPSettings.sPOPAddr
         Me.txtPOPPort.Text = oMailAccount.oPOPSettings.sPOPPort
         Me.txtSMTPAddress.Text = oMailAccount.oSMTPSettings.sSMTPAddr
-        Me.txtSMTPPort.Text = oMailAccount.oSMTPSettings.sSMTPPort
         Me.chkSMTPuseSSL.Checked = oMailAccount.oSMTPSettings.bUseSSL
+        Me.txtSMTPPort.Text = oMailAccount.oSMTPSettings.sSMTPPort
         If oMailAccount.oSMTPSettings.bDifferentUserAndPasswordForSMTP Then
             Me.chkDifferentUserAndPasswordForSMTP.Checked = True
             Me.txtSMTPUserName.Enabled = True
@@ -412,7 +412,7 @@ Public Class frmAccountSettings
     Private Sub EnableIMAPOrPOP(ByVal bEnableIMAP As Boolean)
         Me.txtIMAPAddress.Enabled = bEnableIMAP
         Me.txtIMAPPort.Enabled = bEnableIMAP
-        ' The designer presets the IMAP port to 110, so this default only applies once the field
+        ' The designer presets the IMAP port to 143, so this default only applies once the field
         ' is empty, e.g. after loading an account with no IMAP port. It is 993 with SSL checked
         ' and 143 without.
         If bEnableIMAP AndAlso String.IsNullOrEmpty(Me.txtIMAPPort.Text) _

@@ -56,7 +56,7 @@ Imports DirectMailClient
       ' Cancel undoes a default change made in this session by restoring the flags on the working
       ' entries.
       If Not oOldDefaultAccount Is oNewDefaultAccount Then
-         oOldDefaultAccount.bDefaultAccount = True
+         If Not oOldDefaultAccount Is Nothing Then oOldDefaultAccount.bDefaultAccount = True
          oNewDefaultAccount.bDefaultAccount = False
       End If
 

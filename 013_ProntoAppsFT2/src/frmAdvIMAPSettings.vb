@@ -107,7 +107,9 @@ Imports DirectMailClient.Email.Tools
         ' All four roles are blanked first so that IsFolderAlreadyUsed compares only against the
         ' roles assigned earlier in this click, not against previously saved names. The order
         ' matters: inbox is taken unchecked, drafts is checked against inbox, sent against inbox
-        ' and drafts, and trash against the other three.
+        ' and drafts, and trash against the other three. A clash puts the settings as they were
+        ' before this click back into the account.
+        Dim oOldSettings As New IMAPSettings(oAccount.oIMAPSettings)
         oAccount.oIMAPSettings.sUserSelectedInboxFolder = ""
         oAccount.oIMAPSettings.sUserSelectedDraftsFolder = ""
         oAccount.oIMAPSettings.sUserSelectedSentFolder = ""
@@ -125,6 +127,7 @@ Imports DirectMailClient.Email.Tools
             If Not IsFolderAlreadyUsed(oSelectedFolder.name) Then
                 oAccount.oIMAPSettings.sUserSelectedDraftsFolder = oSelectedFolder.name
             Else
+                oAccount.oIMAPSettings = oOldSettings
                 lstFoldersForDraft.Focus()
                 MsgBox.Show(oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations, _
                             oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations)
@@ -137,6 +140,7 @@ Imports DirectMailClient.Email.Tools
             If Not IsFolderAlreadyUsed(oSelectedFolder.name) Then
                 oAccount.oIMAPSettings.sUserSelectedSentFolder = oSelectedFolder.name
             Else
+                oAccount.oIMAPSettings = oOldSettings
                 lstFoldersForSent.Focus()
                 MsgBox.Show(oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations, _
                             oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations)
@@ -149,6 +153,7 @@ Imports DirectMailClient.Email.Tools
             If Not IsFolderAlreadyUsed(oSelectedFolder.name) Then
                 oAccount.oIMAPSettings.sUserSelectedTrashFolder = oSelectedFolder.name
             Else
+                oAccount.oIMAPSettings = oOldSettings
                 lstFoldersForTrash.Focus()
                 MsgBox.Show(oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations, _
                             oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations)

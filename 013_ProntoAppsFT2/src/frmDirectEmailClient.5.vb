@@ -115,9 +115,8 @@ Partial Public Class frmDirectEmailClient
 
         If dlgRes = Windows.Forms.DialogResult.Yes Then
             Try
-                ' File.Copy without the overwrite flag throws when the destination exists, so the
-                ' old file is deleted first once the user agrees to overwrite.
-                If IO.File.Exists(messageDestinationPathAndFileName) Then IO.File.Delete(messageDestinationPathAndFileName)
+                ' File.Copy overwrites the old file only once the copy can be made, so a failed save
+                ' keeps it.
                 MessageSaveACopy()
             Catch ex As Exception
                 MsgBox.ShowMessage(localization.msg_ErrorIn & " " & localization.msg_SaveAttachment, localization.msg_ErrorIn & " " & localization.msg_SaveAttachment, MsgBox.enMessageType.Error)
@@ -142,9 +141,9 @@ Partial Public Class frmDirectEmailClient
                 ' under rootDirectory; other IMAP messages are read from the "Temporary"
                 ' directory. No separator is added after rootDirectory, so it has to end with one.
                 If (Not (messageToSave.imapMessage)) Or (messageToSave.folderID = oMailClient.folders.Outbox.folderID) Then
-                    IO.File.Copy(oMailClient.rootDirectory & PECDBHandler.Instance.GetFolderNameFromID(messageToSave.folderID) & "\" & messageToSave.emlFileName, messageDestinationPathAndFileName)
+                    IO.File.Copy(oMailClient.rootDirectory & PECDBHandler.Instance.GetFolderNameFromID(messageToSave.folderID) & "\" & messageToSave.emlFileName, messageDestinationPathAndFileName, True)
                 Else
-                    IO.File.Copy(oMailClient.rootDirectory & "Temporary\" & messageToSave.emlFileName, messageDestinationPathAndFileName)
+                    IO.File.Copy(oMailClient.rootDirectory & "Temporary\" & messageToSave.emlFileName, messageDestinationPathAndFileName, True)
                 End If
 
                 StopBeeping()

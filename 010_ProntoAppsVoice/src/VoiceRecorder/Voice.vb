@@ -743,7 +743,7 @@ Public Class Voice
     ''' </summary>
     Private Sub SetShutDownStatus(ByVal stat As enStatus)
         Select Case status
-            Case enStatus.playing, enStatus.recording
+            Case enStatus.playing, enStatus.recording, enStatus.special_playback
                 PreventFromShutdown_Timer.Enabled = True
             Case Else
                 PreventFromShutdown_Timer.Enabled = False

@@ -82,6 +82,7 @@ Public Class VoiceTests
             Assert.Equal("991231_001.wav", Selected())
             Assert.Equal(1, plays())
             Click("MI_PlayShownFile")
+            Assert.True(Ui.Run(Function() DirectCast(Cal.Member(Form(), "PreventFromShutdown_Timer"), System.Windows.Forms.Timer).Enabled))
             Assert.Equal("special_playback", Status())
             Assert.True(Ui.WaitFor(Function() Status() = "free"))
             Assert.Equal(2, plays())

@@ -158,6 +158,69 @@ Public Class EmailClientTests
     End Sub
 
     <Fact>
+    Public Sub AccountsShowTheStoredSmtpPortAndCancelWithoutADefault()
+        Ready()
+        Dim f As Form = AccountsDialog()
+        Dim s As Form = Ui.Run(Function() DirectCast(Cal.Member(f, "formAccountSettings"), Form))
+        ' Pop sends with SSL on port 587; each account then shows its own stored SMTP port
+        SelectAccount(f, "Pop")
+        Ui.Run(Sub() Cal.Click(f, "btnEdit"))
+        Ui.Run(Sub()
+                   Cal.Check(s, "chkSMTPuseSSL", True)
+                   Cal.SetText(s, "txtSMTPPort", "587")
+               End Sub)
+        Press(s, "btnOK")
+        Assert.True(Ui.WaitFor(Function() Not s.Visible), Forget())
+        For Each account As String() In New String()() {New String() {"Imap", "10625"}, New String() {"Pop", "587"}}
+            SelectAccount(f, account(0))
+            Ui.Run(Sub() Cal.Click(f, "btnEdit"))
+            Assert.Equal(account(1), Shown(s, "txtSMTPPort"))
+            Ui.Run(Sub() Cal.Click(s, "btnCancel"))
+        Next
+        Press(f, "btnCancel")
+        Assert.True(Ui.WaitFor(Function() Not f.Visible))
+        ' accounts of a settings file with no default: one is made the default, then Cancel
+        Ui.Run(Sub()
+                   Dim two As New Accounts
+                   two.Items.Add(New Account("One"))
+                   two.Items.Add(New Account("Two"))
+                   Using fresh As New frmAccounts(DirectCast(Cal.Member(EmailForm(), "localization"), clsEmailClientStrings))
+                       fresh.InitAccountsForm(two)
+                       fresh.Show()
+                       Cal.Click(fresh, "btnSetAsDefault")
+                       Cal.Click(fresh, "btnCancel")
+                   End Using
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ImapFolderRolesStayWhenAClashIsCancelled()
+        Ready()
+        Dim f As Form = AccountsDialog()
+        Dim s As Form = Ui.Run(Function() DirectCast(Cal.Member(f, "formAccountSettings"), Form))
+        SelectAccount(f, "Imap")
+        Ui.Run(Sub() Cal.Click(f, "btnEdit"))
+        Press(s, "btnAdvancedSettings")
+        Dim adv As Form = Dialog("formAdvIMAPSettings")
+        Assert.True(Ui.WaitFor(Function() adv.Visible), "IMAP folders form")
+        Ui.Run(Sub()
+                   Dim sent As ListBox = DirectCast(Cal.Member(adv, "lstFoldersForSent"), ListBox)
+                   sent.SelectedIndex = sent.FindStringExact("Drafts")
+               End Sub)
+        Press(adv, "btnOK")
+        Ui.Answer("OK")
+        Press(adv, "btnCancel")
+        Assert.True(Ui.WaitFor(Function() Not adv.Visible))
+        Dim before As Account = Ui.Run(Function() Engine().accounts.ReturnAccountBasedOnEmailAddress("ft2imap@test.local"))
+        Press(s, "btnOK")
+        Assert.True(Ui.WaitFor(Function() Not s.Visible), Forget())
+        Press(f, "btnOK")
+        Assert.True(Ui.WaitFor(Function() Engine().accounts.ReturnAccountBasedOnEmailAddress("ft2imap@test.local") IsNot before))
+        Dim imap As IMAPSettings = Ui.Run(Function() Engine().accounts.ReturnAccountBasedOnEmailAddress("ft2imap@test.local").oIMAPSettings)
+        Assert.Equal({"INBOX", "Drafts", "Sent", "Trash"}, {imap.sUserSelectedInboxFolder, imap.sUserSelectedDraftsFolder, imap.sUserSelectedSentFolder, imap.sUserSelectedTrashFolder})
+    End Sub
+
+    <Fact>
     Public Sub ReceiveFillsTheMessageList()
         Ready()
         Receive(MailEngine.Mail("rec1", "Receive one", 3), MailEngine.Mail("rec2", "Receive two", 4))
