@@ -157,7 +157,7 @@ Public Class MailClient
     Private Sub MAHandleOperationError(ByVal operation As MailOperation, ByVal wParam As Integer, ByVal lParam As Integer)
         RaiseEvent StopBeep()
         ' currentOperation is cleared before dispatch, so queue data arriving after the error is
-        ' dropped by the check in oMAP2PMessageQueue_DataOnQueueChanged.
+        ' not filed: the check in oMAP2PMessageQueue_DataOnQueueChanged leaves it to be dropped.
         currentOperation = Nothing
         If operation Is Nothing Then
             Return
@@ -778,9 +778,9 @@ Public Class MailClient
 
     Private Sub oMAP2PMessageQueue_DataOnQueueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles oMAP2PMessageQueue.DataOnQueueChanged
 
-        ' Data that arrives after the operation was cleared by an error, exit or cancel is read and
-        ' dropped rather than filed into a folder, so the one-entry queue is free again.
-        If currentOperation Is Nothing Then oMAP2PMessageQueue.Receive(New OpenNETCF.WindowsCE.Messaging.Message()) : Return 'if data was received in meantime and operation has been canceled
+        ' Data that arrives after the operation was cleared by an error, exit or cancel is left on
+        ' the queue rather than filed into a folder; the next operation drops it before it starts.
+        If currentOperation Is Nothing Then Return 'if data was received in meantime and operation has been canceled
 
         Try
 
@@ -947,7 +947,9 @@ Public Class MailClient
         End If
 
         ' currentOperation must be set before dispatch, because the start-failure paths and every
-        ' agent message handler read it.
+        ' agent message handler read it. An entry an earlier operation left on the
+        ' one-entry queue is dropped first, so it is not filed into this one.
+        If oMAP2PMessageQueue.MessagesInQueueNow > 0 Then oMAP2PMessageQueue.Receive(New OpenNETCF.WindowsCE.Messaging.Message())
         currentOperation = emailOperation
 
         With emailOperation

@@ -18,7 +18,8 @@ Namespace Pronto.StandardDialogs
 
         Public Sub New()
             Text = "save as"
-            FileDialog.Build(Me, TB_Name, Sub(ok) RaiseEvent done(If(ok, enButton.OK, enButton.Cancel), IO.Path.Combine(Directory, TB_Name.Text)))
+            ' The path is joined with the device's backslash, as the callers split it there.
+            FileDialog.Build(Me, TB_Name, Sub(ok) RaiseEvent done(If(ok, enButton.OK, enButton.Cancel), IO.Path.Combine(Directory, TB_Name.Text).Replace("/"c, "\"c)))
         End Sub
 
         Public Overloads Sub Show(ByVal name As String)

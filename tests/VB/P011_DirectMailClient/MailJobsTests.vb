@@ -36,6 +36,12 @@ Public Class MailJobsTests
         a.oPOPSettings.bLeaveReceivedMessagesOnTheServer = False
         UseAccounts(a)
         Seed("pop1", Mail("p1", "First", 1), Mail("p2", "Second", 2))
+        ' an entry that an earlier operation left on the queue is not filed into this one
+        Dim stale As New IO.StringWriter()
+        Call New Xml.Serialization.XmlSerializer(GetType(MailMessage)).Serialize(stale, New MailMessage() With {.subject = "Stale", .messageID = "stale", .sCurrentAccountMailAddress = a.sEmailAddress})
+        Dim q As New OpenNETCF.WindowsCE.Messaging.P2PMessageQueue(False, "maP2PDQ", 131072, 1)
+        q.Send(New OpenNETCF.WindowsCE.Messaging.Message(Text.Encoding.UTF8.GetBytes(stale.ToString())))
+        q.Close()
         Ui.Run(Sub() Client().ReceiveMessages())
         RunOperations()
         Assert.Contains("POPReceiveComplete 2", EventLog())

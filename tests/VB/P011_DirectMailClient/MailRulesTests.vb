@@ -69,15 +69,6 @@ Public Class MailRulesTests
     End Sub
 
     <Fact>
-    Public Sub AQueueEntryWithNoOperationCurrentIsTakenOffTheQueue()
-        Client()
-        Dim q As New OpenNETCF.WindowsCE.Messaging.P2PMessageQueue(False, "maP2PDQ", 131072, 1)
-        Assert.Equal(OpenNETCF.WindowsCE.Messaging.ReadWriteResult.Success, q.Send(New OpenNETCF.WindowsCE.Messaging.Message(Text.Encoding.UTF8.GetBytes("<MailMessage />"))))
-        Assert.True(Threading.SpinWait.SpinUntil(Function() q.MessagesInQueueNow = 0, 3000))
-        q.Close()
-    End Sub
-
-    <Fact>
     Public Sub TheAgentsErrorsReachTheClientsErrorEvents()
         Dim known As Account = NewAccount("err1")
         Dim wrong As Account = NewAccount("err2")

@@ -274,6 +274,34 @@ Public Class EmailClientTests
     End Sub
 
     <Fact>
+    Public Sub SaveACopyOfAMessageToAFileAndKeepTheOldFileWhenItFails()
+        Ready()
+        Receive(MailEngine.Mail("copy1", "Copy me", 1))
+        Dim m As MailMessage = MessageIn(Folder("Inbox"), "Copy me")
+        OpenMessage(Folder("Inbox"), m)
+        Dim source As String = Ui.Run(Function() Engine().rootDirectory) & "Inbox\" & m.emlFileName
+        Forget()
+        Ui.Run(Sub() Cal.Click(EmailForm(), "mi_email_Save_A_Copy_To_File"))
+        ChooseFile("ft2-copy.eml")
+        Assert.True(Heard("File saved."), Forget())
+        Ui.Answer("OK")
+        Dim target As String = Ui.Run(Function() CStr(Cal.Member(EmailForm(), "messageDestinationPathAndFileName")))
+        Assert.Equal(File.ReadAllText(source), File.ReadAllText(target))
+        ' the overwrite is confirmed but the copy fails: the old file stays
+        File.Move(source, source & ".away")
+        Try
+            Ui.Run(Sub() Cal.Click(EmailForm(), "mi_email_Save_A_Copy_To_File"))
+            ChooseFile("ft2-copy.eml")
+            Ui.Answer("Yes")
+            Ui.Answer("OK")
+            Assert.Equal(File.ReadAllText(source & ".away"), File.ReadAllText(target))
+        Finally
+            File.Move(source & ".away", source)
+            File.Delete(target)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ComposeANewMessageWithAnAttachmentAndSendIt()
         Ready()
         File.WriteAllText(Pronto.Strings.Pathes.StorageCard & "\ft2-note.txt", "Note for Bob")
