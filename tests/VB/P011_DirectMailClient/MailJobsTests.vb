@@ -264,6 +264,17 @@ Public Class MailJobsTests
         Assert.NotNull(Ui.Run(Function() Client().folders.Sent.ReturnMessageByUID(m.messageID, 0)))
     End Sub
 
+    ''' <summary>Saves a new IMAP message of the account to the Outbox and sends the Outbox.</summary>
+    Private Shared Function SendImapMessage(ByVal a As Account, ByVal subject As String) As MailMessage
+        Dim m As MailMessage = Outgoing(a, subject)
+        m.imapMessage = True
+        Ui.Run(Sub() Client().SaveNewMail(m))
+        RunOperations()
+        Ui.Run(Sub() Client().SendAllEmailMessages())
+        RunOperations()
+        Return m
+    End Function
+
     <Fact>
     Public Sub SmtpSendOfAnImapMessagePutsTheCopyIntoTheServersSentFolder()
         Dim a As Account = ImapAccount("smtp2", "Sent", "Drafts", "Trash")
@@ -272,24 +283,14 @@ Public Class MailJobsTests
         a.oIMAPSettings.sUserSelectedDraftsFolder = "Drafts"
         a.oIMAPSettings.sUserSelectedTrashFolder = "Trash"
         UseAccounts(a)
-        Dim m As MailMessage = Outgoing(a, "Imap send")
-        m.imapMessage = True
-        Ui.Run(Sub() Client().SaveNewMail(m))
-        RunOperations()
-        Ui.Run(Sub() Client().SendAllEmailMessages())
-        RunOperations()
+        Dim m As MailMessage = SendImapMessage(a, "Imap send")
         Assert.Contains("SMTPSendCompleted 1/1", EventLog())
         Assert.Equal(1, Folder(a, "Sent").numberOfMessagesOnServer)
         Assert.False(File.Exists(Root & "Outbox\" & m.emlFileName))
         ' a sent copy that the server does not take stays in the local Sent Items
         a.oIMAPSettings.sIMAPPass = "wrong"
         UseAccounts(a)
-        Dim kept As MailMessage = Outgoing(a, "Imap send kept")
-        kept.imapMessage = True
-        Ui.Run(Sub() Client().SaveNewMail(kept))
-        RunOperations()
-        Ui.Run(Sub() Client().SendAllEmailMessages())
-        RunOperations()
+        Dim kept As MailMessage = SendImapMessage(a, "Imap send kept")
         Assert.Contains("SMTPSendCompleted 1/1", EventLog())
         Assert.True(File.Exists(Root & "Sent Items\" & kept.emlFileName))
     End Sub
