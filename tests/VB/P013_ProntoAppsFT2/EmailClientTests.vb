@@ -285,6 +285,8 @@ Public Class EmailClientTests
         ChooseFile("ft2-copy.eml")
         Assert.True(Heard("File saved."), Forget())
         Ui.Answer("OK")
+        ' the save ends once the message box has closed
+        Assert.True(Ui.WaitFor(Function() Cal.Member(EmailForm(), "messageToSave") Is Nothing))
         Dim target As String = Ui.Run(Function() CStr(Cal.Member(EmailForm(), "messageDestinationPathAndFileName")))
         Assert.Equal(File.ReadAllText(source), File.ReadAllText(target))
         ' the overwrite is confirmed but the copy fails: the old file stays
