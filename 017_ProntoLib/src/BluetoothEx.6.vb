@@ -306,7 +306,8 @@ Partial Public Class BluetoothEx
 				'notify the GUI thread
 				Dim msg As New Message
 				msg.HWnd = Me.Hwnd
-				msg.Msg = UM_DATA_AVAIL
+				' A count of zero means the peer closed the connection.
+				msg.Msg = If(len > 0, UM_DATA_AVAIL, UM_CONNECTION_LOST)
 				msg.WParam = New System.IntPtr(len)
 				MessageWindow.PostMessage(msg)
 

@@ -25,6 +25,41 @@ Public Class BluetoothTests
         Assert.True(BluetoothEx.DestroyPort(8, "COM"))
         Assert.False(BluetoothEx.IsPort(8))
     End Sub
+
+    <Fact>
+    Public Sub RfcommChannelReportsTheLinkLostWhenThePeerCloses()
+        Dim chan As BluetoothEx.RfcommChannel = Nothing
+        Dim connected, lost As Boolean, data As Integer
+        Ui.Run(Sub()
+                   chan = New BluetoothEx.RfcommChannel(New BluetoothEx.BluetoothDevice(New BluetoothEx.BT_ADDR("00803789a1b2")), BluetoothEx.ServiceTypes.SerialPort)
+                   AddHandler chan.OnDeviceConnected, Sub() connected = True
+                   AddHandler chan.OnConnectionLost, Sub() lost = True
+                   AddHandler chan.OnData, Sub(d) data += d.Length
+               End Sub)
+        ' The stand-in has no RFCOMM sockets: a loopback TCP socket is the channel's link, connected as Open does.
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        Try
+            Dim sock As New Net.Sockets.Socket(Net.Sockets.AddressFamily.InterNetwork, Net.Sockets.SocketType.Stream, Net.Sockets.ProtocolType.Tcp)
+            GetType(BluetoothEx.RfcommChannel).GetField("sock", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(chan, sock)
+            sock.BeginConnect(listener.LocalEndpoint, DirectCast([Delegate].CreateDelegate(GetType(AsyncCallback), chan, "SocketConnected"), AsyncCallback), Nothing)
+            Using peer As Net.Sockets.Socket = listener.AcceptSocket()
+                Assert.True(Ui.WaitFor(Function() connected))
+                ' the first keep-alive byte, then the device ends the link
+                Dim ping(0) As Byte
+                Assert.Equal(1, peer.Receive(ping))
+                peer.Shutdown(Net.Sockets.SocketShutdown.Send)
+                Assert.True(Ui.WaitFor(Function() lost))
+            End Using
+            Assert.Equal(0, data)
+        Finally
+            Ui.Run(Sub()
+                       chan.Close()
+                       chan.Dispose()
+                   End Sub)
+            listener.Stop()
+        End Try
+    End Sub
 End Class
 
 Public Class BluetoothHidTests
