@@ -323,9 +323,11 @@ Public Class RemoteBraille
                         Array.Copy(net_data, 0, tmp, 0, bread)
                         prot.AddInputStream(tmp)
                     End If
-                    ' The next read is queued only after data arrived; zero bytes ends the read
-                    ' chain.
+                    ' The next read is queued only after data arrived; zero bytes (the PC closed
+                    ' the link) ends the read chain, and NetTimer_Tick reconnects.
                     net.BeginRead(net_data, 0, net_data.Length, AddressOf OnNetData, Nothing)
+                Else
+                    ResetNet()
                 End If
             Catch ex As Exception
                 ResetNet()

@@ -75,3 +75,39 @@ Public Class ProtocolTests
         Assert.Equal({"display 7", "braille " & (&H1B02)}, keys)
     End Sub
 End Class
+
+''' <summary>The notetaker as a PC's braille display over the ActiveSync link (the PC of the setting PRONTO_ACTIVESYNC).</summary>
+Public Class RemoteBrailleTests
+    <Fact>
+    Public Sub ActiveSyncLinkIsMadeAgainAfterThePcClosesIt()
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        Dim before As String = Environment.GetEnvironmentVariable("PRONTO_ACTIVESYNC")
+        Environment.SetEnvironmentVariable("PRONTO_ACTIVESYNC", "127.0.0.1:" & DirectCast(listener.LocalEndpoint, Net.IPEndPoint).Port)
+        Dim rb As RemoteBraille = Nothing
+        Try
+            Ui.Run(Sub() rb = New RemoteBraille())
+            Assert.True(Ui.WaitFor(Function() rb.DeviceReady))
+            Ui.Run(Sub() rb.Start("ACTIVESYNC"))
+            ' The PC reads the display's identity, cell count and serial number (31 bytes), then its screen reader ends.
+            Using pc As Net.Sockets.TcpClient = listener.AcceptTcpClient()
+                pc.ReceiveTimeout = 3000
+                Dim got(30) As Byte, n As Integer
+                Do
+                    Dim r As Integer = pc.GetStream().Read(got, n, got.Length - n)
+                    Assert.True(r > 0)
+                    n += r
+                Loop While n < got.Length
+                Assert.Equal(New Byte() {&H1B, &H84}, got.Take(2))
+            End Using
+            Dim again As Tasks.Task(Of Net.Sockets.TcpClient) = listener.AcceptTcpClientAsync()
+            Assert.True(again.Wait(5000))
+            again.Result.Close()
+            Assert.Equal(RemoteBraille.REMOTE_BRAILLE_STATUS.RUNNING, rb.Status)
+        Finally
+            Ui.Run(Sub() rb.Stopp())
+            listener.Stop()
+            Environment.SetEnvironmentVariable("PRONTO_ACTIVESYNC", before)
+        End Try
+    End Sub
+End Class
