@@ -781,6 +781,7 @@ Partial Public Class Utilities
         ' The length is in bytes for UTF-16 with no terminator. For example, "abc" is written as 6
         ' bytes.
         RetCode = RegSetValueExW(KeyHandle, Hive, 0, RegDataTypes.REG_SZ, Value.ToCharArray(), ValLen * 2)
+        MyReturn = (RetCode = 0)
         RetCode = RegCloseKey(KeyHandle)
 
         Return MyReturn

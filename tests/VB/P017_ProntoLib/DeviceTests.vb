@@ -72,7 +72,7 @@ Public Class DeviceTests
         Ui.Run(Sub()
                    Dim u As New Utilities()
                    Dim type As Integer
-                   u.RegWriteValue("HKEY_CURRENT_USER\" & Key, "Greeting", "Grüße & <more>")
+                   Assert.True(u.RegWriteValue("HKEY_CURRENT_USER\" & Key, "Greeting", "Grüße & <more>"))
                    Assert.Equal("Grüße & <more>", u.RegReadValue("HKEY_CURRENT_USER\" & Key, "Greeting", type))
                    Using k As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(Key, True)
                        Assert.Equal("Grüße & <more>", k.GetValue("Greeting"))
