@@ -320,6 +320,7 @@ Public Class HidHost
                     If ReadWriteResult = ReadWriteResult.Success Then
                         ReadWriteResult = mqFIn.Receive(DataMsg, 100)
                         If ReadWriteResult = ReadWriteResult.Success Then
+                            ByteMsg = DataMsg.MessageBytes
                             ReDim Report(ByteMsg.Length - HeaderSize)
                             Array.Copy(ByteMsg, 1, Report, 0, ByteMsg.Length - HeaderSize)
                         Else

@@ -85,6 +85,61 @@ Public Class DeviceTests
     End Sub
 End Class
 
+''' <summary>The USB HID host, with the test as its driver: a device is announced by WM_COPYDATA, and its
+''' requests and reports pass through the driver's message queues.</summary>
+Public Class HidHostTests
+    <Fact>
+    Public Sub GetFeatureGivesTheDevicesFeatureReport()
+        Dim name As String = "P017-hid-" & Diagnostics.Process.GetCurrentProcess().Id & "-"
+        Dim qIn As New OpenNETCF.WindowsCE.Messaging.P2PMessageQueue(False, name & "in", 64, 8)
+        Dim qOut As New OpenNETCF.WindowsCE.Messaging.P2PMessageQueue(True, name & "out", 64, 8)
+        Dim qFeature As New OpenNETCF.WindowsCE.Messaging.P2PMessageQueue(False, name & "feature", 64, 8)
+        ' the device's information block: input, output and feature reports of 8, 8 and 4 bytes, and the queues
+        Dim info As IntPtr = Runtime.InteropServices.Marshal.AllocHGlobal(&H110)
+        Dim cds As IntPtr = Runtime.InteropServices.Marshal.AllocHGlobal(16)
+        Dim host As HidHost = Nothing, device As HidHost.HidDevice = Nothing
+        Try
+            Runtime.InteropServices.Marshal.Copy(New Byte(&H10F) {}, 0, info, &H110)
+            Runtime.InteropServices.Marshal.WriteInt32(info, 0, 7)
+            Runtime.InteropServices.Marshal.WriteInt16(info, &HF8, 8)
+            Runtime.InteropServices.Marshal.WriteInt16(info, &HFA, 8)
+            Runtime.InteropServices.Marshal.WriteInt16(info, &HFC, 4)
+            Runtime.InteropServices.Marshal.WriteInt32(info, &H104, qIn.Handle.ToInt32)
+            Runtime.InteropServices.Marshal.WriteInt32(info, &H108, qOut.Handle.ToInt32)
+            Runtime.InteropServices.Marshal.WriteInt32(info, &H10C, qFeature.Handle.ToInt32)
+            Runtime.InteropServices.Marshal.WriteInt32(cds, 0, &H101)
+            Runtime.InteropServices.Marshal.WriteInt32(cds, 4, &H110)
+            Runtime.InteropServices.Marshal.WriteIntPtr(cds, 8, info)
+            Ui.Run(Sub()
+                       host = New HidHost()
+                       AddHandler host.OnDeviceAttach, Sub(d) device = d
+                       Dim m As Microsoft.WindowsCE.Forms.Message = Microsoft.WindowsCE.Forms.Message.Create(host.Hwnd, &H4A, IntPtr.Zero, cds)
+                       Microsoft.WindowsCE.Forms.MessageWindow.SendMessage(m)
+                       device.Open()
+                   End Sub)
+            ' the driver answers a feature request (type 3, report ID 2) with the report 7 9
+            Dim driver As New Threading.Thread(Sub()
+                                                   Dim request As New OpenNETCF.WindowsCE.Messaging.Message()
+                                                   If qOut.Receive(request, 5000) = OpenNETCF.WindowsCE.Messaging.ReadWriteResult.Success AndAlso request.MessageBytes(0) = 3 Then
+                                                       qFeature.Send(New OpenNETCF.WindowsCE.Messaging.Message(New Byte() {3, request.MessageBytes(1), 7, 9}, False))
+                                                   End If
+                                               End Sub)
+            driver.Start()
+            Assert.Equal(New Byte() {2, 7}, device.GetFeature(2).Take(2))
+            driver.Join()
+        Finally
+            Ui.Run(Sub()
+                       If host IsNot Nothing Then host.Dispose()
+                   End Sub)
+            Runtime.InteropServices.Marshal.FreeHGlobal(cds)
+            Runtime.InteropServices.Marshal.FreeHGlobal(info)
+            qIn.Close()
+            qOut.Close()
+            qFeature.Close()
+        End Try
+    End Sub
+End Class
+
 Public Class Mp3PlayerTests
     <Fact>
     Public Sub PlaysAFileToItsEnd()
