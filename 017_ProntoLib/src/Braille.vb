@@ -356,7 +356,7 @@ Public Class Braille
                                 I2C.WritePIC(182, 1)
                                 ' Waits 50 ms after powering on before the buffer is rewritten.
                                 System.Threading.Thread.Sleep(50)
-                                I2C.WritePICBuffer(1, 40, TheDots)
+                                I2C.WritePICBuffer(1, TheDots.Length, TheDots)
                             Else
                                 I2C.WritePIC(182, 0)
                             End If
