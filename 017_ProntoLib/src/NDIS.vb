@@ -165,6 +165,7 @@ Public Class NDIS
 
             ' Wait for the UI thread to handle the notification
             mtx.WaitOne()
+            Length = 128
 
         End While
 
