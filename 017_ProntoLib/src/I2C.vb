@@ -235,7 +235,8 @@ Public Class I2C
         For i = 0 To CShort(Count - 1)
           a1 = CShort(Address + i)
           ' Bytes are written one at a time in ascending order, so a throw leaves the earlier
-          ' bytes already written.
+          ' bytes already written. A code left by an earlier byte or call is cleared first.
+          ErrorCode = 0
           I2CHWriteEEP(a1, Data(i), ErrorCode)
           If ErrorCode = EEP_READ_ERROR Then Throw New Exception("Cannot read EEPROM")
           ' Write errors and damaged-location errors are raised only for addresses above &HFF. At
