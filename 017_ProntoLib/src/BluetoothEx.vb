@@ -226,8 +226,8 @@ Partial Public Class BluetoothEx
     Private Shared BTNotif As IntPtr
     Private Shared thBTNotif As Thread
 
-    Private Const HID_CLIENT_REGKEY_SZ As String = "Software\\Microsoft\\Bluetooth\\Hid\\Hid_Class"
-    Private Const HID_REGKEY_SZ As String = "Software\\Microsoft\\Bluetooth\\Hid\\Instance"
+    Private Const HID_CLIENT_REGKEY_SZ As String = "Software\Microsoft\Bluetooth\Hid\Hid_Class"
+    Private Const HID_REGKEY_SZ As String = "Software\Microsoft\Bluetooth\Hid\Instance"
 
     Private Shared bt_hid_dev As IntPtr
     Private Shared bt_hid_drv As IntPtr
