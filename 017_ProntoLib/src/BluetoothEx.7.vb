@@ -62,7 +62,7 @@ Partial Public Class BluetoothEx
         GenericFileTransfer = &H1202
         GenericAudio = &H1203
         GenericTelephony = &H1204
-        UPNP_Service = &H1206
+        UPNP_Service = &H1205
         ESDP_UPNP_IP_PAN = &H1300
         ESDP_UPNP_IP_LAP = &H1301
         ESDP_UPNP_L2CAP = &H1302
