@@ -312,8 +312,9 @@ Public Class vsclsSMS
                                     ' the index shift does not skip an entry.
                                     If Not boJustCouldBeDone Then
                                         ' aryLiSMSShow holds the same objects as aryLiSMSRead, so
-                                        ' this also changes the text of the entry in the read
-                                        ' list.
+                                        ' the entry is replaced by a copy first, and the part in
+                                        ' the read list keeps its own text for the next rebuild.
+                                        aryLiSMSShow.Item(intStart) = CType(aryLiSMSShow.Item(intStart), clsSMSData).Clone()
                                         CType(aryLiSMSShow.Item(intStart), clsSMSData).SMSText = strObjTmpID     'fix to show all concatenated SMS
                                         boJustCouldBeDone = True
                                     Else : aryLiSMSShow.RemoveAt(intStart)
@@ -656,6 +657,10 @@ Public Class clsSMSData
         intConcatenatedSMSParts = intConcatenatedSMSPartsPara
         intConcatenatedSMSPart = intConcatenatedSMSPartPara
     End Sub
+
+    Public Function Clone() As clsSMSData
+        Return CType(MemberwiseClone(), clsSMSData)
+    End Function
 
     Public Function CompareTo(ByVal obj As Object) As Integer Implements System.IComparable.CompareTo
         If TypeOf obj Is clsSMSData Then

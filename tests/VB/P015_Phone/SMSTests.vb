@@ -82,6 +82,18 @@ Public Class SMSTests
         Assert.Contains("4930111111", list.Items.Cast(Of String)())
         Assert.Equal("Grüße aus Köln", TextOf(list, "4930111111"))
         Assert.Equal("Привет, мир", TextOf(list, "4930222222"))
+        ' A message in two parts reads as one text, also after the list is built again (the filter changed and back).
+        Dim whole As String = String.Concat(Enumerable.Repeat("part of a long message ", 9)).TrimEnd()
+        Modem.Tell("store +4930444444 " & whole)
+        list = ReadAll("4930444444")
+        Assert.Equal(whole, TextOf(list, "4930444444"))
+        Ui.Run(Sub()
+                   Dim shown As ListBox = PhoneModem.Part(Of ListBox)(Dialog("objfrmSMS"), "ShownStatusListBox")
+                   Dim state As Integer = shown.SelectedIndex
+                   shown.SelectedIndex = 3
+                   shown.SelectedIndex = state
+               End Sub)
+        Assert.Equal(whole, TextOf(list, "4930444444"))
     End Sub
 
     <Fact>
