@@ -30,7 +30,7 @@ Public Class frmDeveloperHelper
 
 	Private m_objclsDeveloperSettings As clsDeveloperHelperSettings
 
-	Private Const C_XML_MACROATCOMMAND_SECTION_SETTINGS As String = "setting" & Chr(34)
+	Private Const C_XML_MACROATCOMMAND_SECTION_SETTINGS As String = "setting"
 	Private Const C_XML_MACROATCOMMAND As String = "PHONE_ATCOMMAND_MACRO.XML"
 	Private Const C_XML_MACROATCOMMAND_SECTION_ATCOMMANDS As String = "ATCommands_Macro"
 	Private Const C_XML_MACROATCOMMAND_KEY_ATCOMMAND_TEXT As String = "Text_ATCommand_"
