@@ -689,9 +689,9 @@ Partial Public Class frmLineCalculator
 
         Try
 
-            ' The post-init and the spoken label run only on the first Load, because
-            ' boLoadForm is set after them.
-            If Not boLoadForm Then
+            ' The post-init runs here only when PreLoad has not run it; the spoken label runs
+            ' only on the first Load, because boLoadForm is set after it.
+            If Not boPreLoadForm Then
 
                 objclsLineCalculator.MyPostInit()
 
