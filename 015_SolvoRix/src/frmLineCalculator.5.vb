@@ -56,6 +56,7 @@ Partial Public Class frmLineCalculator
                     m_boLineCalculatorSpeakNextString = True
                     content = ""
                     label = ""
+                    Exit Sub
                 End If
             End If
 
