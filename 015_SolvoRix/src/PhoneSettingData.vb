@@ -521,16 +521,16 @@ Public Class PhoneSettingData
 
     End Sub
     ''' <summary>
-    ''' An exception from reading is swallowed, and Check_Adjustment is then skipped. Because the
-    ''' whole block is one Try, the flag conversion only runs after a read that did not throw.
+    ''' An exception from reading is swallowed, and Check_Adjustment still runs, so the flag
+    ''' conversion also applies to the defaults when the file cannot be read.
     ''' </summary>
     Public Sub LoadAppPhoneAdjustment()
         Try
             Pronto.FormReader.ReadUserData(objclsPhoneAdjustment, "Phone.XML", C_SECTION_ADJUSTMENT)
-            Check_Adjustment(objclsPhoneAdjustment)
         Catch ex As Exception
 
         End Try
+        Check_Adjustment(objclsPhoneAdjustment)
     End Sub
     ''' <summary>
     ''' Values from the file outside the accepted range are replaced by the defaults, not clamped.
@@ -567,11 +567,15 @@ Public Class PhoneSettingData
         End If
     End Sub
     ''' <summary>
-    ''' Unlike the adjustment load and the settings write, this has no Try, so a read or check
-    ''' exception reaches the caller.
+    ''' Like the adjustment load, an exception from reading is swallowed and the defaults are kept,
+    ''' so the caller goes on to load the adjustment and connect.
     ''' </summary>
     Public Sub LoadAppPhoneSettings()
-        Pronto.FormReader.ReadUserData(objclsPhoneSettings, "Phone.XML", C_SECTION_SETTING)
+        Try
+            Pronto.FormReader.ReadUserData(objclsPhoneSettings, "Phone.XML", C_SECTION_SETTING)
+        Catch ex As Exception
+
+        End Try
         CheckSettings(objclsPhoneSettings)
     End Sub
     Public Sub WriteAppPhoneSettings()
