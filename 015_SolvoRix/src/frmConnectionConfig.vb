@@ -222,11 +222,11 @@ Public Class frmConnectionConfig
       GetSMSModeList(structConnectinProfileShown)
       GetPortList(structConnectinProfileShown)
       GetChannelChoiceList(structConnectinProfileShown)
-      ' Empty or non-numeric text throws here. The catch then skips every later step, so the BT
-      ' address, data bits, parity, stop bits and baud rate keep their earlier struct values.
-      structConnectinProfileShown.intChannel = CType(ChannelTextBox.Text, Integer)
+      ' Empty or non-numeric text keeps the earlier channel or data bits, and the later steps still
+      ' take the BT address, parity, stop bits and baud rate.
+      If Integer.TryParse(ChannelTextBox.Text, intProfileNrPara) Then structConnectinProfileShown.intChannel = intProfileNrPara
       GetRegisteredBluetoothDeviceAddress(structConnectinProfileShown)
-      structConnectinProfileShown.intDataBits = CType(DatabitsTextBox.Text, Integer)
+      If Integer.TryParse(DatabitsTextBox.Text, intProfileNrPara) Then structConnectinProfileShown.intDataBits = intProfileNrPara
       GetParitiesList(structConnectinProfileShown)
       GetStopBits(structConnectinProfileShown)
       GetBaudrate(structConnectinProfileShown)
