@@ -35,6 +35,36 @@ Public Class PhoneTests
         Modem.UseSerialProfile(2, "serial phone")
         Assert.True(Ui.WaitFor(Function() Modem.Status() <> PhoneModem.Ready), Modem.Status())
         Assert.True(Ui.WaitFor(Function() Modem.Status() = PhoneModem.Ready), Modem.Status())
+        ' Another profile confirmed with its channel and data bits fields emptied and a new baud rate: the baud rate
+        ' is kept, channel and data bits stay.
+        Ui.Open("mobile phone profiles...")
+        Ui.Run(Sub()
+                   Dim profiles As Form = Application.OpenForms("frmConnectionConfig")
+                   PhoneModem.Part(Of ListBox)(profiles, "ProfileNrListBox").SelectedIndex = 4
+                   PhoneModem.Part(Of TextBox)(profiles, "ChannelTextBox").Text = ""
+                   PhoneModem.Part(Of TextBox)(profiles, "DatabitsTextBox").Text = ""
+                   PhoneModem.Part(Of ListBox)(profiles, "BaudrateListBox").SelectedIndex = 2
+                   PhoneModem.Part(Of Button)(profiles, "ButtonOK").PerformClick()
+               End Sub)
+        Assert.Equal("19200", Pronto.FormReader.ReadUserData("PhoneConnectionConfig.XML", "PROFILE_5", "intBaudrate", ""))
+        Assert.Equal("1", Pronto.FormReader.ReadUserData("PhoneConnectionConfig.XML", "PROFILE_5", "intChannel", ""))
+        Assert.Equal("8", Pronto.FormReader.ReadUserData("PhoneConnectionConfig.XML", "PROFILE_5", "intDataBits", ""))
+    End Sub
+
+    ''' <summary>A damaged Phone.XML leaves the defaults: the reset (ATZ) and listing (AT+CMGL) commands stay in use.</summary>
+    <Fact>
+    Public Sub DamagedSettingsFileKeepsTheDefaultCommands()
+        Dim file As String = Pronto.Strings.Pathes.User() & "\Phone.XML"
+        Dim saved As String = If(IO.File.Exists(file), IO.File.ReadAllText(file), Nothing)
+        Try
+            IO.File.WriteAllText(file, "<UserData><Section Name=""SETTING"">")
+            Dim settings As New SolvoRix.PhoneSettingData
+            settings.LoadAppPhoneSettings()
+            settings.LoadAppPhoneAdjustment()
+            Assert.Equal(6, settings.ATCommandFlags)
+        Finally
+            If saved Is Nothing Then IO.File.Delete(file) Else IO.File.WriteAllText(file, saved)
+        End Try
     End Sub
 
     <Fact>
@@ -116,6 +146,13 @@ Public Class PhoneTests
         Assert.True(Ui.WaitFor(Function() IO.File.Exists(log) AndAlso IO.File.ReadAllText(log).Contains("Log End")), "log")
         Assert.Contains("Out_Start AT+CBC", IO.File.ReadAllText(log))
         Assert.Contains("+CBC: 0,85", IO.File.ReadAllText(log))
+        ' The macro file's settings turn the log off: the macro runs and writes none.
+        IO.File.Delete(log)
+        Pronto.FormReader.WriteUserData("PHONE_ATCOMMAND_MACRO.XML", "setting", "log_file", "0")
+        Dim console As Form = Ui.Run(Function() PhoneModem.Part(Of Form)(Modem.Phone, "objfrmDevelopHelper"))
+        Ui.Run(Sub() PhoneModem.Part(Of MenuItem)(console, "MI_StartATMacro").PerformClick())
+        Assert.True(Ui.WaitFor(Function() Not PhoneModem.Part(Of Boolean)(console, "m_boMacro_ATCommand_IsRunning")), "macro end")
+        Assert.False(IO.File.Exists(log))
     End Sub
 
 End Class

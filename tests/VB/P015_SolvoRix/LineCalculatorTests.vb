@@ -62,6 +62,28 @@ Public Class LineCalculatorTests
         Assert.EndsWith("14", spoken.TrimEnd())
     End Sub
 
+    ''' <summary>Opening the calculator prepares its engine once: each token is in its table once.</summary>
+    <Fact>
+    Public Sub OpeningPreparesTheEngineOnce()
+        Dim engine As clsLineCalculator = Ui.Run(Function() DirectCast(Calc.GetType().GetField("objclsLineCalculator", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Calc), clsLineCalculator))
+        Assert.Equal(clsLineCalculator.ENUM_MATHOPERATION_TYP.LAST + 1, Ui.Run(Function() engine.objclsCollectionOperands.Count))
+    End Sub
+
+    ''' <summary>After the message on a character not allowed, the shell's next reading of the line (the line
+    ''' without that character) is silenced, so the message is heard.</summary>
+    <Fact>
+    Public Sub LineReadAfterTheNotAllowedMessageIsSilenced()
+        Click("MI_clear_calculation_line")
+        Type("2b")
+        Assert.Equal("2", Line())
+        Dim content As String = Ui.Run(Function()
+                                           Dim args() As Object = {New Pronto.FormReader.clsControl(Box("LineCalculatorTextBox")), "2", "", New Pronto.ParserControl}
+                                           Calc.GetType().GetMethod("FormReader_ON_SpeechOut", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Calc, args)
+                                           Return CStr(args(1))
+                                       End Function)
+        Assert.Equal("", content)
+    End Sub
+
     <Fact>
     Public Sub UserConstantsXYZ()
         Calculate("2+3")
