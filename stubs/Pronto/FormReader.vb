@@ -82,7 +82,7 @@ Namespace Pronto
             Dim brContent As String = content, brLabel As String = label
             RaiseEvent ON_BrailleOut(c, brContent, brLabel)
             Output.Braille(Join(brLabel, brContent))
-            Dim parser As ParserControl = Nothing
+            Dim parser As New ParserControl
             RaiseEvent ON_SpeechOut(c, content, label, parser)
             Output.Speech(Join(label, content))
         End Sub
