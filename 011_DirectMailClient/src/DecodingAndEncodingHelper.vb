@@ -1190,8 +1190,8 @@ Public Class DecodingAndEncodingHelper
                 Case ">"c
                     'a closing bracket is found: ignore this char
                 Case "@"c
-                    ' Only an @ outside quotes is counted, and an entry is kept only when it has
-                    ' exactly one.
+                    ' Only an @ outside quotes is counted (and, at the end of the line, one after a
+                    ' quote left open), and an entry is kept only when it has exactly one.
                     If Not bInQuotes Then
                         iAtCount += 1
                     End If
@@ -1230,6 +1230,8 @@ Public Class DecodingAndEncodingHelper
 
         If sEmail.Length > 0 Then
             'still content in the output; save the current address and clear all temps
+            ' A quote still open at the end of the line: the @ after it counts too.
+            If bInQuotes Then iAtCount = sEmail.ToString.Split("@"c).Length - 1
             If iAtCount = 1 Then
                 'current object contains an address
                 'save the cuurent address

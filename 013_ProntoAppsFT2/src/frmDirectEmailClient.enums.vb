@@ -98,6 +98,8 @@ Public Module util
                 End If
             End If
         Next
+        ' A quote still open at the end of the line: the buffered pieces are the last entry.
+        If bMultipleEmailAddress Then listEmailAddresses.Add(strEmailAddress)
         Return listEmailAddresses.ToArray()
     End Function
 

@@ -307,7 +307,14 @@ Public Class EmailClientTests
     Public Sub ComposeANewMessageWithAnAttachmentAndSendIt()
         Ready()
         File.WriteAllText(Pronto.Strings.Pathes.StorageCard & "\ft2-note.txt", "Note for Bob")
-        Dim f As Form = Compose("bob@test.local", "Hello Bob")
+        ' a name whose quote and angle bracket are left open is refused; with the bracket closed
+        ' (the quote still open) the message goes to that address too
+        Dim f As Form = Compose("bob@test.local, ""Carol <carol@test.local", "Hello Bob")
+        Forget()
+        Press(f, "btnSend")
+        Assert.True(Heard("One of the e-mail addresses is not valid."), Forget())
+        Press(Dialog("formMyMessageBox"), "btnOK")
+        TypeInto(f, "txtTo", "bob@test.local, ""Carol <carol@test.local>")
         WriteInEditor("Dear Bob")
         Press(f, "btnAttachments")
         Dim a As Form = Dialog("formAttachments")
@@ -321,6 +328,7 @@ Public Class EmailClientTests
         Assert.True(Outcome("Operation completed. 1 of 1 messages"), Forget())
         Dim mail As String = Sent("Subject: Hello Bob")
         Assert.Contains("bob@test.local", mail)
+        Assert.Contains("""Carol"" <carol@test.local>", mail)
         Assert.Contains("ft2-note.txt", mail)
         Assert.NotNull(MessageIn(Folder("Sent Items"), "Hello Bob"))
     End Sub
