@@ -177,14 +177,15 @@ Public Class frmFMRadio
         If Not (oFMRadio Is Nothing) Then
             ' Clearing bNoResume lets later menu closes and form activations unmute again.
             oFMRadio.bNoResume = False
+            bMuted = False
             oFMRadio.Start()
         End If
     End Sub
     Dim bMuted As Boolean = False
     Private Sub miMute_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miMute.Click
         If oFMRadio Is Nothing Then Exit Sub
-        ' bMuted is changed only here, so each click flips it. It is copied into bNoResume so that
-        ' a user mute survives menus being opened and closed.
+        ' Each click flips bMuted (Start clears it). It is copied into bNoResume so that a user
+        ' mute survives menus being opened and closed.
         bMuted = Not bMuted
         oFMRadio.bNoResume = bMuted
         oFMRadio.Mute(bMuted, True)

@@ -41,6 +41,11 @@ Public Class FMRadioTests
         Assert.Equal(0, Register(13) And 4)
         Ui.Run(Sub() Cal.Click(Radio(), "miMute"))
         Assert.Equal(4, Register(13) And 4)
+        ' muted, then started again: the next Mute mutes
+        Pick("miMute", "Muted")
+        Pick("miStart", "Station")
+        Ui.Run(Sub() Cal.Click(Radio(), "miMute"))
+        Assert.Equal(0, Register(13) And 4)
     End Sub
 
     <Fact>
