@@ -13,9 +13,9 @@ Public Class FMRadio
     Private WithEvents DRAudio As clsAudioIfc
 
     Private Sub AudioInit()
-        ' Resetting to CH_EMPTY makes the following AudioRequest ask the new interface for a
-        ' channel, also when Start calls this a second time.
-        nChNum = CH_EMPTY
+        ' A channel still held (taken by New when Start calls this) is released on the old
+        ' interface, so the following AudioRequest asks the new interface for a channel.
+        AudioRelease()
         DRAudio = New clsAudioIfc()
         AudioRequest()
     End Sub
