@@ -435,6 +435,7 @@ Imports Pronto.Applications.Connection
             Case util.eNewEmailType.Reply
 
                 openEmailData = Me.CreateReplyMessage(oEmailMessage, replyMode)
+                If openEmailData Is Nothing Then Return False
                 openEmailData.originalEmailMessage = oEmailMessage
                 ' The original is marked read and stored at once, before the reply is edited or
                 ' sent.
@@ -445,6 +446,7 @@ Imports Pronto.Applications.Connection
             Case util.eNewEmailType.Forward
 
                 openEmailData = Me.CreateForwardMessage(oEmailMessage)
+                If openEmailData Is Nothing Then Return False
                 bShowMe = True
                 openEmailData.originalEmailMessage = oEmailMessage
                 oEmailMessage.read = True
