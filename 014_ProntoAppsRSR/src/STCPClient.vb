@@ -185,12 +185,12 @@ Public Class STCPClient
     End Sub
 
     ''' <summary>
-    ''' Can be called when not connected. OnStatusChange is raised only if the socket was still
-    ''' connected.
+    ''' Can be called when not connected. OnStatusChange is raised only if the connection was up,
+    ''' also when a failed receive has already marked the socket as not connected.
     ''' </summary>
     Public Sub Stopp()
         If Not sClientSocket Is Nothing Then
-            If sClientSocket.Connected Then
+            If sClientSocket.Connected Or connectionStatus = eConnectionStatus.CONNECTED Then
                 Try
                     ' Errors from Shutdown are ignored so that Close still runs.
                     sClientSocket.Shutdown(Net.Sockets.SocketShutdown.Both)

@@ -124,6 +124,23 @@ Public Class RemoteSRTests
         Peer.Expect("disconnected")
         Assert.True(Ui.WaitFor(Function() Ui.TakeOutput().Contains("speech: Connection to the PC was lost. Please reconnect.")))
         Assert.True(Ui.Run(Function() DirectCast(Member(RsrForm(), "MIConnect"), MenuItem).Enabled))
+
+        ' A PC that resets the connection, so that the receive fails, is lost as well.
+        Dim pc As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, RsrPeer.Port + 2)
+        pc.Start()
+        Try
+            Ui.Run(Sub()
+                       SetTcpIp("127.0.0.1", (RsrPeer.Port + 2).ToString(), "pc-secret")
+                       Click(RsrForm(), "MIConnect")
+                   End Sub)
+            Using c As Net.Sockets.Socket = pc.AcceptSocket()
+                c.LingerState = New Net.Sockets.LingerOption(True, 0)
+            End Using
+            Assert.True(Ui.WaitFor(Function() Ui.TakeOutput().Contains("speech: Connection to the PC was lost. Please reconnect.")))
+            Assert.True(Ui.Run(Function() DirectCast(Member(RsrForm(), "MIConnect"), MenuItem).Enabled))
+        Finally
+            pc.Stop()
+        End Try
     End Sub
 
     ''' <summary>ActiveSync reaches the host of the machine's setting PRONTO_ACTIVESYNC at the port the user set.</summary>
