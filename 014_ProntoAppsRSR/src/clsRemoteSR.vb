@@ -43,7 +43,7 @@ Public Class clsRemoteSR
     End Sub
 
     Public Sub SetBrailleText(ByVal strText As String)
-        If oRemoteBraille Is Nothing Then Return
+        If oRemoteBraille Is Nothing OrElse oRemoteBraille.BrailleObject Is Nothing Then Return
         oRemoteBraille.br.SetText(strText, -1, ProntoLib.Braille.enBrailleAttribute.NOATTRIB, 0, True, True)
     End Sub
 
@@ -221,11 +221,11 @@ Public Class clsRemoteSR
 
     Private Sub PauseBrailleDisp()
         oRemoteBraille.Pause()
-        CType(oRemoteBraille.BrailleObject, Braille).ClearDisplay()
+        If oRemoteBraille.BrailleObject IsNot Nothing Then CType(oRemoteBraille.BrailleObject, Braille).ClearDisplay()
     End Sub
 
     Private Sub ResumeBrailleDisp()
-        CType(oRemoteBraille.BrailleObject, Braille).UpdateDots()
+        If oRemoteBraille.BrailleObject IsNot Nothing Then CType(oRemoteBraille.BrailleObject, Braille).UpdateDots()
         oRemoteBraille.Resumee()
     End Sub
 
