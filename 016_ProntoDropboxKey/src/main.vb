@@ -44,9 +44,9 @@ Public Class main
             fname = "localize/" & LCID.ToString & ".xml"
         ElseIf System.IO.File.Exists("localize/1033.xml") Then
             fname = "localize/1033.xml"
-        Else
-            ' Reached only when neither file exists; this expects a localize folder relative to
-            ' the working directory.
+        ElseIf Directory.Exists("localize") Then
+            ' Reached when neither file exists; without a localize folder relative to the working
+            ' directory the built-in texts stay.
             Dim D As New DirectoryInfo("localize")
             Dim FL As FileInfo() = D.GetFiles("*.xml")
             If FL.Length > 0 Then fname = FL(0).FullName

@@ -77,6 +77,31 @@ Public Class KeyToolTests
     End Function
 
     <Fact>
+    Public Sub Starts_with_its_built_in_texts_where_there_is_no_localize_folder()
+        ' An error of the start is kept here; without a handler Mono's forms end the interface thread.
+        Dim errors As New List(Of Exception)
+        Dim onError As New Threading.ThreadExceptionEventHandler(Sub(s, e) errors.Add(e.Exception))
+        Dim here As String = Environment.CurrentDirectory
+        Dim german As Form = Nothing
+        Ui.Run(Sub() AddHandler Application.ThreadException, onError)
+        Environment.CurrentDirectory = Folder
+        Try
+            Ui.Run(Sub()
+                       german = New ProntoDropboxKey.main
+                       german.Show()
+                   End Sub)
+            Assert.Empty(errors)
+            Assert.Equal("Schlüsseldatei erzeugen", Ui.Run(Function() german.Controls.Find("BT_CreateKeyfile", True)(0).Text))
+        Finally
+            Environment.CurrentDirectory = here
+            Ui.Run(Sub()
+                       RemoveHandler Application.ThreadException, onError
+                       If german IsNot Nothing Then german.Close()
+                   End Sub)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Refuses_an_empty_name_and_an_empty_password()
         Type("TB_Name", "")
         Ui.Post(Sub() CType(Field("BT_CreateKeyfile"), Button).PerformClick())
