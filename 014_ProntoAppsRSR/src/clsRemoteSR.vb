@@ -221,11 +221,11 @@ Public Class clsRemoteSR
 
     Private Sub PauseBrailleDisp()
         oRemoteBraille.Pause()
-        If oRemoteBraille.BrailleObject IsNot Nothing Then CType(oRemoteBraille.BrailleObject, Braille).ClearDisplay()
+        If oRemoteBraille.BrailleObject IsNot Nothing Then oRemoteBraille.br.ClearDisplay()
     End Sub
 
     Private Sub ResumeBrailleDisp()
-        If oRemoteBraille.BrailleObject IsNot Nothing Then CType(oRemoteBraille.BrailleObject, Braille).UpdateDots()
+        If oRemoteBraille.BrailleObject IsNot Nothing Then oRemoteBraille.br.UpdateDots()
         oRemoteBraille.Resumee()
     End Sub
 
