@@ -135,6 +135,7 @@ Public Class PhoneTests
     Public Sub ATConsoleMacroWritesTheLog()
         Dim log As String = Pronto.Strings.Pathes.StorageCard & "\Pronto_Phone_Log_ATCommands.txt"
         IO.File.Delete(log)
+        Pronto.FormReader.RemoveUserDataSection("PHONE_ATCOMMAND_MACRO.XML", "setting")
         Pronto.FormReader.WriteUserData("PHONE_ATCOMMAND_MACRO.XML", "ATCommands_Macro", "Text_ATCommand_0", "AT+CBC")
         Pronto.FormReader.WriteUserData("PHONE_ATCOMMAND_MACRO.XML", "ATCommands_Macro", "WaitTime_Response_ATCommand_0", "500")
         Modem.Connected()
