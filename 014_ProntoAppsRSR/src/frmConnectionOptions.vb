@@ -55,12 +55,13 @@ Public Class frmConnectionOptions
 
         If RSRXMLOptions Is Nothing Then Exit Sub
 
-
+        ' An empty or non-numeric port keeps the earlier port; the other settings are still saved.
+        Dim iPort As Integer
         Select Case lstConnectionType.SelectedIndex
             Case modUtils.eRSRConnectiontype.ActiveSync
-                RSRXMLOptions.ActiveSyncOptions.Port = CInt(Me.txtPort.Text)
+                If Integer.TryParse(Me.txtPort.Text, iPort) Then RSRXMLOptions.ActiveSyncOptions.Port = iPort
             Case modUtils.eRSRConnectiontype.TCPIP
-                RSRXMLOptions.TCPIPOptions.Port = CInt(Me.txtPort.Text)
+                If Integer.TryParse(Me.txtPort.Text, iPort) Then RSRXMLOptions.TCPIPOptions.Port = iPort
                 RSRXMLOptions.TCPIPOptions.Password = Me.txtPassword.Text
                 RSRXMLOptions.TCPIPOptions.IPAddress = Me.txtIP.Text
             Case modUtils.eRSRConnectiontype.Serial_port

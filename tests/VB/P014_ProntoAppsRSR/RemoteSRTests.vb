@@ -46,6 +46,23 @@ Public Class RemoteSRTests
         Assert.Contains("Error: Invalid connection data.", Ui.TakeOutput())
     End Sub
 
+    ''' <summary>An empty or non-numeric port field keeps the earlier port; OK still saves the rest.</summary>
+    <Fact>
+    Public Sub KeepsThePortWhereThePortFieldIsEmptyOrNotANumber()
+        Ui.Open("Remote Screen Reader")
+        Ui.Run(Sub() SetTcpIp("127.0.0.1", "10802", "secret"))
+        Ui.Run(Sub() SetTcpIp("localhost", "", "other"))
+        Dim options As New clsRSROptions
+        Assert.Equal(10802, options.TCPIPOptions.Port)
+        Assert.Equal("localhost", options.TCPIPOptions.IPAddress)
+        Assert.Equal("other", options.TCPIPOptions.Password)
+        Ui.Run(Sub() SetTcpIp("127.0.0.1", "port", "secret"))
+        options = New clsRSROptions
+        Assert.Equal(10802, options.TCPIPOptions.Port)
+        Assert.Equal("127.0.0.1", options.TCPIPOptions.IPAddress)
+        Assert.False(Ui.Run(Function() DirectCast(Member(RsrForm(), "formConnectionSettings"), Form).Visible))
+    End Sub
+
     <Fact>
     Public Sub ConnectsAndAnswersThePasswordRequest()
         Ui.TakeOutput()
