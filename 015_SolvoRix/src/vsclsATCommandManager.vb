@@ -850,6 +850,7 @@ Public Class vsclsATCommandManager
 
             Case Else
                 structATCommandIDStatus.intCSQ = 0
+                strResponse = strResponse.Substring(intarrayPosition(enCommandResponsComponent_InResponsePosition2))
                 ProcessResponseComponentCSQ = enRETVAL.EN_ERROR
         End Select
 
@@ -1790,6 +1791,7 @@ Public Class vsclsATCommandManager
 
             Case Else
                 structATCommandIDStatus.intCBC = 0
+                strResponse = strResponse.Substring(intarrayPosition(enCommandResponsComponent_InResponsePosition2))
                 ProcessResponseComponentCBC = enRETVAL.EN_ERROR
 
         End Select
@@ -1853,6 +1855,7 @@ Public Class vsclsATCommandManager
 
                 Case Else
                     structATCommandIDStatus.intCMGD = 0
+                    strResponse = strResponse.Substring(intarrayPosition(enCommandResponsComponent_InResponsePosition2))
                     ProcessResponseComponentCMGD = enRETVAL.EN_ERROR
             End Select
 

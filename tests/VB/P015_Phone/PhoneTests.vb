@@ -157,3 +157,29 @@ Public Class PhoneTests
     End Sub
 
 End Class
+
+''' <summary>The phone's AT command manager fed as the serial port feeds it, without the modem.</summary>
+Public Class ATCommandReplyTests
+
+    ''' <summary>
+    ''' A reply whose OK comes after an unsolicited notice (+CMTI): the receive path goes on and reads the
+    ''' next signal reply.
+    ''' </summary>
+    <Theory>
+    <InlineData("+CSQ: 21,99")>
+    <InlineData("+CBC: 0,85")>
+    <InlineData("AT+CMGD=2" & vbCr)>
+    Public Sub ANoticeBeforeTheOKOfAReplyLeavesTheReceivePathRunning(ByVal reply As String)
+        Dim manager As New SolvoRix.vsclsATCommandManager
+        Dim signal As String = Nothing
+        AddHandler manager.ATCommand_Signalquality, Sub(s) signal = s
+        Dim receive As Threading.Tasks.Task = Threading.Tasks.Task.Run(
+            Sub()
+                manager.OnResponse(reply & vbCrLf & vbCrLf & "+CMTI: ""SM"",3" & vbCrLf & vbCrLf & "OK" & vbCrLf)
+                manager.OnResponse(vbCrLf & "+CSQ: 17,99" & vbCrLf & vbCrLf & "OK" & vbCrLf)
+            End Sub)
+        Assert.True(receive.Wait(5000), "receive path")
+        Assert.Equal("17", signal)
+    End Sub
+
+End Class
