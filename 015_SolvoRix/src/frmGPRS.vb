@@ -1097,6 +1097,11 @@ Public Class frmGPRS
             strState = GetLocalizeRASStatusString(rasstatus.State)
             If (rasstatus.RasError = Intelliprog.Net.RasError.NoError) Then
                 If (rasstatus.State = Intelliprog.Net.RasConnState.Disconnected) Then
+                    ' A link that dropped by itself still holds the Bluetooth port this form opened;
+                    ' it is destroyed here, which also stops the power-off timer.
+                    If (m_boBTPortOpen) Then
+                        BTDestroyPort(False)
+                    End If
                     ShowStatusText(strState, True)
                     enIsGPRSRunning = False
                     ManageStartOrStopVisible()

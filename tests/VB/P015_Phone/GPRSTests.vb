@@ -103,4 +103,21 @@ Public Class GPRSTests
         Assert.Equal("hang up", Ui.Run(Function() PhoneModem.Part(Of TextBox)(GPRS, "TB_Info").Text))
     End Sub
 
+    ''' <summary>The link drops by itself: once the status shows it, the Bluetooth port is gone and the power-off timer off.</summary>
+    <Fact>
+    Public Sub ALinkThatDropsByItselfReleasesTheBluetoothPort()
+        Fill("dial test", "*99#")
+        Click(Entry(), "BT_OK")
+        Click(Manager(), "BT_OK")
+        Click(GPRS, "BT_Start")
+        Ui.Run(Sub() GPRS.GetType().GetMethod("OnActivated", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(GPRS, {EventArgs.Empty}))
+        Dim status As TextBox = Ui.Run(Function() PhoneModem.Part(Of TextBox)(GPRS, "TB_Status"))
+        Assert.True(Ui.WaitFor(Function() status.Text = "Connected"), status.Text)
+        Assert.True(Ui.Run(Function() BluetoothEx.IsPort(SolvoRix.frmGPRS.C_BLUETOOTH_COMPORT)))
+        Ui.Run(Sub() PhoneModem.Part(Of Intelliprog.Net.RasEntry)(GPRS, "ras_conn").Hangup())
+        Assert.True(Ui.WaitFor(Function() status.Text = "Disconnected"), status.Text)
+        Assert.False(Ui.Run(Function() BluetoothEx.IsPort(SolvoRix.frmGPRS.C_BLUETOOTH_COMPORT)))
+        Assert.False(Ui.Run(Function() PhoneModem.Part(Of System.Windows.Forms.Timer)(GPRS, "TimerAutoPowerOff").Enabled))
+    End Sub
+
 End Class
