@@ -394,6 +394,7 @@ Public Class main
     ''' Returns the full path of the written file, or "" on any failure so callers can retry.
     ''' </summary>
     Private Function createKeyfile() As String
+        Dim f As FileStream = Nothing
         Try
             'Fetch Tokens
             token = dropboxAuth.RequestAccessToken(token)
@@ -417,7 +418,6 @@ Public Class main
                     'DO NOTHING
                 End Try
             End If
-            Dim f As FileStream
             f = File.Create(fname, 200)
 
             ' File layout is the trimmed name, CRLF, then the encrypted block on the following
@@ -425,14 +425,16 @@ Public Class main
             nm = TB_Name.Text.Trim & vbCr & vbLf
             nm = nm & Encryption.AESEncrypt("VALID_KEYFILE" & vbCr & vbLf & "YOUR_DROPBOX_APP_KEY" & vbCr & vbLf & "YOUR_DROPBOX_APP_SECRET" & vbCr & vbLf & token.Token & vbCr & vbLf & token.Secret)
             For Each c In nm
-                ' Each character becomes one byte; a character above U+00FF makes CByte throw, and
-                ' the catch returns "".
-                f.WriteByte(CByte(AscW(c)))
+                ' Each character becomes one byte (ISO 8859-1); a character above U+00FF, which the
+                ' name check lets through, has no such byte and is written as "?".
+                f.WriteByte(CByte(If(AscW(c) > 255, AscW("?"c), AscW(c))))
             Next
             f.Close()
             Return fname
 
         Catch ex As Exception
+            ' A failed write closes the file, so a retry can delete and create it again.
+            If f IsNot Nothing Then f.Close()
             Return ""
         End Try
     End Function

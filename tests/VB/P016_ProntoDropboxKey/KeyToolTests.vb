@@ -134,9 +134,12 @@ Public Class KeyToolTests
         Assert.True(Ui.WaitFor(Function() Field("TB_Path").Text = chosen))
     End Sub
 
-    <Fact>
-    Public Sub Writes_the_key_file_encrypted_once_the_user_allowed_access()
-        Type("TB_Name", "Key 1")
+    ''' <summary>The name heads the file, one byte a character; a letter above U+00FF is written as "?".</summary>
+    <Theory>
+    <InlineData("Key 1", "Key 1")>
+    <InlineData("Ключ 1", "???? 1")>
+    Public Sub Writes_the_key_file_encrypted_once_the_user_allowed_access(ByVal name As String, ByVal firstLine As String)
+        Type("TB_Name", name)
         Type("TB_Path", Folder)
         Ui.Run(Sub()
                    Dim settings = CType(Form.MainMenuStrip.Items("MI_Settings"), ToolStripMenuItem)
@@ -148,10 +151,10 @@ Public Class KeyToolTests
         Dim browser As New WebClient
         browser.UploadString("http://127.0.0.1:10201/1/oauth/authorize", "oauth_token=" & CType(token, Evvelio.Net.OAuth.OAuthToken).Token & "&allow_access=Allow")
 
-        Dim file As String = Path.Combine(Folder, "ProntoDropbox_Key 1.pkey")
-        Assert.Equal("Key file " & Folder & "\ProntoDropbox_Key 1.pkey has been created!", Message(20000))
+        Dim file As String = Path.Combine(Folder, "ProntoDropbox_" & name & ".pkey")
+        Assert.Equal("Key file " & Folder & "\ProntoDropbox_" & name & ".pkey has been created!", Message(20000))
         Dim lines As String() = IO.File.ReadAllLines(file)
-        Assert.Equal("Key 1", lines(0))
+        Assert.Equal(firstLine, lines(0))
         Dim data As Byte() = Convert.FromBase64String(lines(1))
         Dim password = GetType(ProntoDropboxKey.Encryption).GetField("C_PASSWORD", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
         Dim aes As New RijndaelManaged With {.Key = MD5.Create().ComputeHash(Encoding.UTF8.GetBytes(CStr(password))), .IV = data.Take(16).ToArray()}
