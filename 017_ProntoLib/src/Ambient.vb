@@ -163,21 +163,23 @@ Inherits MessageWindow
 	Public Sub RecalibrateCompass()
 		CalibrationData.Xsf = 1
 		CalibrationData.Ysf = 1
-		' If the extremes are equal, the factor stays 1 instead of dividing by zero.
+		' If the extremes are equal, the factor stays 1 instead of dividing by zero. The spans are
+		' taken as Double, since before any sample the extremes are still the ones that
+		' ResetCompassCalibration sets, and their Integer difference would overflow.
 		If Xmax <> Xmin Then
 			' Only the narrower axis is stretched, and the floor of 1 leaves the wider axis alone.
 			' For example, an X span of 200 and a Y span of 400 give Xsf = 2 and Ysf = 1.
-			CalibrationData.Xsf = (Ymax - Ymin) / (Xmax - Xmin)
+			CalibrationData.Xsf = (CDbl(Ymax) - Ymin) / (CDbl(Xmax) - Xmin)
 			If CalibrationData.Xsf < 1 Then CalibrationData.Xsf = 1
 		End If
 		If Ymax <> Ymin Then
-			CalibrationData.Ysf = (Xmax - Xmin) / (Ymax - Ymin)
+			CalibrationData.Ysf = (CDbl(Xmax) - Xmin) / (CDbl(Ymax) - Ymin)
 			If CalibrationData.Ysf < 1 Then CalibrationData.Ysf = 1
 		End If
 		' This equals -(Xmin + Xmax) / 2 * Xsf, which moves the centre to 0. For example, Xmin =
 		' -100 and Xmax = 300 give -100 when Xsf = 1.
-		CalibrationData.Xoff = (((Xmax - Xmin) / 2) - Xmax) * CalibrationData.Xsf
-		CalibrationData.Yoff = (((Ymax - Ymin) / 2) - Ymax) * CalibrationData.Ysf
+		CalibrationData.Xoff = (((CDbl(Xmax) - Xmin) / 2) - Xmax) * CalibrationData.Xsf
+		CalibrationData.Yoff = (((CDbl(Ymax) - Ymin) / 2) - Ymax) * CalibrationData.Ysf
 	End Sub
 
 	Public Sub SaveCalibrationData()

@@ -46,6 +46,37 @@ Public Class DeviceTests
                End Sub)
     End Sub
 
+    Private Declare Function RegisterWindowMessage Lib "coredll" (ByVal MessageName As String) As Integer
+
+    <Fact>
+    Public Sub CompassRecalibratesBeforeAndAfterItsSamples()
+        Ui.Run(Sub()
+                   Dim a As New Ambient()
+                   Try
+                       ' right after a reset no sample has come yet: the scale factors stay neutral
+                       a.ResetCompassCalibration()
+                       a.RecalibrateCompass()
+                       Assert.Equal(1.0, a.CalibrationData.Xsf)
+                       Assert.Equal(1.0, a.CalibrationData.Ysf)
+                       ' the calibration words, then samples (X in the low half, Y in the high half)
+                       ' from X -100 to 100 and Y -150 to 250: X is stretched to Y's span of 400
+                       Microsoft.WindowsCE.Forms.MessageWindow.SendMessage(Microsoft.WindowsCE.Forms.Message.Create(a.Hwnd, RegisterWindowMessage("WM_PRONTO_AMBIENT_CAL"), IntPtr.Zero, IntPtr.Zero))
+                       a.ResetCompassCalibration()
+                       For Each xy As Integer() In {New Integer() {-100, -150}, New Integer() {100, 250}}
+                           Dim w As Integer = (xy(0) And &HFFFF) Or (xy(1) << 16)
+                           Microsoft.WindowsCE.Forms.MessageWindow.SendMessage(Microsoft.WindowsCE.Forms.Message.Create(a.Hwnd, RegisterWindowMessage("WM_PRONTO_AMBIENT_DATA"), New IntPtr(w), IntPtr.Zero))
+                       Next
+                       a.RecalibrateCompass()
+                       Assert.Equal(2.0, a.CalibrationData.Xsf)
+                       Assert.Equal(1.0, a.CalibrationData.Ysf)
+                       Assert.Equal(0.0, a.CalibrationData.Xoff)
+                       Assert.Equal(-50.0, a.CalibrationData.Yoff)
+                   Finally
+                       a.Dispose()
+                   End Try
+               End Sub)
+    End Sub
+
     <Fact>
     Public Sub LicenceCheckRefusesAPresentLicence()
         Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "P017_licence.lic")
