@@ -386,7 +386,7 @@ Partial Public Class BluetoothEx
     Private Declare Function BthCloseConnection Lib "btdrt" (ByVal handle As Short) As Integer
 
     Private Declare Function BthReadLinkPolicySettings Lib "btdrt" (ByRef pba As BT_ADDR, ByRef LPS As Short) As Integer
-    Private Declare Function BthWriteLinkPolicySettings Lib "btdrt" (ByRef pba As BT_ADDR, ByRef LPS As Short) As Integer
+    Private Declare Function BthWriteLinkPolicySettings Lib "btdrt" (ByRef pba As BT_ADDR, ByVal LPS As Short) As Integer
 
     Private Declare Function BthReadAuthenticationEnable Lib "btdrt" (ByRef ae As Byte) As Integer
     Private Declare Function BthWriteAuthenticationEnable Lib "btdrt" (ByVal ae As Byte) As Integer
