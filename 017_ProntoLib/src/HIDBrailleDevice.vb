@@ -186,8 +186,9 @@ Public Class HIDDataChannel
                         RemainingData = RemainingData - PAYLOAD_SIZE
                     End If
 
-                    ' try to send a packet, but quit if message bus isn't present
-                    Dim result As ReadWriteResult = mqOut.Send(msgOut, 0)
+                    ' try to send a packet, waiting for room while the reader drains the queue
+                    ' (infinite timeout), but quit if message bus isn't present
+                    Dim result As ReadWriteResult = mqOut.Send(msgOut, -1)
                     System.Threading.Thread.Sleep(0)
 
                     ' check for error condition when packet incomplete and stop any further transfers

@@ -171,6 +171,41 @@ Public Class HidHostTests
     End Sub
 End Class
 
+''' <summary>The braille device's data channel, with the test as the reader at the other end of its queue.</summary>
+Public Class HIDDataChannelTests
+    <Fact>
+    Public Sub SendWaitsForTheReaderToMakeRoomForALongPacket()
+        ' 20 blocks of 59 bytes, more than the 16 the queue holds
+        Dim data(20 * 59 - 1) As Byte
+        For i As Integer = 0 To data.Length - 1
+            data(i) = CByte(i And &HFF)
+        Next
+        Dim peer As New OpenNETCF.WindowsCE.Messaging.P2PMessageQueue(True, "HIDDataChannelOut", 64, 16)
+        Dim chan As HIDDataChannel = Nothing
+        Dim got As New List(Of Byte)
+        ' the reader starts to drain the queue only a moment after the packet went out
+        Dim reader As New Threading.Thread(Sub()
+                                               Threading.Thread.Sleep(300)
+                                               Dim m As New OpenNETCF.WindowsCE.Messaging.Message()
+                                               While got.Count < data.Length AndAlso peer.Receive(m, 2000) = OpenNETCF.WindowsCE.Messaging.ReadWriteResult.Success
+                                                   got.AddRange(m.MessageBytes.Skip(5).Take(m.MessageBytes(0) - 4))
+                                               End While
+                                           End Sub)
+        Try
+            Ui.Run(Sub() chan = New HIDDataChannel())
+            reader.Start()
+            Assert.True(chan.Send(data))
+            reader.Join()
+            Assert.Equal(data, got.ToArray)
+        Finally
+            Ui.Run(Sub()
+                       If chan IsNot Nothing Then chan.Dispose()
+                   End Sub)
+            peer.Close()
+        End Try
+    End Sub
+End Class
+
 Public Class Mp3PlayerTests
     <Fact>
     Public Sub PlaysAFileToItsEnd()
