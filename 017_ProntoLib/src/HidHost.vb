@@ -229,6 +229,9 @@ Public Class HidHost
                     Case WAIT_OBJECT_0 + 1
                         ' evInTerminate signaled -> terminate
                         Exit While
+                    Case Else
+                        ' the wait failed: Close has closed the handles already -> terminate
+                        Exit While
                 End Select
             End While
         End Sub
@@ -414,7 +417,7 @@ Public Class HidHost
                     End If
                     input_queue = New Queue(Of Byte())
                     ' Auto-reset, initially unsignaled, unnamed. Setting it is the only way
-                    ' InProc ends other than a receive failure.
+                    ' InProc ends other than a receive or wait failure.
                     evInTerminate = CreateEvent(0, 0, 0, 0)
                     thIn = New Threading.Thread(AddressOf InProc)
                     thIn.IsBackground = True ' Terminate in background when application exited
