@@ -101,10 +101,8 @@ Public Class PowerManagement
     Public Overloads Sub Dispose()
         If Me.disposed = False Then
             MHUnregisterInputClient(Me.Hwnd.ToInt32)
-            ' ph is shared, so disposing any instance releases the port for every instance and for
-            ' ChargerState.
-            PortFree(ph)
-            ph = 0
+            ' ph is shared and made once per process by the shared constructor, so an instance
+            ' leaves it to the other instances and to ChargerState.
             Me.disposed = True
         End If
 
