@@ -1027,7 +1027,7 @@ Public Class ProntoInputEx
     End Structure
 
     Private Const KBDI_AUTOREPEAT_INFO_ID As Integer = 1
-    Private Const NWUS_KEYBD_REPEAT_CHANGED As Integer = 2
+    Private Const NWUS_KEYBD_REPEAT_CHANGED As Integer = 1
     Private Const RK_CONTROL_PANEL_KEYBD As String = "ControlPanel\Keybd"
 
     Public Shared Property KeyboardAutorepeatInitialDelay() As Integer
