@@ -777,10 +777,10 @@ Partial Public Class Utilities
 
         ValLen = Value.Length
         ValChars = New Char(ValLen) {}
-        ValChars = Value.ToCharArray()
-        ' The length is in bytes for UTF-16 with no terminator. For example, "abc" is written as 6
-        ' bytes.
-        RetCode = RegSetValueExW(KeyHandle, Hive, 0, RegDataTypes.REG_SZ, Value.ToCharArray(), ValLen * 2)
+        Value.CopyTo(0, ValChars, 0, ValLen)
+        ' The length is in bytes for UTF-16 with the terminator, as RegReadValue expects. For
+        ' example, "abc" is written as 8 bytes.
+        RetCode = RegSetValueExW(KeyHandle, Hive, 0, RegDataTypes.REG_SZ, ValChars, (ValLen + 1) * 2)
         MyReturn = (RetCode = 0)
         RetCode = RegCloseKey(KeyHandle)
 
