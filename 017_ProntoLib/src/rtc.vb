@@ -81,10 +81,11 @@ Public Class RTC
             Dim td As DateTime = Now()
             ' The clock year is not read, so the current system year is used. The constructor
             ' throws ArgumentOutOfRangeException if the values form no valid date in that year.
+            ' The masks drop the weekday, year and hour format bits before the BCD conversion.
             Dim tt As New DateTime(td.Year, _
-                Bcd2Bin(tb(4)) And &H1F, _
-                Bcd2Bin(tb(3)) And &H3F, _
-                Bcd2Bin(tb(2)) And &H3F, _
+                Bcd2Bin(tb(4) And &H1F), _
+                Bcd2Bin(tb(3) And &H3F), _
+                Bcd2Bin(tb(2) And &H3F), _
                 CInt(Bcd2Bin(tb(1))), _
                 CInt(Bcd2Bin(tb(0))))
             Return tt
