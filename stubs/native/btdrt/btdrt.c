@@ -129,7 +129,7 @@ int BthRemoteNameQuery(BT_ADDR *a, int cbuf, int *required, uint16_t *name)
 
 int BthGetRemoteCOD(BT_ADDR *a, int32_t *cod) { peer *p = find(a); if (!p) return ERROR_NOT_FOUND; *cod = p->cod; return ERROR_SUCCESS; }
 int BthReadLinkPolicySettings(BT_ADDR *a, int16_t *lps) { peer *p = find(a); if (!p) return ERROR_NOT_FOUND; *lps = p->policy; return ERROR_SUCCESS; }
-int BthWriteLinkPolicySettings(BT_ADDR *a, int16_t *lps) { peer *p = find(a); if (!p) return ERROR_NOT_FOUND; p->policy = *lps; return ERROR_SUCCESS; }
+int BthWriteLinkPolicySettings(BT_ADDR *a, int16_t lps) { peer *p = find(a); if (!p) return ERROR_NOT_FOUND; p->policy = lps; return ERROR_SUCCESS; }
 int BthGetRole(BT_ADDR *a, int16_t *role) { peer *p = find(a); if (!p || !p->conn) return ERROR_NOT_FOUND; *role = p->role; return ERROR_SUCCESS; }
 int BthSwitchRole(BT_ADDR *a, int16_t role) { peer *p = find(a); if (!p || !p->conn) return ERROR_NOT_FOUND; p->role = role; return ERROR_SUCCESS; }
 int BthReadRSSI(BT_ADDR *a, int8_t *rssi) { peer *p = find(a); if (!p || !p->conn) return ERROR_NOT_FOUND; *rssi = -40; return ERROR_SUCCESS; }
