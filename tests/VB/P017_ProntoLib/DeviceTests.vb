@@ -46,6 +46,37 @@ Public Class DeviceTests
                End Sub)
     End Sub
 
+    Private Declare Function RegisterWindowMessage Lib "coredll" (ByVal MessageName As String) As Integer
+
+    <Fact>
+    Public Sub CompassRecalibratesBeforeAndAfterItsSamples()
+        Ui.Run(Sub()
+                   Dim a As New Ambient()
+                   Try
+                       ' right after a reset no sample has come yet: the scale factors stay neutral
+                       a.ResetCompassCalibration()
+                       a.RecalibrateCompass()
+                       Assert.Equal(1.0, a.CalibrationData.Xsf)
+                       Assert.Equal(1.0, a.CalibrationData.Ysf)
+                       ' the calibration words, then samples (X in the low half, Y in the high half)
+                       ' from X -100 to 100 and Y -150 to 250: X is stretched to Y's span of 400
+                       Microsoft.WindowsCE.Forms.MessageWindow.SendMessage(Microsoft.WindowsCE.Forms.Message.Create(a.Hwnd, RegisterWindowMessage("WM_PRONTO_AMBIENT_CAL"), IntPtr.Zero, IntPtr.Zero))
+                       a.ResetCompassCalibration()
+                       For Each xy As Integer() In {New Integer() {-100, -150}, New Integer() {100, 250}}
+                           Dim w As Integer = (xy(0) And &HFFFF) Or (xy(1) << 16)
+                           Microsoft.WindowsCE.Forms.MessageWindow.SendMessage(Microsoft.WindowsCE.Forms.Message.Create(a.Hwnd, RegisterWindowMessage("WM_PRONTO_AMBIENT_DATA"), New IntPtr(w), IntPtr.Zero))
+                       Next
+                       a.RecalibrateCompass()
+                       Assert.Equal(2.0, a.CalibrationData.Xsf)
+                       Assert.Equal(1.0, a.CalibrationData.Ysf)
+                       Assert.Equal(0.0, a.CalibrationData.Xoff)
+                       Assert.Equal(-50.0, a.CalibrationData.Yoff)
+                   Finally
+                       a.Dispose()
+                   End Try
+               End Sub)
+    End Sub
+
     <Fact>
     Public Sub LicenceCheckRefusesAPresentLicence()
         Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "P017_licence.lic")
@@ -136,6 +167,41 @@ Public Class HidHostTests
             qIn.Close()
             qOut.Close()
             qFeature.Close()
+        End Try
+    End Sub
+End Class
+
+''' <summary>The braille device's data channel, with the test as the reader at the other end of its queue.</summary>
+Public Class HIDDataChannelTests
+    <Fact>
+    Public Sub SendWaitsForTheReaderToMakeRoomForALongPacket()
+        ' 20 blocks of 59 bytes, more than the 16 the queue holds
+        Dim data(20 * 59 - 1) As Byte
+        For i As Integer = 0 To data.Length - 1
+            data(i) = CByte(i And &HFF)
+        Next
+        Dim peer As New OpenNETCF.WindowsCE.Messaging.P2PMessageQueue(True, "HIDDataChannelOut", 64, 16)
+        Dim chan As HIDDataChannel = Nothing
+        Dim got As New List(Of Byte)
+        ' the reader starts to drain the queue only a moment after the packet went out
+        Dim reader As New Threading.Thread(Sub()
+                                               Threading.Thread.Sleep(300)
+                                               Dim m As New OpenNETCF.WindowsCE.Messaging.Message()
+                                               While got.Count < data.Length AndAlso peer.Receive(m, 2000) = OpenNETCF.WindowsCE.Messaging.ReadWriteResult.Success
+                                                   got.AddRange(m.MessageBytes.Skip(5).Take(m.MessageBytes(0) - 4))
+                                               End While
+                                           End Sub)
+        Try
+            Ui.Run(Sub() chan = New HIDDataChannel())
+            reader.Start()
+            Assert.True(chan.Send(data))
+            reader.Join()
+            Assert.Equal(data, got.ToArray)
+        Finally
+            Ui.Run(Sub()
+                       If chan IsNot Nothing Then chan.Dispose()
+                   End Sub)
+            peer.Close()
         End Try
     End Sub
 End Class
