@@ -176,6 +176,14 @@ Public Class Playlist
             oCrtSong = Nothing
             RaiseEvent RemovedAt(nIndex)
         Else
+            ' A song before the current one moves the current one up a place. Removing the
+            ' current one leaves nothing selected.
+            If nIndex < nCrtSong Then
+                nCrtSong -= 1
+            ElseIf nIndex = nCrtSong Then
+                nCrtSong = -1
+                oCrtSong = Nothing
+            End If
             RaiseEvent RemovedAt(nIndex)
             If bSelectNext Then
                 ' The song that moved into the removed slot is selected. If the last song was

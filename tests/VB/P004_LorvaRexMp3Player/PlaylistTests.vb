@@ -42,6 +42,23 @@ Public Class PlaylistTests
     End Sub
 
     <Fact>
+    Public Sub RemovingASongWithoutSelectingNextKeepsTheCurrentOneOrNone()
+        Dim pl As Playlist = ABC()
+        pl.SelectLast()
+        pl.RemoveSongAt(0, False)
+        Assert.Equal(2, pl.Position)
+        Assert.True(pl.IsLast)
+        pl.SelectPrevious()
+        Assert.Equal(1, pl.Position)
+        Assert.Equal(0, pl.FindSong(pl.CurrentSong))
+        pl.RemoveSongAt(0, False)
+        Assert.Equal(0, pl.Position)
+        Assert.Null(pl.CurrentSong)
+        pl.SelectNext()
+        Assert.Equal(1, pl.Position)
+    End Sub
+
+    <Fact>
     Public Sub RandomPlaysEverySongOnceBeforeAnyRepeats()
         Dim pl As Playlist = ABC()
         Dim picked As New List(Of Integer)
