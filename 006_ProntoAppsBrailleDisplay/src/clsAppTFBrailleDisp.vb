@@ -1008,6 +1008,8 @@ Partial Public Class clsAppTFBrailleDisp
             '
             ' Find the window
             EnumWindows(pAddress, 0)
+            ' Only the pointer goes to EnumWindows, so the delegate is kept alive until it returns.
+            GC.KeepAlive(EnumProc)
             '
         Catch
             strChildWindows = "Error"
