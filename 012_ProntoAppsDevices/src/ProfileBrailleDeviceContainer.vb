@@ -124,7 +124,7 @@ Public Class ProfileBrailleDeviceContainer
             aryLiProfileBrailleDevices.Insert(Math.Min(objProfileBrailleDevicePara.ID, aryLiProfileBrailleDevices.Count), objProfileBrailleDevicePara)
             Pronto.FormReader.WriteUserData(objProfileBrailleDevicePara, C_PROFILEBRAILLEDEVICES_USERFILE, "ID_" & objProfileBrailleDevicePara.ID.ToString)
             ' The count is rewritten only when a profile is added. Deleting never lowers it.
-            objclsGeneralSettings.ProfileCount = aryLiProfileBrailleDevices.Count
+            objclsGeneralSettings.ProfileCount = Math.Max(objclsGeneralSettings.ProfileCount, objProfileBrailleDevicePara.ID + 1)
             Pronto.FormReader.WriteUserData(objclsGeneralSettings, C_PROFILEBRAILLEDEVICES_USERFILE, C_PROFILEBRAILLEDEVICES_SECTION_GENERAL)
 
         Catch objException As Exception
