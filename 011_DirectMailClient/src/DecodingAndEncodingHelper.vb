@@ -156,8 +156,9 @@ Public Class DecodingAndEncodingHelper
 
         '''just in case but its already done after decoding if there is no part for a specific content type
         '''it should be cobered by the last else
+        '''(from a file, Message holds the file name and not the message)
         If String.IsNullOrEmpty(decodedMessageBody) Then
-            If MyMime IsNot Nothing AndAlso Not String.IsNullOrEmpty(MyMime.Message) Then
+            If MyMime IsNot Nothing AndAlso Not bDecodeFromFile AndAlso Not String.IsNullOrEmpty(MyMime.Message) Then
                 decodedMessageBody = MyMime.Message
             End If
         End If

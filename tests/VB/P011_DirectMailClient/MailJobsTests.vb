@@ -322,6 +322,11 @@ Public Class MailJobsTests
         Dim decoded As MailMessage = MailMessage.FromTempXML(Root & "Temporary\", m.messageID)
         Assert.Equal("See the file.", decoded.MessageBody.Trim())
         Assert.Equal("a.pdf", decoded.attachmentsList.Single().FileName)
+        ' a message with an empty body gives an empty text
+        File.WriteAllText(Root & "Inbox\" & m.emlFileName, "From: ann@test.local" & vbCrLf & "Subject: Empty" & vbCrLf & vbCrLf)
+        Ui.Run(Sub() Client().DecodeMessage(m, Client().folders.Inbox))
+        RunOperations()
+        Assert.Equal("", MailMessage.FromTempXML(Root & "Temporary\", m.messageID).MessageBody)
     End Sub
 
     <Fact>
