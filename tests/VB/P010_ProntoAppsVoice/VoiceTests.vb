@@ -150,8 +150,9 @@ Public Class VoiceTests
     <Fact>
     Public Sub RecordsAnAlarmSoundUnderTheNextHigherNumber()
         Dim beep As String = Pronto.Strings.Pathes.Beep() & "\timalarm_"
-        WriteWav(beep & "97.wav", 10)
+        ' the higher number is written last, so a folder that lists the newest first lists it before 03
         WriteWav(beep & "03.wav", 10)
+        WriteWav(beep & "97.wav", 10)
         Try
             OpenFree(300)
             Click("miRecAlarm")
