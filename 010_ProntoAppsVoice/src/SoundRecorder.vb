@@ -96,13 +96,13 @@ Public Class SoundRecorder
 
     ' stop recording
     Public Sub stop_recording()
-        ' With no current job nothing is stopped; if the recording has not begun yet, StopPending
-        ' makes the begin handler stop it at once.
+        ' With no current job, or a playback, nothing is stopped; if the recording has not begun
+        ' yet, StopPending makes the begin handler stop it at once.
         If is_playing_num = 0 Then Exit Sub
         ' stop recording immedeatly
         If IsRecording Then
             sr.Stopp()
-        Else
+        ElseIf get_data(is_playing_num).rec Then
             ' recording not yet started: register some to unregister later
             StopPending = True : Exit Sub
         End If

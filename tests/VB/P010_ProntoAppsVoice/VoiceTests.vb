@@ -166,6 +166,30 @@ Public Class VoiceTests
     End Sub
 
     <Fact>
+    Public Sub StopRecordingDuringAPlaybackLeavesTheNextRecordingWhole()
+        Dim memo As String = "\Storage Card\VoiceStopTest.wav"
+        Dim made As String = "\Storage Card\VoiceStopTestRec.wav"
+        WriteWav(memo, 500)
+        Try
+            OpenFree(1500)
+            Dim rec As SoundRecorder = Ui.Run(Function() DirectCast(Cal.Member(Form(), "SoundRecorder"), SoundRecorder))
+            Ui.Run(Sub() rec.playback(memo))
+            Assert.True(Ui.WaitFor(Function() CBool(Cal.Member(rec, "IsPlaying"))))
+            Ui.Run(Sub() rec.stop_recording())
+            Assert.True(Ui.WaitFor(Function() Not CBool(Cal.Member(rec, "IsPlaying"))))
+            Dim done As Boolean
+            Ui.Run(Sub() AddHandler rec.sr.OnRecordingComplete, Sub() done = True)
+            Ui.Run(Sub() rec.record(made, 500, 8000, 0, "WAV"))
+            Assert.True(Ui.WaitFor(Function() done))
+            ' 500 ms at 8 kHz, 16-bit mono are 8000 bytes after the header; a stopped one has none
+            Assert.InRange(File.ReadAllBytes(made).Length, 44 + 8000 \ 2, 44 + 8000 * 2)
+        Finally
+            File.Delete(memo)
+            File.Delete(made)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TakesARecordTimeOf10To120MinutesAndKeepsItInTheUserData()
         OpenFree(1500)
         Dim dlg As RecordTime = Ui.Run(Function() DirectCast(Cal.Member(Form(), "RecTimeDlg"), RecordTime))
