@@ -103,8 +103,8 @@ Public Class FMRadio
         If bAutomaticPresetOperation Then
             AddToTempRadioStationsArray(Freq)
             ' Collecting stops once AddToTempRadioStationsArray meets a frequency it already holds
-            ' and clears bAutomaticPresetOperation.
-            SeekUP(Nothing)
+            ' and clears bAutomaticPresetOperation; then no further seek starts.
+            If bAutomaticPresetOperation Then SeekUP(Nothing)
         Else
             ' A seek gives no station name, so the frequency text serves as the name. A new station
             ' object, so that a preset slot holding the previous one keeps it.

@@ -82,8 +82,11 @@ Public Class FMRadioTests
         Assert.True(Ui.WaitFor(Function() Stored(3) = "101.7", 20000), "slot 3 holds " & Stored(3))
         Assert.Equal("89.4", Stored(1))
         Assert.Equal("94.3", Stored(2))
+        ' the second 89.4 ended the collecting: no further seek took the radio on to 94.3
+        Assert.Equal(89.4, ProntoLib.Radio.TunePosition)
         Ui.Answer("OK")
         Assert.Contains("speech: 3 stations found", Ui.TakeOutput())
+        Assert.True(Ui.WaitFor(Function() Info() = "1 89.4"), Info())
     End Sub
 
     <Fact>
