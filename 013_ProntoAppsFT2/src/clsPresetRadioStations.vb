@@ -142,6 +142,9 @@ Public Class clsPresetRadioStations
         'se sono più di 10 prendo i primi 10 senza ordinarli.
         If AutoFMRadioStations.Count > 10 Then
             Dim i As Integer = 0
+            ' A new list each run: the one of an earlier run may hold its stations or be that
+            ' run's caller's list.
+            FMRStationsForAutomaticPreset = New ArrayList()
             For i = 0 To 9
                 FMRStationsForAutomaticPreset.Add(AutoFMRadioStations.Item(i))
             Next

@@ -90,6 +90,36 @@ Public Class FMRadioTests
     End Sub
 
     <Fact>
+    Public Sub AutomaticPresetOfMoreThanTenStationsTwiceStoresTheFirstTenOfEachRun()
+        Dim band As String = IO.Path.GetTempFileName()
+        Environment.SetEnvironmentVariable("PRONTO_RADIO_STATIONS", band)
+        Try
+            Pick("miStart", "Frequency 88 MHz")
+            For Each decimals As String In New String() {".1", ".3"}
+                Dim lines As New List(Of String)
+                For mhz As Integer = 90 To 101
+                    lines.Add(mhz & decimals & " 4 1")
+                Next
+                IO.File.WriteAllLines(band, lines.ToArray())
+                Ui.TakeOutput()
+                Ui.Run(Sub() Cal.Click(Radio(), "miAutomaticPreset"))
+                Assert.True(Ui.WaitFor(Function() Stored(10) = "99" & decimals, 20000), "slot 10 holds " & Stored(10))
+                Ui.Answer("OK")
+                Dim said As String = Ui.TakeOutput()
+                Assert.Contains("speech: 12 stations found. 10 radio stations are stored", said)
+                Assert.DoesNotContain("Unable to save", said)
+                Assert.True(Ui.WaitFor(Function() Info() = "1 90" & decimals), Info())
+                For slot As Integer = 1 To 10
+                    Assert.Equal((89 + slot) & decimals, Stored(slot))
+                Next
+            Next
+        Finally
+            Environment.SetEnvironmentVariable("PRONTO_RADIO_STATIONS", Nothing)
+            IO.File.Delete(band)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub RadioStationInfo()
         Pick("miManualTuneIn", "")
         Ui.Run(Sub()
