@@ -124,6 +124,32 @@ Public Class EmailClientTests
     End Sub
 
     <Fact>
+    Public Sub AccountsAnInactiveImapAccountShownAfterAnActivePopAccountStaysInactive()
+        Ready()
+        Dim f As Form = AccountsDialog()
+        Dim s As Form = Ui.Run(Function() DirectCast(Cal.Member(f, "formAccountSettings"), Form))
+        ' an IMAP account left out when receiving
+        Press(f, "btnAdd")
+        Ui.Run(Sub() Cal.Check(s, "chkIncludeThisAccountWhenReceivingMessages", False))
+        EnterAccount("Idle", "ft2idle", True)
+        Assert.True(Ui.WaitFor(Function() Not s.Visible), Forget())
+        Dim idle As Account = Ui.Run(Function() DirectCast(Cal.Member(f, "oMailAccounts"), Accounts).ReturnAccountBasedOnEmailAddress("ft2idle@test.local"))
+        Assert.False(idle.oIMAPSettings.bActive)
+        ' the active Pop account is looked at first, then the idle one
+        SelectAccount(f, "Pop")
+        Ui.Run(Sub() Cal.Click(f, "btnEdit"))
+        Assert.True(Ui.Run(Function() DirectCast(Cal.Member(s, "chkIncludeThisAccountWhenReceivingMessages"), CheckBox).Checked))
+        Ui.Run(Sub() Cal.Click(s, "btnCancel"))
+        SelectAccount(f, "Idle")
+        Ui.Run(Sub() Cal.Click(f, "btnEdit"))
+        Assert.False(Ui.Run(Function() DirectCast(Cal.Member(s, "chkIncludeThisAccountWhenReceivingMessages"), CheckBox).Checked))
+        Ui.Run(Sub() Cal.Click(s, "btnCancel"))
+        Assert.False(idle.oIMAPSettings.bActive)
+        Press(f, "btnCancel")
+        Assert.True(Ui.WaitFor(Function() Not f.Visible))
+    End Sub
+
+    <Fact>
     Public Sub AccountsAddAndDeleteOne()
         Ready()
         Dim f As Form = AccountsDialog()
