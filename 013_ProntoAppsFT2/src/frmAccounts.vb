@@ -164,9 +164,11 @@ Imports DirectMailClient
             RaiseEvent CleanUpDataForAccount((TryCast(lstAccounts.SelectedItem, Email.Tools.Account)).sAccountUID)
             oMailAccounts.Items.Remove(TryCast(lstAccounts.SelectedItem, Email.Tools.Account))
          End If
+         ' Cleared so that the refresh selects the top entry, the default while it remains, and
+         ' not an account edited before.
+         oLastEditedAccount = Nothing
          RefreshAccountsList()
-         ' Whichever account is selected after the refresh becomes the default. This is the top
-         ' entry unless a previously edited account is reselected.
+         ' Whichever account is selected after the refresh becomes the default: the top entry.
          SetDefaultAccount()
       End If
 

@@ -158,12 +158,20 @@ Public Class EmailClientTests
         Press(f, "btnOK")
         Assert.True(Ui.WaitFor(Function() SavedAccount("ft2spare@test.local") IsNot Nothing))
         f = AccountsDialog()
+        ' Imap, not the default, is edited first: deleting Spare leaves Pop the default
+        SelectAccount(f, "Imap")
+        Ui.Run(Sub() Cal.Click(f, "btnEdit"))
+        Dim s As Form = Ui.Run(Function() DirectCast(Cal.Member(f, "formAccountSettings"), Form))
+        Press(s, "btnOK")
+        Assert.True(Ui.WaitFor(Function() Not s.Visible), Forget())
         SelectAccount(f, "Spare")
         Press(f, "btnDelete")
         Ui.Answer("Yes")
         Assert.True(Ui.WaitFor(Function() Not DirectCast(Cal.Member(f, "lstAccounts"), ListBox).Items.Cast(Of Object)().Any(Function(o) o.ToString().StartsWith("Spare"))))
+        Assert.Equal("Pop", Ui.Run(Function() DirectCast(Cal.Member(f, "oMailAccounts"), Accounts).DefaultAccount.sAccountName))
         Press(f, "btnOK")
         Assert.True(Ui.WaitFor(Function() SavedAccount("ft2spare@test.local") Is Nothing))
+        Assert.True(SavedAccount("ft2pop@test.local").bDefaultAccount)
         Assert.Null(Ui.Run(Function() Engine().accounts.ReturnAccountBasedOnEmailAddress("ft2spare@test.local")))
     End Sub
 
