@@ -497,11 +497,12 @@ Partial Public Class frmDirectEmailClient
         Dim arrToBeClosed As New List(Of OpenEmailInfo)
         arrToBeClosed.AddRange(openEmailsList)
         Dim isAtLeastOneNewMessageOpened As Boolean = False
-        ' Iterates a copy of the list. New emails are left open, and the list is cleared only when
-        ' none of them remain.
+        ' Iterates a copy of the list. Each closed email leaves the list; new emails are left open
+        ' and stay in it.
         For Each openEmailData As OpenEmailInfo In arrToBeClosed
             If openEmailData.isNewEmail = False Then
                 CloseMessage(openEmailData, True)
+                openEmailsList.Remove(openEmailData)
             Else
                 isAtLeastOneNewMessageOpened = True
             End If
