@@ -75,6 +75,12 @@ Public Class EmailClientTests
                End Sub)
     End Sub
 
+    ''' <summary>Opens the account's settings from the accounts dialog, as its Edit button does.</summary>
+    Private Shared Sub EditAccount(ByVal f As Form, ByVal name As String)
+        SelectAccount(f, name)
+        Ui.Run(Sub() Cal.Click(f, "btnEdit"))
+    End Sub
+
     Private Shared Function SavedAccount(ByVal address As String) As Account
         Return Settings.FromFile(Pronto.Strings.Pathes.User & "\EmailAccountsDataAndSettings.xml").Accounts.ReturnAccountBasedOnEmailAddress(address)
     End Function
@@ -111,8 +117,7 @@ Public Class EmailClientTests
     Public Sub AccountsEditOne()
         Ready()
         Dim f As Form = AccountsDialog()
-        SelectAccount(f, "Pop")
-        Ui.Run(Sub() Cal.Click(f, "btnEdit"))
+        EditAccount(f, "Pop")
         Dim s As Form = Ui.Run(Function() DirectCast(Cal.Member(f, "formAccountSettings"), Form))
         Ui.Run(Sub() Cal.SetText(s, "txtYourName", "Ann Pop"))
         Forget()
@@ -136,12 +141,10 @@ Public Class EmailClientTests
         Dim idle As Account = Ui.Run(Function() DirectCast(Cal.Member(f, "oMailAccounts"), Accounts).ReturnAccountBasedOnEmailAddress("ft2idle@test.local"))
         Assert.False(idle.oIMAPSettings.bActive)
         ' the active Pop account is looked at first, then the idle one
-        SelectAccount(f, "Pop")
-        Ui.Run(Sub() Cal.Click(f, "btnEdit"))
+        EditAccount(f, "Pop")
         Assert.True(Ui.Run(Function() DirectCast(Cal.Member(s, "chkIncludeThisAccountWhenReceivingMessages"), CheckBox).Checked))
         Ui.Run(Sub() Cal.Click(s, "btnCancel"))
-        SelectAccount(f, "Idle")
-        Ui.Run(Sub() Cal.Click(f, "btnEdit"))
+        EditAccount(f, "Idle")
         Assert.False(Ui.Run(Function() DirectCast(Cal.Member(s, "chkIncludeThisAccountWhenReceivingMessages"), CheckBox).Checked))
         Ui.Run(Sub() Cal.Click(s, "btnCancel"))
         Assert.False(idle.oIMAPSettings.bActive)
@@ -159,8 +162,7 @@ Public Class EmailClientTests
         Assert.True(Ui.WaitFor(Function() SavedAccount("ft2spare@test.local") IsNot Nothing))
         f = AccountsDialog()
         ' Imap, not the default, is edited first: deleting Spare leaves Pop the default
-        SelectAccount(f, "Imap")
-        Ui.Run(Sub() Cal.Click(f, "btnEdit"))
+        EditAccount(f, "Imap")
         Dim s As Form = Ui.Run(Function() DirectCast(Cal.Member(f, "formAccountSettings"), Form))
         Press(s, "btnOK")
         Assert.True(Ui.WaitFor(Function() Not s.Visible), Forget())
@@ -197,8 +199,7 @@ Public Class EmailClientTests
         Dim f As Form = AccountsDialog()
         Dim s As Form = Ui.Run(Function() DirectCast(Cal.Member(f, "formAccountSettings"), Form))
         ' Pop sends with SSL on port 587; each account then shows its own stored SMTP port
-        SelectAccount(f, "Pop")
-        Ui.Run(Sub() Cal.Click(f, "btnEdit"))
+        EditAccount(f, "Pop")
         Ui.Run(Sub()
                    Cal.Check(s, "chkSMTPuseSSL", True)
                    Cal.SetText(s, "txtSMTPPort", "587")
@@ -206,8 +207,7 @@ Public Class EmailClientTests
         Press(s, "btnOK")
         Assert.True(Ui.WaitFor(Function() Not s.Visible), Forget())
         For Each account As String() In New String()() {New String() {"Imap", "10625"}, New String() {"Pop", "587"}}
-            SelectAccount(f, account(0))
-            Ui.Run(Sub() Cal.Click(f, "btnEdit"))
+            EditAccount(f, account(0))
             Assert.Equal(account(1), Shown(s, "txtSMTPPort"))
             Ui.Run(Sub() Cal.Click(s, "btnCancel"))
         Next
@@ -232,8 +232,7 @@ Public Class EmailClientTests
         Ready()
         Dim f As Form = AccountsDialog()
         Dim s As Form = Ui.Run(Function() DirectCast(Cal.Member(f, "formAccountSettings"), Form))
-        SelectAccount(f, "Imap")
-        Ui.Run(Sub() Cal.Click(f, "btnEdit"))
+        EditAccount(f, "Imap")
         Press(s, "btnAdvancedSettings")
         Dim adv As Form = Dialog("formAdvIMAPSettings")
         Assert.True(Ui.WaitFor(Function() adv.Visible), "IMAP folders form")
