@@ -155,7 +155,17 @@ namespace Evvelio.Util
                 
                 if (Evvelio.Util.Tools.Compare(m.Groups["encoding_type"].Value, "b"))
                 {
-                    byte[] bytes = Convert.FromBase64String(m.Groups["text"].Value);
+                    byte[] bytes;
+                    try
+                    {
+                        bytes = Convert.FromBase64String(m.Groups["text"].Value);
+                    }
+                    catch (FormatException)
+                    {
+                        // Malformed base64 keeps its text undecoded, as a malformed =XX escape
+                        // does in the Q branch.
+                        return text;
+                    }
                     text = enc.GetString(bytes, 0, bytes.Length);
                 }
                 else if (Evvelio.Util.Tools.Compare(m.Groups["encoding_type"].Value, "q"))

@@ -11,6 +11,8 @@ namespace CSTests.P001_Evvelio
         public void DecodesEncodedWordsInHeaders()
         {
             Assert.Equal("Grüße aus Köln", Tools.DecodeText("=?utf-8?q?Gr=C3=BC=C3=9Fe_aus?= =?ISO-8859-1?B?IEv2bG4=?="));
+            // a malformed base64 word keeps its text, and the words beside it are still decoded
+            Assert.Equal("Re: w6ké", Tools.DecodeText("Re: =?utf-8?B?w6k?= =?utf-8?B?w6k=?="));
         }
 
         [Fact]
