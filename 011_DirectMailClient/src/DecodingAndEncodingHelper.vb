@@ -594,8 +594,8 @@ Public Class DecodingAndEncodingHelper
         Try
             Dim eventCategoryStringBuilder As New System.Text.StringBuilder()
             eventCategoryStringBuilder.AppendLine("Message-ID: " & oMailMessage.messageID)
-            ' Day and month names follow the current culture.
-            eventCategoryStringBuilder.AppendLine("Date: " & oMailMessage.dateMsg.ToString("ddd, dd MMM yyyy HH':'mm':'ss zzzz"))
+            ' RFC 5322 form: English day and month names, and the zone as +hhmm without a colon.
+            eventCategoryStringBuilder.AppendLine("Date: " & Regex.Replace(oMailMessage.dateMsg.ToString("ddd, dd MMM yyyy HH':'mm':'ss zzzz", Globalization.CultureInfo.InvariantCulture), ":(\d\d)$", "$1"))
             ' Display names and the subject go through EncodeSingleText, while the address parts
             ' are written as given.
             eventCategoryStringBuilder.AppendLine("From: " & EncodeEmailAddresses(oMailMessage.from))

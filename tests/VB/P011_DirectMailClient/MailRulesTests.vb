@@ -56,6 +56,20 @@ Public Class MailRulesTests
     End Sub
 
     <Fact>
+    Public Sub ASavedMessageHasAnEnglishDateWithTheZoneWithoutAColon()
+        Dim eml As String = Path.Combine(Path.GetTempPath(), "h040-date.eml")
+        Dim m As New MailMessage With {.messageID = "<date1@test.local>", .subject = "Dated", .MessageBody = "Body", .dateMsg = New Date(2024, 3, 5, 10, 0, 0)}
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            Assert.True(DecodingAndEncodingHelper.EncodeMailMessageToFile(m, Path.GetTempPath(), eml, False))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Assert.Matches("(?m)^Date: Tue, 05 Mar 2024 10:00:00 [+-]\d{4}\r?$", File.ReadAllText(eml))
+    End Sub
+
+    <Fact>
     Public Sub ThePopSkipListKnowsAMessageOnlyBySubjectDateAndUidTogether()
         Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), "h009-left.xml")
         Dim list As New clsListOfMessagesLeftOnServer
