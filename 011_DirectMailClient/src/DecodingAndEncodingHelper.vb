@@ -131,15 +131,15 @@ Public Class DecodingAndEncodingHelper
 
 
             If MyMime.ContentType.Trim().StartsWith("multipart/mixed") Then
-                ' Only this branch records the EML path on each attachment. SaveAttachments later
-                ' reopens the message from attachmentsList(0).EMLFileName.
+                ' SaveAttachments later reopens the message from attachmentsList(0).EMLFileName, so
+                ' this branch and the fallback below record the EML path on each attachment.
                 GetAttachmentsList(attachmentsList, MyMime, sFileNameWithPath)
                 decodedMessageBody = ExtractMessageBodyFromMultipartMixed(preferedMessageFormat, MyMime)
                 Exit Try
             End If
 
             '''if he is no content type concat the parts data in message body 
-            GetAttachmentsList(attachmentsList, MyMime)
+            GetAttachmentsList(attachmentsList, MyMime, sFileNameWithPath)
             If attachmentsList.Count > 0 Then
                 decodedMessageBody = ""
             Else

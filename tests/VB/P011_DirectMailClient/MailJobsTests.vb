@@ -299,10 +299,10 @@ Public Class MailJobsTests
 #Region "Local operations"
     Private Const PdfBytes As String = "%PDF-1.4 tiny"
 
-    ''' <summary>A multipart .eml in the local Inbox: a text part and a.pdf.</summary>
-    Private Shared Function MultipartInInbox(ByVal id As String) As MailMessage
+    ''' <summary>A multipart .eml (mixed, or the given subtype) in the local Inbox: a text part and a.pdf.</summary>
+    Private Shared Function MultipartInInbox(ByVal id As String, Optional ByVal subtype As String = "mixed") As MailMessage
         Dim eml As String = "From: ann@test.local" & vbCrLf & "To: bob@test.local" & vbCrLf & "Subject: With file" & vbCrLf & _
-            "Message-ID: <" & id & ">" & vbCrLf & "MIME-Version: 1.0" & vbCrLf & "Content-Type: multipart/mixed; boundary=""XX""" & vbCrLf & vbCrLf & _
+            "Message-ID: <" & id & ">" & vbCrLf & "MIME-Version: 1.0" & vbCrLf & "Content-Type: multipart/" & subtype & "; boundary=""XX""" & vbCrLf & vbCrLf & _
             "--XX" & vbCrLf & "Content-Type: text/plain; charset=utf-8" & vbCrLf & vbCrLf & "See the file." & vbCrLf & _
             "--XX" & vbCrLf & "Content-Type: application/pdf; name=""a.pdf""" & vbCrLf & "Content-Disposition: attachment; filename=""a.pdf""" & vbCrLf & _
             "Content-Transfer-Encoding: base64" & vbCrLf & vbCrLf & Convert.ToBase64String(Text.Encoding.ASCII.GetBytes(PdfBytes)) & vbCrLf & "--XX--" & vbCrLf
@@ -342,6 +342,14 @@ Public Class MailJobsTests
         RunOperations()
         Assert.Equal(PdfBytes, File.ReadAllText(one))
         Assert.Equal(PdfBytes, File.ReadAllText(Path.Combine(all, "a.pdf")))
+        ' a multipart/signed message's attachment is saved too
+        Dim signed As MailMessage = MultipartInInbox("save2@test.local", "signed")
+        Ui.Run(Sub() Client().DecodeMessage(signed, Client().folders.Inbox))
+        RunOperations()
+        Dim fromSigned As String = Path.Combine(Path.GetTempPath(), "h040-signed.pdf")
+        Ui.Run(Sub() Client().SaveAttachment(signed, 0, fromSigned))
+        RunOperations()
+        Assert.Equal(PdfBytes, File.ReadAllText(fromSigned))
     End Sub
 
     <Fact>
