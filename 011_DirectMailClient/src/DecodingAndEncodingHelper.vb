@@ -131,15 +131,15 @@ Public Class DecodingAndEncodingHelper
 
 
             If MyMime.ContentType.Trim().StartsWith("multipart/mixed") Then
-                ' Only this branch records the EML path on each attachment. SaveAttachments later
-                ' reopens the message from attachmentsList(0).EMLFileName.
+                ' SaveAttachments later reopens the message from attachmentsList(0).EMLFileName, so
+                ' this branch and the fallback below record the EML path on each attachment.
                 GetAttachmentsList(attachmentsList, MyMime, sFileNameWithPath)
                 decodedMessageBody = ExtractMessageBodyFromMultipartMixed(preferedMessageFormat, MyMime)
                 Exit Try
             End If
 
             '''if he is no content type concat the parts data in message body 
-            GetAttachmentsList(attachmentsList, MyMime)
+            GetAttachmentsList(attachmentsList, MyMime, sFileNameWithPath)
             If attachmentsList.Count > 0 Then
                 decodedMessageBody = ""
             Else
@@ -594,8 +594,8 @@ Public Class DecodingAndEncodingHelper
         Try
             Dim eventCategoryStringBuilder As New System.Text.StringBuilder()
             eventCategoryStringBuilder.AppendLine("Message-ID: " & oMailMessage.messageID)
-            ' Day and month names follow the current culture.
-            eventCategoryStringBuilder.AppendLine("Date: " & oMailMessage.dateMsg.ToString("ddd, dd MMM yyyy HH':'mm':'ss zzzz"))
+            ' RFC 5322 form: English day and month names, and the zone as +hhmm without a colon.
+            eventCategoryStringBuilder.AppendLine("Date: " & Regex.Replace(oMailMessage.dateMsg.ToString("ddd, dd MMM yyyy HH':'mm':'ss zzzz", Globalization.CultureInfo.InvariantCulture), ":(\d\d)$", "$1"))
             ' Display names and the subject go through EncodeSingleText, while the address parts
             ' are written as given.
             eventCategoryStringBuilder.AppendLine("From: " & EncodeEmailAddresses(oMailMessage.from))
