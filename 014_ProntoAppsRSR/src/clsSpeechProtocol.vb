@@ -102,8 +102,8 @@ Public Class clsSpeechProtocol
     End Sub
 
     ''' <summary>
-    ''' Reads only the voice at byte 4 and the value at byte 8. The rate and pitch decoders use the
-    ''' same layout.
+    ''' Reads the current voice at byte 4 and the value, the third argument, at byte 12. The rate and
+    ''' pitch decoders use the same layout.
     ''' </summary>
     Private Sub DecodeSetVolumeCommand(ByRef CommandBuff() As Byte)
 
@@ -112,7 +112,7 @@ Public Class clsSpeechProtocol
         Dim iVolume As Integer
 
         iVoice = modUtils.DecodeGenericInt(CommandBuff, 4)
-        iVolume = modUtils.DecodeGenericInt(CommandBuff, 8)
+        iVolume = modUtils.DecodeGenericInt(CommandBuff, 12)
         RaiseEvent VolumeSet(iVoice, iVolume)
     End Sub
 
@@ -122,7 +122,7 @@ Public Class clsSpeechProtocol
         Dim iRate As Integer
 
         iVoice = modUtils.DecodeGenericInt(CommandBuff, 4)
-        iRate = modUtils.DecodeGenericInt(CommandBuff, 8)
+        iRate = modUtils.DecodeGenericInt(CommandBuff, 12)
         RaiseEvent RateSet(iVoice, iRate)
     End Sub
 
@@ -132,7 +132,7 @@ Public Class clsSpeechProtocol
         Dim iPitch As Integer
 
         iVoice = modUtils.DecodeGenericInt(CommandBuff, 4)
-        iPitch = modUtils.DecodeGenericInt(CommandBuff, 8)
+        iPitch = modUtils.DecodeGenericInt(CommandBuff, 12)
         RaiseEvent PitchSet(iVoice, iPitch)
     End Sub
 

@@ -4,8 +4,9 @@ notetaker connects to over TCP. It listens on 127.0.0.1 and speaks the notetaker
     1B | command int32 LE | length int32 LE | payload   (every 1B of the payload doubled;
                                                           the length counts the doubled bytes)
 with the channels 1 control, 2 speech, 3 braille (the Evvelio braille display protocol) and
-5 keyboard. It answers the speech parameter request with volume, rate and pitch, sends what it is
-given on its input, and prints what it receives, one line each.
+5 keyboard. It answers the speech parameter request with volume, rate and pitch (each as current
+voice, voice ID, value), sends what it is given on its input, and prints what it receives, one line
+each.
 
     python3 rsr_peer.py [port]        (default 10800; prints "listening <port>" when ready)
 
@@ -113,9 +114,9 @@ def received(cmd, payload, braille):
     elif cmd == SPEECH:
         if code == 4:
             say('speech params')
-            send(SPEECH, ints(3, 0, params[0]))
-            send(SPEECH, ints(5, 0, params[1]))
-            send(SPEECH, ints(7, 0, params[2]))
+            send(SPEECH, ints(3, 0, 0, params[0]))
+            send(SPEECH, ints(5, 0, 0, params[1]))
+            send(SPEECH, ints(7, 0, 0, params[2]))
         elif code == 1:
             say('speech end %d' % struct.unpack_from('<i', payload, 8))
         elif code == 3:

@@ -104,6 +104,20 @@ Public Class RemoteSRTests
         End Try
     End Sub
 
+    ''' <summary>The PC answers the parameter request with (current voice, voice ID, value) for volume, rate and pitch.</summary>
+    <Fact>
+    Public Sub TakesTheVolumeRateAndPitchThePCSends()
+        Peer.Send("params 70 2 6")
+        Connect(Peer)
+        Try
+            Authenticate(Peer)
+            Assert.True(Ui.WaitFor(Function() Pronto.Audio.SpeakerContent.volume = 70 AndAlso Pronto.Audio.SpeakerContent.rate = 60 AndAlso Pronto.Audio.SpeakerContent.pitch = 80))
+        Finally
+            Disconnect(Peer)
+            Peer.Send("params 80 0 0")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ShowsThePCsDotsAndSendsTheDeviceKeys()
         Connect(Peer)
