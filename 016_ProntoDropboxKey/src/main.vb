@@ -321,8 +321,8 @@ Public Class main
                     If login_email IsNot Nothing AndAlso login_Passwort IsNot Nothing AndAlso login_Button IsNot Nothing Then
                         Info(strings.Info_LoggingIn)
                         status = 1
-                        login_email.OuterHtml = "<INPUT value=" & TB_Email.Text.Trim & login_email.OuterHtml.Substring(6)
-                        login_Passwort.OuterHtml = "<INPUT value=" & TB_PassWord.Text.Trim & login_Passwort.OuterHtml.Substring(6)
+                        login_email.OuterHtml = "<INPUT value=""" & System.Net.WebUtility.HtmlEncode(TB_Email.Text.Trim) & """" & login_email.OuterHtml.Substring(6)
+                        login_Passwort.OuterHtml = "<INPUT value=""" & System.Net.WebUtility.HtmlEncode(TB_PassWord.Text) & """" & login_Passwort.OuterHtml.Substring(6)
                         login_Button.InvokeMember("click")
                     End If
 
