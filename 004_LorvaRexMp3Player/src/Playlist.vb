@@ -250,6 +250,7 @@ Public Class Playlist
     End Sub
 
     Public Function SelectRandom() As Boolean
+        If arSongs.Count <= 0 Then Return False
 
         If arPending.Count <= 0 Then
             RefreshPending()

@@ -59,7 +59,7 @@ Public Class PlaylistTests
     End Sub
 
     <Fact>
-    Public Sub RandomPlaysEverySongOnceBeforeAnyRepeats()
+    Public Sub RandomPlaysEverySongOnceBeforeAnyRepeatsAndNoneOfAnEmptyList()
         Dim pl As Playlist = ABC()
         Dim picked As New List(Of Integer)
         For i As Integer = 1 To 3
@@ -68,6 +68,9 @@ Public Class PlaylistTests
         Next
         Assert.Equal({1, 2, 3}, picked.OrderBy(Function(p) p).ToArray())
         Assert.True(pl.SelectRandom())
+        pl.Clear()
+        Assert.False(pl.SelectRandom())
+        Assert.Null(pl.CurrentSong)
     End Sub
 
 End Class
