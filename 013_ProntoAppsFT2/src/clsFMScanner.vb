@@ -39,11 +39,13 @@ Public Class clsFMScanner
     Public Sub SeekUP()
         ProntoLib.Radio.Seek(True)
         bSeeking = True
+        iSeekCount = 0
         RaiseEvent OnSeekStart()
     End Sub
     Public Sub SeekDown()
         ProntoLib.Radio.Seek(False)
         bSeeking = True
+        iSeekCount = 0
         RaiseEvent OnSeekStart()
     End Sub
 

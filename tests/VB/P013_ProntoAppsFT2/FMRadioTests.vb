@@ -65,13 +65,27 @@ Public Class FMRadioTests
         Pick("miStart", "Frequency 88 MHz")
         Pick("miSeekUP", "Frequency 89.4 MHz, Stereo; True, Signal strength 50 dBµV")
         Pick("miSeekDN", "Frequency 101.7 MHz")
-        Dim empty As String = IO.Path.GetTempFileName()
-        Environment.SetEnvironmentVariable("PRONTO_RADIO_STATIONS", empty)
+        Dim band As String = IO.Path.GetTempFileName()
+        Environment.SetEnvironmentVariable("PRONTO_RADIO_STATIONS", band)
         Try
-            Pick("miSeekDN", "No FM radio station found", 15000)
+            ' a seek on the empty band that the radio ends late, on 94.3 after 45 untuned ticks; the next seek
+            ' still gets its own 50 ticks before it gives up
+            Pick("miSeekUP", "Seeking")
+            Dim scanner As Object = Ui.Run(Function() Cal.Member(Cal.Member(Radio(), "oFMRadio"), "oFMScanner"))
+            Assert.True(Ui.WaitFor(Function()
+                                       If CInt(Cal.Member(scanner, "iSeekCount")) < 45 Then Return False
+                                       IO.File.WriteAllText(band, "94.3 3 1")
+                                       ProntoLib.Radio.SetFrequency(94.3)
+                                       IO.File.WriteAllText(band, "")
+                                       Return True
+                                   End Function))
+            Assert.True(Ui.WaitFor(Function() Info().Contains("Frequency 94.3 MHz")), Info())
+            Pick("miSeekDN", "Seeking")
+            Assert.False(Ui.WaitFor(Function() Info().Contains("No FM radio station found"), 2000), "gave up early")
+            Assert.True(Ui.WaitFor(Function() Info().Contains("No FM radio station found"), 15000), Info())
         Finally
             Environment.SetEnvironmentVariable("PRONTO_RADIO_STATIONS", Nothing)
-            IO.File.Delete(empty)
+            IO.File.Delete(band)
         End Try
     End Sub
 
