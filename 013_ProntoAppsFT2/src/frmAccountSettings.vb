@@ -110,9 +110,11 @@ Public Class frmAccountSettings
         Me.txtPasswordRepeat.Text = IIf(oMailAccount.oIMAPSettings.sIMAPAddr = "", oMailAccount.oPOPSettings.sPOPPass, oMailAccount.oIMAPSettings.sIMAPPass)
         Me.txtIMAPAddress.Text = oMailAccount.oIMAPSettings.sIMAPAddr
         ' These are filled after the protocol box is set, so the stored ports replace the defaults
-        ' that EnableIMAPOrPOP put in. Setting the IMAP port also runs txtIMAPPort_TextChanged, so
-        ' a stored "993" checks chkUseSSL and "143" clears it. The stored IMAP bUseSSL is not read
-        ' back here. The SMTP port likewise follows its SSL box, whose handler puts in 465 or 25.
+        ' that EnableIMAPOrPOP put in. The IMAP SSL box is set from the stored bUseSSL first; its
+        ' handler puts in 993 or 143, which the stored port then replaces. Setting the IMAP port
+        ' also runs txtIMAPPort_TextChanged, so a stored "993" checks chkUseSSL and "143" clears
+        ' it. The SMTP port likewise follows its SSL box, whose handler puts in 465 or 25.
+        Me.chkUseSSL.Checked = oMailAccount.oIMAPSettings.bUseSSL
         Me.txtIMAPPort.Text = oMailAccount.oIMAPSettings.sIMAPPort
         Me.txtPOPAddress.Text = oMailAccount.oPOPSettings.sPOPAddr
         Me.txtPOPPort.Text = oMailAccount.oPOPSettings.sPOPPort

@@ -194,7 +194,7 @@ Public Class EmailClientTests
     End Sub
 
     <Fact>
-    Public Sub AccountsShowTheStoredSmtpPortAndCancelWithoutADefault()
+    Public Sub AccountsShowTheStoredSmtpPortAndImapSslAndCancelWithoutADefault()
         Ready()
         Dim f As Form = AccountsDialog()
         Dim s As Form = Ui.Run(Function() DirectCast(Cal.Member(f, "formAccountSettings"), Form))
@@ -211,6 +211,15 @@ Public Class EmailClientTests
             Assert.Equal(account(1), Shown(s, "txtSMTPPort"))
             Ui.Run(Sub() Cal.Click(s, "btnCancel"))
         Next
+        ' Imap (port 10643, no SSL) shown after its SSL box was checked and cancelled keeps SSL off on OK
+        EditAccount(f, "Imap")
+        Ui.Run(Sub() Cal.Check(s, "chkUseSSL", True))
+        Ui.Run(Sub() Cal.Click(s, "btnCancel"))
+        EditAccount(f, "Imap")
+        Assert.Equal("10643", Shown(s, "txtIMAPPort"))
+        Press(s, "btnOK")
+        Assert.True(Ui.WaitFor(Function() Not s.Visible), Forget())
+        Assert.False(Ui.Run(Function() DirectCast(Cal.Member(f, "oMailAccounts"), Accounts).ReturnAccountBasedOnEmailAddress("ft2imap@test.local").oIMAPSettings.bUseSSL))
         Press(f, "btnCancel")
         Assert.True(Ui.WaitFor(Function() Not f.Visible))
         ' accounts of a settings file with no default: one is made the default, then Cancel
