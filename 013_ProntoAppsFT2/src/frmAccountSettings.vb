@@ -72,8 +72,8 @@ Public Class frmAccountSettings
     ''' <param name="sender">The source of the event.</param>
     ''' <param name="e">The <see cref="System.EventArgs" /> instance containing the event data.</param>
     Private Sub btnClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
-        ' After the reference is dropped, InitAccountSettingsForm must run again before the check
-        ' box handlers that read oMailAccount can fire.
+        ' After the reference is dropped, InitAccountSettingsForm must run again before the
+        ' handlers that read oMailAccount can fire.
         Me.oMailAccount = Nothing
         HideMe()
     End Sub
@@ -87,9 +87,8 @@ Public Class frmAccountSettings
         Me.txtName.Text = oMailAccount.sAccountName
         Me.txtYourName.Text = oMailAccount.sYourName
         Me.txtEmailAddress.Text = oMailAccount.sEmailAddress
-        ' The receiving box may still hold the previous account's state; cleared here, the
-        ' protocol handlers below do not take it into this account's active flags. It is set to
-        ' this account's flag further down.
+        ' The receiving box may still hold the previous account's state. It is set to this
+        ' account's flag further down.
         Me.chkIncludeThisAccountWhenReceivingMessages.Checked = False
         If Not String.IsNullOrEmpty(oMailAccount.oIMAPSettings.sIMAPAddr) Then
             chkUseImap.Checked = True
@@ -355,9 +354,9 @@ Public Class frmAccountSettings
     ''' <param name="bNewAccount">if set to <c>true</c> [b new account].</param>
     <CLSCompliant(False)> _
     Public Sub InitAccountSettingsForm(ByRef oAccount As Account, ByVal oAllAccounts As Accounts, ByVal bNewAccount As Boolean)
-        ' The flag and both references are set before FillAccountDataToControls, because setting
-        ' the check boxes there runs handlers that read oMailAccount. The form edits the passed
-        ' Account object itself; oAccount is ByRef but never reassigned.
+        ' The flag and both references are set before FillAccountDataToControls, which reads
+        ' oMailAccount. The form edits the passed Account object itself; oAccount is ByRef but
+        ' never reassigned.
         Me.bNewMailAccount = bNewAccount
         Me.oAllMailAccounts = oAllAccounts
         Me.oMailAccount = oAccount
@@ -458,9 +457,7 @@ Public Class frmAccountSettings
         Else
             Me.chkUsePOP.Checked = True
         End If
-        ' The change reaches the account object at once, not only on OK. When the receiving box is
-        ' checked this reads oMailAccount, so it must already be set.
-        If chkIncludeThisAccountWhenReceivingMessages.Checked AndAlso Me.chkUseImap.Checked Then oMailAccount.oIMAPSettings.bActive = True
+        ' The active flags reach the account only on OK (SetAccountData), so Cancel leaves them.
     End Sub
 
     ''' <summary>
@@ -475,8 +472,6 @@ Public Class frmAccountSettings
         Else
             Me.chkUseImap.Checked = True
         End If
-        If chkIncludeThisAccountWhenReceivingMessages.Checked AndAlso chkUsePOP.Checked Then _
-            oMailAccount.oPOPSettings.bActive = True
     End Sub
 
 #End Region

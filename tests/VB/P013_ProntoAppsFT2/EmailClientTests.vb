@@ -153,6 +153,28 @@ Public Class EmailClientTests
     End Sub
 
     <Fact>
+    Public Sub AccountsSwitchingTheProtocolThenCancelLeavesTheActiveFlags()
+        Ready()
+        Dim f As Form = AccountsDialog()
+        Dim s As Form = Ui.Run(Function() DirectCast(Cal.Member(f, "formAccountSettings"), Form))
+        ' each account, active when receiving, switched by hand to the other protocol and back, then Cancel
+        For Each account As String() In New String()() {New String() {"Imap", "chkUsePOP", "chkUseImap"}, New String() {"Pop", "chkUseImap", "chkUsePOP"}}
+            EditAccount(f, account(0))
+            Assert.True(Ui.Run(Function() DirectCast(Cal.Member(s, "chkIncludeThisAccountWhenReceivingMessages"), CheckBox).Checked))
+            Ui.Run(Sub()
+                       Cal.Check(s, account(1), True)
+                       Cal.Check(s, account(2), True)
+                       Cal.Click(s, "btnCancel")
+                   End Sub)
+        Next
+        Dim working As Accounts = Ui.Run(Function() DirectCast(Cal.Member(f, "oMailAccounts"), Accounts))
+        Assert.False(working.ReturnAccountBasedOnEmailAddress("ft2imap@test.local").oPOPSettings.bActive)
+        Assert.False(working.ReturnAccountBasedOnEmailAddress("ft2pop@test.local").oIMAPSettings.bActive)
+        Press(f, "btnCancel")
+        Assert.True(Ui.WaitFor(Function() Not f.Visible))
+    End Sub
+
+    <Fact>
     Public Sub AccountsAddAndDeleteOne()
         Ready()
         Dim f As Form = AccountsDialog()
