@@ -153,6 +153,28 @@ Public Class EmailClientTests
     End Sub
 
     <Fact>
+    Public Sub AccountsSwitchingTheProtocolThenCancelLeavesTheActiveFlags()
+        Ready()
+        Dim f As Form = AccountsDialog()
+        Dim s As Form = Ui.Run(Function() DirectCast(Cal.Member(f, "formAccountSettings"), Form))
+        ' each account, active when receiving, switched by hand to the other protocol and back, then Cancel
+        For Each account As String() In New String()() {New String() {"Imap", "chkUsePOP", "chkUseImap"}, New String() {"Pop", "chkUseImap", "chkUsePOP"}}
+            EditAccount(f, account(0))
+            Assert.True(Ui.Run(Function() DirectCast(Cal.Member(s, "chkIncludeThisAccountWhenReceivingMessages"), CheckBox).Checked))
+            Ui.Run(Sub()
+                       Cal.Check(s, account(1), True)
+                       Cal.Check(s, account(2), True)
+                       Cal.Click(s, "btnCancel")
+                   End Sub)
+        Next
+        Dim working As Accounts = Ui.Run(Function() DirectCast(Cal.Member(f, "oMailAccounts"), Accounts))
+        Assert.False(working.ReturnAccountBasedOnEmailAddress("ft2imap@test.local").oPOPSettings.bActive)
+        Assert.False(working.ReturnAccountBasedOnEmailAddress("ft2pop@test.local").oIMAPSettings.bActive)
+        Press(f, "btnCancel")
+        Assert.True(Ui.WaitFor(Function() Not f.Visible))
+    End Sub
+
+    <Fact>
     Public Sub AccountsAddAndDeleteOne()
         Ready()
         Dim f As Form = AccountsDialog()
@@ -194,7 +216,7 @@ Public Class EmailClientTests
     End Sub
 
     <Fact>
-    Public Sub AccountsShowTheStoredSmtpPortAndCancelWithoutADefault()
+    Public Sub AccountsShowTheStoredSmtpPortAndImapSslAndCancelWithoutADefault()
         Ready()
         Dim f As Form = AccountsDialog()
         Dim s As Form = Ui.Run(Function() DirectCast(Cal.Member(f, "formAccountSettings"), Form))
@@ -211,6 +233,15 @@ Public Class EmailClientTests
             Assert.Equal(account(1), Shown(s, "txtSMTPPort"))
             Ui.Run(Sub() Cal.Click(s, "btnCancel"))
         Next
+        ' Imap (port 10643, no SSL) shown after its SSL box was checked and cancelled keeps SSL off on OK
+        EditAccount(f, "Imap")
+        Ui.Run(Sub() Cal.Check(s, "chkUseSSL", True))
+        Ui.Run(Sub() Cal.Click(s, "btnCancel"))
+        EditAccount(f, "Imap")
+        Assert.Equal("10643", Shown(s, "txtIMAPPort"))
+        Press(s, "btnOK")
+        Assert.True(Ui.WaitFor(Function() Not s.Visible), Forget())
+        Assert.False(Ui.Run(Function() DirectCast(Cal.Member(f, "oMailAccounts"), Accounts).ReturnAccountBasedOnEmailAddress("ft2imap@test.local").oIMAPSettings.bUseSSL))
         Press(f, "btnCancel")
         Assert.True(Ui.WaitFor(Function() Not f.Visible))
         ' accounts of a settings file with no default: one is made the default, then Cancel
