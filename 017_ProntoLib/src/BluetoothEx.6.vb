@@ -311,7 +311,14 @@ Partial Public Class BluetoothEx
 				msg.WParam = New System.IntPtr(len)
 				MessageWindow.PostMessage(msg)
 
+			Catch ex As ObjectDisposedException
+				' Close ended the pending receive; no link was lost.
 			Catch ex As Exception
+				'the link dropped: notify the GUI thread
+				Dim msg As New Message
+				msg.HWnd = Me.Hwnd
+				msg.Msg = UM_CONNECTION_LOST
+				MessageWindow.PostMessage(msg)
 			End Try
 		End Sub
 

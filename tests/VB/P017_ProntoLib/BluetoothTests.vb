@@ -26,8 +26,10 @@ Public Class BluetoothTests
         Assert.False(BluetoothEx.IsPort(8))
     End Sub
 
-    <Fact>
-    Public Sub RfcommChannelReportsTheLinkLostWhenThePeerCloses()
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub RfcommChannelReportsTheLinkLostWhenThePeerClosesOrDrops(ByVal drops As Boolean)
         Dim chan As BluetoothEx.RfcommChannel = Nothing
         Dim connected, lost As Boolean, data As Integer
         Ui.Run(Sub()
@@ -45,10 +47,16 @@ Public Class BluetoothTests
             sock.BeginConnect(listener.LocalEndpoint, DirectCast([Delegate].CreateDelegate(GetType(AsyncCallback), chan, "SocketConnected"), AsyncCallback), Nothing)
             Using peer As Net.Sockets.Socket = listener.AcceptSocket()
                 Assert.True(Ui.WaitFor(Function() connected))
-                ' the first keep-alive byte, then the device ends the link
+                ' the first keep-alive byte, then the device ends the link, or the link drops (a reset, so
+                ' ending the receive throws)
                 Dim ping(0) As Byte
                 Assert.Equal(1, peer.Receive(ping))
-                peer.Shutdown(Net.Sockets.SocketShutdown.Send)
+                If drops Then
+                    peer.LingerState = New Net.Sockets.LingerOption(True, 0)
+                    peer.Close()
+                Else
+                    peer.Shutdown(Net.Sockets.SocketShutdown.Send)
+                End If
                 Assert.True(Ui.WaitFor(Function() lost))
             End Using
             Assert.Equal(0, data)
