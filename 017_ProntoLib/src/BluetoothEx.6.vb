@@ -435,6 +435,11 @@ Partial Public Class BluetoothEx
 			For j = 0 To guidBytes.Length - 1
 				sa.Item(guidOffset + j) = guidBytes(j)
 			Next
+			' The channel in the same byte order that Create reads it.
+			Dim portBytes() As Byte = BitConverter.GetBytes(iPort)
+			For j = 0 To 3
+				sa.Item(channelOffset + j) = portBytes(j)
+			Next
 			Return sa
 		End Function
 

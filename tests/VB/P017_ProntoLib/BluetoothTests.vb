@@ -68,6 +68,13 @@ Public Class BluetoothTests
             listener.Stop()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub EndPointKeepsItsChannelInItsSocketAddress()
+        Dim ep As New BluetoothEx.BluetoothEndPoint(New BluetoothEx.BT_ADDR("00803789a1b2").ToBytes(), New Guid("00001101-0000-1000-8000-00805f9b34fb"), 11)
+        Dim back As BluetoothEx.BluetoothEndPoint = DirectCast(ep.Create(ep.Serialize()), BluetoothEx.BluetoothEndPoint)
+        Assert.Equal(11, back.Port)
+    End Sub
 End Class
 
 Public Class BluetoothHidTests
