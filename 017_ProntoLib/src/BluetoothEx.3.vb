@@ -565,7 +565,7 @@ Partial Public Class BluetoothEx
 
 	Public Shared Sub PANDeleteAssociations()
 		Dim KeyPAN As Microsoft.Win32.RegistryKey
-		KeyPAN = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Comm\BTPAN1")
+		KeyPAN = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Comm\BTPAN1", True)
 		' Any failure, including a missing Associations key, is swallowed.
 		Try
 			KeyPAN.DeleteSubKeyTree("Associations")

@@ -75,6 +75,20 @@ Public Class BluetoothTests
         Dim back As BluetoothEx.BluetoothEndPoint = DirectCast(ep.Create(ep.Serialize()), BluetoothEx.BluetoothEndPoint)
         Assert.Equal(11, back.Port)
     End Sub
+
+    <Fact>
+    Public Sub PanAssociationsAreDeleted()
+        Const Key As String = "Comm\BTPAN1\Associations"
+        Microsoft.Win32.Registry.LocalMachine.CreateSubKey(Key & "\00803789a1b2").Close()
+        Try
+            Ui.Run(Sub() BluetoothEx.PANDeleteAssociations())
+            Assert.Null(Microsoft.Win32.Registry.LocalMachine.OpenSubKey(Key))
+        Finally
+            ' the device's key, which the start makes, without associations
+            Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(Key, False)
+            Microsoft.Win32.Registry.LocalMachine.CreateSubKey(Key).Close()
+        End Try
+    End Sub
 End Class
 
 Public Class BluetoothHidTests
