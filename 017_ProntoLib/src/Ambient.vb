@@ -183,10 +183,11 @@ Inherits MessageWindow
 	End Sub
 
 	Public Sub SaveCalibrationData()
-		UserConfig.WriteConfigInfo("compass", "Xsf", Format(CalibrationData.Xsf, "0.000"))
-		UserConfig.WriteConfigInfo("compass", "Ysf", Format(CalibrationData.Ysf, "0.000"))
-		UserConfig.WriteConfigInfo("compass", "Xoff", Format(CalibrationData.Xoff, "0.000"))
-		UserConfig.WriteConfigInfo("compass", "Yoff", Format(CalibrationData.Yoff, "0.000"))
+		' Written with a decimal point whatever the locale, as Val reads them back.
+		UserConfig.WriteConfigInfo("compass", "Xsf", CalibrationData.Xsf.ToString("0.000", Globalization.CultureInfo.InvariantCulture))
+		UserConfig.WriteConfigInfo("compass", "Ysf", CalibrationData.Ysf.ToString("0.000", Globalization.CultureInfo.InvariantCulture))
+		UserConfig.WriteConfigInfo("compass", "Xoff", CalibrationData.Xoff.ToString("0.000", Globalization.CultureInfo.InvariantCulture))
+		UserConfig.WriteConfigInfo("compass", "Yoff", CalibrationData.Yoff.ToString("0.000", Globalization.CultureInfo.InvariantCulture))
 		UserConfig.SaveConfigInfo()
 	End Sub
 

@@ -52,6 +52,7 @@ Public Class DeviceTests
     Public Sub CompassRecalibratesBeforeAndAfterItsSamples()
         Ui.Run(Sub()
                    Dim a As New Ambient()
+                   Dim culture As Globalization.CultureInfo = Thread.CurrentThread.CurrentCulture
                    Try
                        ' right after a reset no sample has come yet: the scale factors stay neutral
                        a.ResetCompassCalibration()
@@ -59,19 +60,27 @@ Public Class DeviceTests
                        Assert.Equal(1.0, a.CalibrationData.Xsf)
                        Assert.Equal(1.0, a.CalibrationData.Ysf)
                        ' the calibration words, then samples (X in the low half, Y in the high half)
-                       ' from X -100 to 100 and Y -150 to 250: X is stretched to Y's span of 400
+                       ' from X -100 to 100 and Y -150 to 350: X is stretched to Y's span of 500
                        Microsoft.WindowsCE.Forms.MessageWindow.SendMessage(Microsoft.WindowsCE.Forms.Message.Create(a.Hwnd, RegisterWindowMessage("WM_PRONTO_AMBIENT_CAL"), IntPtr.Zero, IntPtr.Zero))
                        a.ResetCompassCalibration()
-                       For Each xy As Integer() In {New Integer() {-100, -150}, New Integer() {100, 250}}
+                       For Each xy As Integer() In {New Integer() {-100, -150}, New Integer() {100, 350}}
                            Dim w As Integer = (xy(0) And &HFFFF) Or (xy(1) << 16)
                            Microsoft.WindowsCE.Forms.MessageWindow.SendMessage(Microsoft.WindowsCE.Forms.Message.Create(a.Hwnd, RegisterWindowMessage("WM_PRONTO_AMBIENT_DATA"), New IntPtr(w), IntPtr.Zero))
                        Next
                        a.RecalibrateCompass()
-                       Assert.Equal(2.0, a.CalibrationData.Xsf)
+                       Assert.Equal(2.5, a.CalibrationData.Xsf)
                        Assert.Equal(1.0, a.CalibrationData.Ysf)
                        Assert.Equal(0.0, a.CalibrationData.Xoff)
-                       Assert.Equal(-50.0, a.CalibrationData.Yoff)
+                       Assert.Equal(-100.0, a.CalibrationData.Yoff)
+                       ' saved on a device whose locale writes a decimal comma, and loaded again
+                       Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+                       a.SaveCalibrationData()
+                       a.ResetCompassCalibration()
+                       a.LoadCalibrationData()
+                       Assert.Equal(2.5, a.CalibrationData.Xsf)
+                       Assert.Equal(-100.0, a.CalibrationData.Yoff)
                    Finally
+                       Thread.CurrentThread.CurrentCulture = culture
                        a.Dispose()
                    End Try
                End Sub)
