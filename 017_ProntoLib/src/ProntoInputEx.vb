@@ -972,9 +972,11 @@ Public Class ProntoInputEx
             klids = rk.GetSubKeyNames()
             For Each klid In klids
                 kl = New KeyboardLayout(klid, rk)
-                ' Passing Nothing gives thread ID 0, meaning the calling thread. When no KLID
-                ' matches the active layout, CurrentLayout stays Nothing.
-                If GetKeyboardLayout(Nothing) = CInt("&H" & klid) Then
+                ' Passing Nothing gives thread ID 0, meaning the calling thread. The handle's high
+                ' word names the physical layout and its low word the language, which a KLID such
+                ' as "00000407" holds. When no KLID matches the active layout, CurrentLayout stays
+                ' Nothing.
+                If (GetKeyboardLayout(Nothing) And &HFFFF) = CInt("&H" & klid) Then
                     active_layout = kl
                 End If
                 Add(kl)

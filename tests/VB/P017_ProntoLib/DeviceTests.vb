@@ -86,6 +86,29 @@ Public Class DeviceTests
                End Sub)
     End Sub
 
+    Private Declare Function ActivateKeyboardLayout Lib "coredll" (ByVal HKL As Integer, ByVal Flags As Integer) As Integer
+
+    <Fact>
+    Public Sub ActiveKeyboardLayoutIsFoundAmongTheLayouts()
+        Const Key As String = "System\CurrentControlSet\Control\Layouts\"
+        For Each l As String() In {New String() {"00000407", "German"}, New String() {"00000409", "US"}}
+            Using k As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(Key & l(0))
+                k.SetValue("Layout Text", l(1))
+            End Using
+        Next
+        ' the handle of the active German layout: its language in both halves
+        Dim before As Integer = ActivateKeyboardLayout(&H4070407, 0)
+        Try
+            Dim layouts As New ProntoInputEx.KeyboardLayoutCollection()
+            Assert.NotNull(layouts.CurrentLayout)
+            Assert.Equal("German", layouts.CurrentLayout.Name)
+        Finally
+            ActivateKeyboardLayout(before, 0)
+            Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(Key & "00000407", False)
+            Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(Key & "00000409", False)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub LicenceCheckRefusesAPresentLicence()
         Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "P017_licence.lic")
