@@ -238,7 +238,9 @@ Public Class NDIS
 
         Dim waitobjects() As IntPtr
 
-        NDHInit(NDISHandle, MQHandle)
+        ' Without the helper no notification comes: the worker only waits for Dispose, then
+        ' leaves the loop below at once.
+        If NDHInit(NDISHandle, MQHandle) = 0 Then WaitForSingleObject(evExitNTL, INFINITE)
 
         ' The queue handle signals pending notifications, and evExitNTL signals shutdown.
         waitobjects = New IntPtr() {MQHandle, evExitNTL}
