@@ -826,8 +826,8 @@ Partial Public Class Utilities
     Private Declare Function DBHSaveDatabaseByID Lib "ProntoHelpers" (ByVal ID As Int32, _
                                                                 ByVal SRC_DBVolume As String, _
                                                                 ByVal DST_DBVolume As String) As Int32
-    'Database backup functions
-    Public Sub BackupDatabase(ByVal DatabaseName As String, Optional ByVal VolumeName As String = "")
+    'Database backup functions; each returns whether the helper copied the database
+    Public Function BackupDatabase(ByVal DatabaseName As String, Optional ByVal VolumeName As String = "") As Boolean
         Dim MyRet As Boolean
 
         If VolumeName = "" Then
@@ -837,9 +837,10 @@ Partial Public Class Utilities
         Else
             MyRet = DBHSaveDatabase(DatabaseName, "SystemHeap", VolumeName)
         End If
-    End Sub
+        Return MyRet
+    End Function
 
-    Public Sub RestoreDatabase(ByVal DatabaseName As String, Optional ByVal VolumeName As String = "")
+    Public Function RestoreDatabase(ByVal DatabaseName As String, Optional ByVal VolumeName As String = "") As Boolean
         Dim MyRet As Boolean
 
         If VolumeName = "" Then
@@ -849,9 +850,10 @@ Partial Public Class Utilities
         Else
             MyRet = DBHSaveDatabase(DatabaseName, VolumeName, "SystemHeap")
         End If
-    End Sub
+        Return MyRet
+    End Function
 
-    Public Sub BackupDatabaseByID(ByVal ID As DBID, Optional ByVal VolumeName As String = "")
+    Public Function BackupDatabaseByID(ByVal ID As DBID, Optional ByVal VolumeName As String = "") As Boolean
         Dim MyRet As Boolean
 
         If VolumeName = "" Then
@@ -859,9 +861,10 @@ Partial Public Class Utilities
         Else
             MyRet = DBHSaveDatabaseByID(ID, "SystemHeap", VolumeName)
         End If
-    End Sub
+        Return MyRet
+    End Function
 
-    Public Sub RestoreDatabaseByID(ByVal ID As DBID, Optional ByVal VolumeName As String = "")
+    Public Function RestoreDatabaseByID(ByVal ID As DBID, Optional ByVal VolumeName As String = "") As Boolean
         Dim MyRet As Boolean
 
         If VolumeName = "" Then
@@ -871,7 +874,8 @@ Partial Public Class Utilities
         Else
             MyRet = DBHSaveDatabaseByID(ID, VolumeName, "SystemHeap")
         End If
-    End Sub
+        Return MyRet
+    End Function
 #End Region
 
 End Class
