@@ -311,7 +311,14 @@ Partial Public Class BluetoothEx
 				msg.WParam = New System.IntPtr(len)
 				MessageWindow.PostMessage(msg)
 
+			Catch ex As ObjectDisposedException
+				' Close ended the pending receive; no link was lost.
 			Catch ex As Exception
+				'the link dropped: notify the GUI thread
+				Dim msg As New Message
+				msg.HWnd = Me.Hwnd
+				msg.Msg = UM_CONNECTION_LOST
+				MessageWindow.PostMessage(msg)
 			End Try
 		End Sub
 
@@ -427,6 +434,11 @@ Partial Public Class BluetoothEx
 			Dim guidBytes() As Byte = iServiceGuid.ToByteArray()
 			For j = 0 To guidBytes.Length - 1
 				sa.Item(guidOffset + j) = guidBytes(j)
+			Next
+			' The channel in the same byte order that Create reads it.
+			Dim portBytes() As Byte = BitConverter.GetBytes(iPort)
+			For j = 0 To 3
+				sa.Item(channelOffset + j) = portBytes(j)
 			Next
 			Return sa
 		End Function

@@ -26,8 +26,10 @@ Public Class BluetoothTests
         Assert.False(BluetoothEx.IsPort(8))
     End Sub
 
-    <Fact>
-    Public Sub RfcommChannelReportsTheLinkLostWhenThePeerCloses()
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub RfcommChannelReportsTheLinkLostWhenThePeerClosesOrDrops(ByVal drops As Boolean)
         Dim chan As BluetoothEx.RfcommChannel = Nothing
         Dim connected, lost As Boolean, data As Integer
         Ui.Run(Sub()
@@ -45,10 +47,16 @@ Public Class BluetoothTests
             sock.BeginConnect(listener.LocalEndpoint, DirectCast([Delegate].CreateDelegate(GetType(AsyncCallback), chan, "SocketConnected"), AsyncCallback), Nothing)
             Using peer As Net.Sockets.Socket = listener.AcceptSocket()
                 Assert.True(Ui.WaitFor(Function() connected))
-                ' the first keep-alive byte, then the device ends the link
+                ' the first keep-alive byte, then the device ends the link, or the link drops (a reset, so
+                ' ending the receive throws)
                 Dim ping(0) As Byte
                 Assert.Equal(1, peer.Receive(ping))
-                peer.Shutdown(Net.Sockets.SocketShutdown.Send)
+                If drops Then
+                    peer.LingerState = New Net.Sockets.LingerOption(True, 0)
+                    peer.Close()
+                Else
+                    peer.Shutdown(Net.Sockets.SocketShutdown.Send)
+                End If
                 Assert.True(Ui.WaitFor(Function() lost))
             End Using
             Assert.Equal(0, data)
@@ -58,6 +66,27 @@ Public Class BluetoothTests
                        chan.Dispose()
                    End Sub)
             listener.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub EndPointKeepsItsChannelInItsSocketAddress()
+        Dim ep As New BluetoothEx.BluetoothEndPoint(New BluetoothEx.BT_ADDR("00803789a1b2").ToBytes(), New Guid("00001101-0000-1000-8000-00805f9b34fb"), 11)
+        Dim back As BluetoothEx.BluetoothEndPoint = DirectCast(ep.Create(ep.Serialize()), BluetoothEx.BluetoothEndPoint)
+        Assert.Equal(11, back.Port)
+    End Sub
+
+    <Fact>
+    Public Sub PanAssociationsAreDeleted()
+        Const Key As String = "Comm\BTPAN1\Associations"
+        Microsoft.Win32.Registry.LocalMachine.CreateSubKey(Key & "\00803789a1b2").Close()
+        Try
+            Ui.Run(Sub() BluetoothEx.PANDeleteAssociations())
+            Assert.Null(Microsoft.Win32.Registry.LocalMachine.OpenSubKey(Key))
+        Finally
+            ' the device's key, which the start makes, without associations
+            Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(Key, False)
+            Microsoft.Win32.Registry.LocalMachine.CreateSubKey(Key).Close()
         End Try
     End Sub
 End Class

@@ -52,6 +52,7 @@ Public Class DeviceTests
     Public Sub CompassRecalibratesBeforeAndAfterItsSamples()
         Ui.Run(Sub()
                    Dim a As New Ambient()
+                   Dim culture As Globalization.CultureInfo = Thread.CurrentThread.CurrentCulture
                    Try
                        ' right after a reset no sample has come yet: the scale factors stay neutral
                        a.ResetCompassCalibration()
@@ -59,22 +60,53 @@ Public Class DeviceTests
                        Assert.Equal(1.0, a.CalibrationData.Xsf)
                        Assert.Equal(1.0, a.CalibrationData.Ysf)
                        ' the calibration words, then samples (X in the low half, Y in the high half)
-                       ' from X -100 to 100 and Y -150 to 250: X is stretched to Y's span of 400
+                       ' from X -100 to 100 and Y -150 to 350: X is stretched to Y's span of 500
                        Microsoft.WindowsCE.Forms.MessageWindow.SendMessage(Microsoft.WindowsCE.Forms.Message.Create(a.Hwnd, RegisterWindowMessage("WM_PRONTO_AMBIENT_CAL"), IntPtr.Zero, IntPtr.Zero))
                        a.ResetCompassCalibration()
-                       For Each xy As Integer() In {New Integer() {-100, -150}, New Integer() {100, 250}}
+                       For Each xy As Integer() In {New Integer() {-100, -150}, New Integer() {100, 350}}
                            Dim w As Integer = (xy(0) And &HFFFF) Or (xy(1) << 16)
                            Microsoft.WindowsCE.Forms.MessageWindow.SendMessage(Microsoft.WindowsCE.Forms.Message.Create(a.Hwnd, RegisterWindowMessage("WM_PRONTO_AMBIENT_DATA"), New IntPtr(w), IntPtr.Zero))
                        Next
                        a.RecalibrateCompass()
-                       Assert.Equal(2.0, a.CalibrationData.Xsf)
+                       Assert.Equal(2.5, a.CalibrationData.Xsf)
                        Assert.Equal(1.0, a.CalibrationData.Ysf)
                        Assert.Equal(0.0, a.CalibrationData.Xoff)
-                       Assert.Equal(-50.0, a.CalibrationData.Yoff)
+                       Assert.Equal(-100.0, a.CalibrationData.Yoff)
+                       ' saved on a device whose locale writes a decimal comma, and loaded again
+                       Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+                       a.SaveCalibrationData()
+                       a.ResetCompassCalibration()
+                       a.LoadCalibrationData()
+                       Assert.Equal(2.5, a.CalibrationData.Xsf)
+                       Assert.Equal(-100.0, a.CalibrationData.Yoff)
                    Finally
+                       Thread.CurrentThread.CurrentCulture = culture
                        a.Dispose()
                    End Try
                End Sub)
+    End Sub
+
+    Private Declare Function ActivateKeyboardLayout Lib "coredll" (ByVal HKL As Integer, ByVal Flags As Integer) As Integer
+
+    <Fact>
+    Public Sub ActiveKeyboardLayoutIsFoundAmongTheLayouts()
+        Const Key As String = "System\CurrentControlSet\Control\Layouts\"
+        For Each l As String() In {New String() {"00000407", "German"}, New String() {"00000409", "US"}}
+            Using k As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(Key & l(0))
+                k.SetValue("Layout Text", l(1))
+            End Using
+        Next
+        ' the handle of the active German layout: its language in both halves
+        Dim before As Integer = ActivateKeyboardLayout(&H4070407, 0)
+        Try
+            Dim layouts As New ProntoInputEx.KeyboardLayoutCollection()
+            Assert.NotNull(layouts.CurrentLayout)
+            Assert.Equal("German", layouts.CurrentLayout.Name)
+        Finally
+            ActivateKeyboardLayout(before, 0)
+            Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(Key & "00000407", False)
+            Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(Key & "00000409", False)
+        End Try
     End Sub
 
     <Fact>
