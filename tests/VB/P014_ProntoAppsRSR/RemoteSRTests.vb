@@ -165,6 +165,8 @@ Public Class RemoteSRTests
                        Click(RsrForm(), "MIConnect")
                    End Sub)
             Using c As Net.Sockets.Socket = pc.AcceptSocket()
+                ' reset once the device has taken the connection, not while it still connects
+                Assert.True(Ui.WaitFor(Function() DirectCast(Member(RsrForm(), "MIDisconnect"), MenuItem).Enabled))
                 c.LingerState = New Net.Sockets.LingerOption(True, 0)
             End Using
             Assert.True(Ui.WaitFor(Function() Ui.TakeOutput().Contains("speech: Connection to the PC was lost. Please reconnect.")))
