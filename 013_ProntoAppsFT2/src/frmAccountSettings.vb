@@ -87,9 +87,6 @@ Public Class frmAccountSettings
         Me.txtName.Text = oMailAccount.sAccountName
         Me.txtYourName.Text = oMailAccount.sYourName
         Me.txtEmailAddress.Text = oMailAccount.sEmailAddress
-        ' The receiving box may still hold the previous account's state. It is set to this
-        ' account's flag further down.
-        Me.chkIncludeThisAccountWhenReceivingMessages.Checked = False
         If Not String.IsNullOrEmpty(oMailAccount.oIMAPSettings.sIMAPAddr) Then
             chkUseImap.Checked = True
         ElseIf Not String.IsNullOrEmpty(oMailAccount.oPOPSettings.sPOPAddr) Then
