@@ -250,34 +250,34 @@ Partial Public Class frmDirectEmailClient
     End Sub
 
     Private Function PerformFolderOperation(ByVal operation As frmFolders.eEmailOperationType) As Boolean
-        Dim oSomeList As New List(Of FolderNameInfo)
-        Dim lm As MailFolder = SelectedMailFolder()
+        Dim oDestinationFolders As New List(Of FolderNameInfo)
+        Dim oSourceFolder As MailFolder = SelectedMailFolder()
 
-        If lm Is Nothing OrElse lm.messages.Count < 0 Then Return False
+        If oSourceFolder Is Nothing OrElse oSourceFolder.messages.Count < 0 Then Return False
 
         ' Needs either a current message or at least one marked message to act on.
-        If lm.CurrentMailMessage Is Nothing AndAlso lm.NumberOfSelectedMessages <= 0 Then Return False
+        If oSourceFolder.CurrentMailMessage Is Nothing AndAlso oSourceFolder.NumberOfSelectedMessages <= 0 Then Return False
 
         ' Destinations never include the Outbox or the source folder. Email folders offer only
         ' folders of the same account; Local folders offer only Local folders.
         For Each item As FolderNameInfo In lstFolders.Items
-            If (Not (item.Name = "Outbox")) And (Not (item.Name = lm.name)) Then
-                If lm.type = FolderType.Email Then
+            If (Not (item.Name = "Outbox")) And (Not (item.Name = oSourceFolder.name)) Then
+                If oSourceFolder.type = FolderType.Email Then
                     'search in the same account only
-                    If (item.AccountUID = lm.accountUID) Then
-                        oSomeList.Add(item)
+                    If (item.AccountUID = oSourceFolder.accountUID) Then
+                        oDestinationFolders.Add(item)
                     End If
                 ElseIf item.Type = FolderType.Local Then
-                    oSomeList.Add(item)
+                    oDestinationFolders.Add(item)
                 End If
             End If
         Next item
-        If oSomeList.Count = 0 Then
+        If oDestinationFolders.Count = 0 Then
             ShowMessageIfAppIsActive(localization.msg_NoValidDestinationFoldersAvailable, localization.msg_NoValidDestinationFoldersAvailable, False)
 
             Return False
         Else
-            formEmailFolders.RequestDestinationFolderForEmailOperation(operation, oSomeList, New FolderNameInfo(lm.name, lm.aliasName, lm.hierarchySeparator, lm.type, lm.accountUID, lm.accountName))
+            formEmailFolders.RequestDestinationFolderForEmailOperation(operation, oDestinationFolders, New FolderNameInfo(oSourceFolder.name, oSourceFolder.aliasName, oSourceFolder.hierarchySeparator, oSourceFolder.type, oSourceFolder.accountUID, oSourceFolder.accountName))
         End If
     End Function
 

@@ -364,16 +364,16 @@ Partial Public Class frmDirectEmailClient
         'identify position of first IMAP insert
         Dim firstAIMAPInsertIndex As Integer = ReturnFirstInsertionIndexInTheFolderList(oAccount)
         'add new mail folders
-        For Each imapFolderName As ImapMailFolder In listOfImapFolders
-            Dim pppmlFolderExists As Boolean = False
+        For Each imapFolder As ImapMailFolder In listOfImapFolders
+            Dim folderAlreadyListed As Boolean = False
             For Each existingFNI As FolderNameInfo In lstFolders.Items
-                If imapFolderName.name = existingFNI.Name AndAlso imapFolderName.accountUID = existingFNI.AccountUID Then
-                    pppmlFolderExists = True
+                If imapFolder.name = existingFNI.Name AndAlso imapFolder.accountUID = existingFNI.AccountUID Then
+                    folderAlreadyListed = True
                 End If
             Next
-            If Not pppmlFolderExists Then
-                imapFolderName.accountName = oAccount.sAccountName
-                lstFolders.Items.Insert(ReturnSortedInsertionIndexInTheFolderList(oAccount, firstAIMAPInsertIndex, imapFolderName.name), New FolderNameInfo(imapFolderName.name, imapFolderName.aliasName, imapFolderName.hierarchySeparator, imapFolderName.type, imapFolderName.accountUID, imapFolderName.accountName))
+            If Not folderAlreadyListed Then
+                imapFolder.accountName = oAccount.sAccountName
+                lstFolders.Items.Insert(ReturnSortedInsertionIndexInTheFolderList(oAccount, firstAIMAPInsertIndex, imapFolder.name), New FolderNameInfo(imapFolder.name, imapFolder.aliasName, imapFolder.hierarchySeparator, imapFolder.type, imapFolder.accountUID, imapFolder.accountName))
                 ' The selection moved here is only temporary; the block below selects the final
                 ' folder.
                 Me.lstFolders.SelectedIndex = firstAIMAPInsertIndex
