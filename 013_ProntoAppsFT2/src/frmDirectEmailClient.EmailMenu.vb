@@ -318,7 +318,7 @@ Partial Public Class frmDirectEmailClient
             If oMailClient.Settings.Accounts.IsThereAtLeastOneActivePopAccount() Then
                 ' Receiving is refused once the Inbox already holds more than 1000 messages,
                 ' matching the per-folder limit in the warning text.
-                If oMailClient.folders.Inbox.allMessages.Count > 1000 Then
+                If oMailClient.folders.Inbox.allMessages.Count > MAXIMUM_NUMBER_OF_MESSAGES Then
                     ShowNumberOfLocalMessagesExceededMessage(oMailClient.folders.Inbox.ToString())
                 Else
                     oMailClient.ReceiveMessages()

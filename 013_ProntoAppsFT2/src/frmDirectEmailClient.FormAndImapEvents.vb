@@ -470,7 +470,7 @@ Partial Public Class frmDirectEmailClient
 
         If oDestinationFolder.type = DirectMailClient.util.FolderType.local Then
             ' 1000 messages limit exceeded operation stopped
-            If oDestinationFolder.allMessages.Count > 1000 OrElse (oSourceFolder.NumberOfSelectedMessages + oDestinationFolder.allMessages.Count) > 1000 Then
+            If oDestinationFolder.allMessages.Count > MAXIMUM_NUMBER_OF_MESSAGES OrElse (oSourceFolder.NumberOfSelectedMessages + oDestinationFolder.allMessages.Count) > MAXIMUM_NUMBER_OF_MESSAGES Then
                 ShowNumberOfLocalMessagesExceededMessage(oDestinationFolder.ToString)
                 Exit Sub
             End If
