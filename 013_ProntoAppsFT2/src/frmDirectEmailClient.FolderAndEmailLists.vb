@@ -331,8 +331,7 @@ Partial Public Class frmDirectEmailClient
         ' same order this Sort gives. Example: firstInsertionIndex 6, existing names Drafts and
         ' Sent, new name Inbox; sorted Drafts, Inbox, Sent puts Inbox at 1, so it is inserted at
         ' 7.
-        Dim insertionIndex As Integer = crtAccountFoldersList.IndexOf(folderName) + firstInsertionIndex
-        Return insertionIndex
+        Return crtAccountFoldersList.IndexOf(folderName) + firstInsertionIndex
     End Function
 
     Private Sub UpdateListOfIMAPFoldersForAccount(ByVal oAccount As Email.Tools.Account)

@@ -53,8 +53,7 @@ Partial Public Class frmDirectEmailClient
         If Me.lstFolders.Items.Count = 0 OrElse Me.lstFolders.SelectedIndex = -1 Then
             Return Nothing
         End If
-        Dim oFolderInfo As DirectMailClient.FolderNameInfo = TryCast(Me.lstFolders.SelectedItem, DirectMailClient.FolderNameInfo)
-        Return oFolderInfo
+        Return TryCast(Me.lstFolders.SelectedItem, DirectMailClient.FolderNameInfo)
     End Function
 
 #Region "Handling particular folders in the folder code"
