@@ -53,7 +53,7 @@ Public Class EditRecurrence
     Private Sub MyNew()
         str = New EditRecurrence_Strings
 
-        FormReader = New Pronto.FormReader(DirectCast(Me, Form), False)
+        FormReader = New Pronto.FormReader(Me, False)
         With FormReader
             .LocalizeControls("Calendar.xml", Nothing)      ' fill in texts of own languagefile
             .SetDefaultButton(BT_OK)                        ' default button is OK (EmptyOrNotOn)
