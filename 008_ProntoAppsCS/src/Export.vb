@@ -200,8 +200,7 @@ Partial Public Class Export
         End Try
     End Sub
     Private Function IsWorkDone() As Boolean
-        Dim result As Boolean = True
-        Return result
+        Return True
     End Function
     Private Sub StatusBox_Callback(ByVal result As Windows.Forms.DialogResult)
         BusyBeep_Stop(False)
