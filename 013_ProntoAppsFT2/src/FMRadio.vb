@@ -150,7 +150,7 @@ Public Class FMRadio
         ' a problem can be encountered here because at this moment clsFMPlayer audio isn't started with dsp.start.
         ' sometimes after a reset the dsp isn't yet active, so an error occurs when he tries to change the frequency. 
         ' solution: use default frequency (88 MHz)
-        Radio.SetFrequency(Val("88"))
+        Radio.SetFrequency(Val(clsFMScanner.MIN_FMFREQ))
         TempFoundRadioStations.Clear()
         ' The flag must be set before SeekUP, or the found-station handler announces stations
         ' instead of collecting them.
@@ -252,7 +252,7 @@ Public Class FMRadio
         AudioInit()
         Radio.On()
         bFMOn = True
-        oFMScanner.CurrentFrequency = Val("88")
+        oFMScanner.CurrentFrequency = Val(clsFMScanner.MIN_FMFREQ)
     End Sub
 
     Public Sub [Stop]()
