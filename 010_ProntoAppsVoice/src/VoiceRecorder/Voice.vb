@@ -205,10 +205,7 @@ Public Class Voice
     End Function
 
     Private Sub miRecAlarm_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miRecAlarm.Click
-        Dim TimAlarmFile As String
-
-        TimAlarmFile = GetTimAlarmFile()
-        record_file(TimAlarmFile, True)
+        record_file(GetTimAlarmFile(), True)
     End Sub
 
     Private Sub MI_Record_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MI_Record.Click
@@ -367,12 +364,10 @@ Public Class Voice
     ''' Deletion runs only on OK. A failing delete is swallowed without a message.
     ''' </summary>
     Private Sub DoDeleteFile(ByVal DlgResult As DialogResult)
-        Dim f As String
         Select Case DlgResult
             Case DialogResult.OK
                 Try
-                    f = ActualFile()
-                    IO.File.Delete(f)
+                    IO.File.Delete(ActualFile())
                     SpeakerSystem.speak(str.Msg_FileDeleted, Nothing, False)
                     MyFiles.RefreshFileList()
                 Catch e As Exception
@@ -846,11 +841,8 @@ Public Class Voice
         End Sub
 
         Private Function SelectedFileOrFolder() As FormReader.clsFileListBox.clsFileProps
-            Dim fp As FormReader.clsFileListBox.clsFileProps
-
             If LB_Files.SelectedItem Is Nothing Then Return Nothing
-            fp = LB_Files.SelectedItem
-            Return fp
+            Return LB_Files.SelectedItem
         End Function
 
         Private Sub FL_ifc_File_Activated(ByVal fp As Pronto.FormReader.clsFileListBox.clsFileProps, ByRef consumed As Boolean) Handles FL_ifc.File_Activated
