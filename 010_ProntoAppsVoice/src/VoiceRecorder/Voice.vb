@@ -658,26 +658,26 @@ Public Class Voice
     ''' </summary>
     Private Function getRecFilename(ByVal path As String) As String
         Dim i As Integer
-        Dim fn2, fn1 As String
+        Dim fnCounter, fnDate As String
         Dim ext = ".mp3"
         Dim dt = ProntoLib.Clock.LocalTime
 
-        fn1 = (dt.Year \ 10 Mod 10).ToString
-        fn1 += (dt.Year Mod 10).ToString
-        fn1 += (dt.Month \ 10).ToString
-        fn1 += (dt.Month Mod 10).ToString
-        fn1 += (dt.Day \ 10).ToString
-        fn1 += (dt.Day Mod 10).ToString
-        fn1 += "_"
+        fnDate = (dt.Year \ 10 Mod 10).ToString
+        fnDate += (dt.Year Mod 10).ToString
+        fnDate += (dt.Month \ 10).ToString
+        fnDate += (dt.Month Mod 10).ToString
+        fnDate += (dt.Day \ 10).ToString
+        fnDate += (dt.Day Mod 10).ToString
+        fnDate += "_"
 
         i = 1
-        fn2 = ""
+        fnCounter = ""
         Do
-            fn2 = ((i \ 100).ToString & (i \ 10 Mod 10).ToString & (i Mod 10).ToString)
-            If Not IO.File.Exists(path & "\" & fn1 & fn2 & ext) Then Exit Do
+            fnCounter = ((i \ 100).ToString & (i \ 10 Mod 10).ToString & (i Mod 10).ToString)
+            If Not IO.File.Exists(path & "\" & fnDate & fnCounter & ext) Then Exit Do
             i += 1
         Loop
-        Return fn1 & fn2 & ext
+        Return fnDate & fnCounter & ext
     End Function
 
     Private Sub On_PlayComplete(ByVal oCookie As Object)
