@@ -348,13 +348,13 @@ Public Class main
                         status = 2
                         allow_access.InvokeMember("click")
 
-                        Dim S2 As String
+                        Dim sKeyFile As String
                         Dim c As Integer = 0
                         'Versuche bis zu 11 x 500 ms zu machen
                         For c = 0 To 10
-                            S2 = createKeyfile()
-                            If S2 <> "" Then
-                                Info(strings.Info_FileCreated.Replace("_FILE_", S2))
+                            sKeyFile = createKeyfile()
+                            If sKeyFile <> "" Then
+                                Info(strings.Info_FileCreated.Replace("_FILE_", sKeyFile))
                                 status = 20
                                 Exit For
                             End If
