@@ -153,8 +153,7 @@ Public Class frmActiveSync
                     If BluetoothDevice IsNot Nothing AndAlso BluetoothDevice.PIN.Length > 0 Then
                         ' The arguments follow the constructor order Name, address, user name, not
                         ' the order of the fields.
-                        Dim sada As New clsActiveSyncDeviceDisplay(BluetoothDevice.Name, BluetoothDevice.Address.ToString, BluetoothDevice.UserData("username"))
-                        LB_RegisteredBluetoothDevices.Items.Add(sada)
+                        LB_RegisteredBluetoothDevices.Items.Add(New clsActiveSyncDeviceDisplay(BluetoothDevice.Name, BluetoothDevice.Address.ToString, BluetoothDevice.UserData("username")))
                     End If
 
 
@@ -247,10 +246,9 @@ Public Class frmActiveSync
 
                 Dim BTAddr As BT_ADDR = New BT_ADDR(CType(LB_RegisteredBluetoothDevices.SelectedItem, clsActiveSyncDeviceDisplay).BTAddress)
 
-                Dim MyDE As BluetoothDevice = BluetoothEx.Devices.FindDeviceFromAddress(BTAddr)
                 ' The chosen device is stored before starting, so
                 ' SelectLastActiveSyncBluetoothDevice can find it again while the connection runs.
-                BluetoothEx.ActiveSyncDevice = MyDE
+                BluetoothEx.ActiveSyncDevice = BluetoothEx.Devices.FindDeviceFromAddress(BTAddr)
 
                 StartActiveSync(ActiveSyncConnectionMode.CONN_SERIAL, 0)
 

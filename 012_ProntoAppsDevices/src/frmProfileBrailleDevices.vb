@@ -174,7 +174,6 @@ Public Class frmProfileBrailleDevices
     Private Sub FillProfileList()
         Dim i As Integer
         Dim li As ProfileBrailleDevice
-        Dim newb As ProfileBrailleDevice
 
         Try
             Me.LB_ProfileList.Items.Clear()
@@ -189,9 +188,8 @@ Public Class frmProfileBrailleDevices
                         ' The list gets new ProfileBrailleDevice objects built from the
                         ' container's fields, not the container's own entries. The list is rebuilt
                         ' after every change.
-                        newb = New ProfileBrailleDevice(li.ID, li.ProfileInUse, li.ProfileName, _
-                                li.ProtocolType, li.ConnetionType, li.BluetoothAddress)
-                        Me.LB_ProfileList.Items.Add(newb)
+                        Me.LB_ProfileList.Items.Add(New ProfileBrailleDevice(li.ID, li.ProfileInUse, li.ProfileName, _
+                                li.ProtocolType, li.ConnetionType, li.BluetoothAddress))
                     End If
                 Catch ex As Exception
                 End Try
