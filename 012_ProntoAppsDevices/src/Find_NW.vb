@@ -45,7 +45,7 @@ Public Class Find_NW
     '# MyNew
     '################################
     Public Sub MyNew()
-        FormReader = New Pronto.FormReader(DirectCast(Me, Form), False)
+        FormReader = New Pronto.FormReader(Me, False)
         With FormReader
             .LocalizeControls("Wifi.xml", Nothing)
             .SetDefaultButton(Me.BT_UseThis)
