@@ -421,13 +421,13 @@ Partial Public Class Wifi
                         Else
                             m_enWLANConnectionStatus = Wifi.ENUM_WLANCONNECTIONSTATUS_TYP.CONNECTED
                             If objclsWifiSettings.intWriteLog >= 2 Then
-                                objclsLog.WriteLog("UpdateStatus:: IP = " & CType(adapter_WirelessZeroConfigNetworkInterface, NetworkInterface).CurrentIpAddress.ToString)
-                                objclsLog.WriteLog("UpdateStatus:: InterfaceOperationalStatus = " & CType(adapter_WirelessZeroConfigNetworkInterface, NetworkInterface).InterfaceOperationalStatus.ToString)
-                                If CType(adapter_WirelessZeroConfigNetworkInterface, NetworkInterface).GetIPProperties().GatewayAddresses.Count = 0 Then
+                                objclsLog.WriteLog("UpdateStatus:: IP = " & adapter_WirelessZeroConfigNetworkInterface.CurrentIpAddress.ToString)
+                                objclsLog.WriteLog("UpdateStatus:: InterfaceOperationalStatus = " & adapter_WirelessZeroConfigNetworkInterface.InterfaceOperationalStatus.ToString)
+                                If adapter_WirelessZeroConfigNetworkInterface.GetIPProperties().GatewayAddresses.Count = 0 Then
                                     objclsLog.WriteLog("UpdateStatus:: No Gateway = ")
                                 Else
                                     Dim GatewayIPAddressInfo As OpenNETCF.Net.NetworkInformation.GatewayIPAddressInformation
-                                    For Each GatewayIPAddressInfo In CType(adapter_WirelessZeroConfigNetworkInterface, NetworkInterface).GetIPProperties().GatewayAddresses()
+                                    For Each GatewayIPAddressInfo In adapter_WirelessZeroConfigNetworkInterface.GetIPProperties().GatewayAddresses()
                                         objclsLog.WriteLog("UpdateStatus:: Gateway = " & GatewayIPAddressInfo.Address.ToString)
                                     Next
                                 End If
@@ -448,14 +448,14 @@ Partial Public Class Wifi
                                     objclsLog.WriteLog("UpdateStatus:: AdapterConnected ")
                                     objclsLog.WriteLog("UpdateStatus:: m_strAutomaticEncryptionModeSearchSSID = _")
                                     Try
-                                        objclsLog.WriteLog("UpdateStatus:: IP = " & CType(adapter_WirelessZeroConfigNetworkInterface, NetworkInterface).CurrentIpAddress.ToString)
-                                        objclsLog.WriteLog("UpdateStatus:: InterfaceOperationalStatus = " & CType(adapter_WirelessZeroConfigNetworkInterface, NetworkInterface).InterfaceOperationalStatus.ToString)
+                                        objclsLog.WriteLog("UpdateStatus:: IP = " & adapter_WirelessZeroConfigNetworkInterface.CurrentIpAddress.ToString)
+                                        objclsLog.WriteLog("UpdateStatus:: InterfaceOperationalStatus = " & adapter_WirelessZeroConfigNetworkInterface.InterfaceOperationalStatus.ToString)
 
-                                        If CType(adapter_WirelessZeroConfigNetworkInterface, NetworkInterface).GetIPProperties().GatewayAddresses.Count = 0 Then
+                                        If adapter_WirelessZeroConfigNetworkInterface.GetIPProperties().GatewayAddresses.Count = 0 Then
                                             objclsLog.WriteLog("UpdateStatus:: No Gateway = ")
                                         Else
                                             Dim GatewayIPAddressInfo As OpenNETCF.Net.NetworkInformation.GatewayIPAddressInformation
-                                            For Each GatewayIPAddressInfo In CType(adapter_WirelessZeroConfigNetworkInterface, NetworkInterface).GetIPProperties().GatewayAddresses()
+                                            For Each GatewayIPAddressInfo In adapter_WirelessZeroConfigNetworkInterface.GetIPProperties().GatewayAddresses()
                                                 objclsLog.WriteLog("UpdateStatus:: Gateway = " & GatewayIPAddressInfo.Address.ToString)
                                             Next
                                         End If

@@ -61,9 +61,9 @@ Partial Public Class Wifi
                 'Update signal strength
                 If frmDetails.TB_Signal.Focused AndAlso adapter_WirelessZeroConfigNetworkInterface IsNot Nothing Then
                     Dim NewText As String = _
-                        CType(adapter_WirelessZeroConfigNetworkInterface, OpenNETCF.Net.NetworkInformation.WirelessNetworkInterface).SignalStrength.Decibels.ToString & _
+                        adapter_WirelessZeroConfigNetworkInterface.SignalStrength.Decibels.ToString & _
                         Wifi.strings.txt_SignalStrength_Decibels & "(" & _
-                        GetShowString_SignalStrength(CType(adapter_WirelessZeroConfigNetworkInterface, OpenNETCF.Net.NetworkInformation.WirelessNetworkInterface).SignalStrength.Strength) & ")"
+                        GetShowString_SignalStrength(adapter_WirelessZeroConfigNetworkInterface.SignalStrength.Strength) & ")"
 
 
                     ' The text is only replaced and spoken when the value changed, so an unchanged
