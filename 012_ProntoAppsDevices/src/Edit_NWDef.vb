@@ -282,7 +282,7 @@ Partial Public Class Edit_NWDef
         Fill_LB_extended(nw)
 
 
-        If nw.AutomaticEncryptionModeSearch = 1 Then
+        If nw.AutomaticEncryptionModeSearch = ENUM_DETECTMODE_TYP.DO_IT Then
             boAutomaticEncrytionModeSearchVisibility = True
         Else
             boAutomaticEncrytionModeSearchVisibility = False
@@ -345,15 +345,15 @@ Partial Public Class Edit_NWDef
             ' the preset in LB_Encryption.
             If FlagShowExtended Then Read_LB_extended(nw) Else Read_LB_Encr(nw)
             If CB_AutomaticEncryptionModeSearch.Checked Then
-                nw.AutomaticEncryptionModeSearch = 1
+                nw.AutomaticEncryptionModeSearch = ENUM_DETECTMODE_TYP.DO_IT
             Else
-                nw.AutomaticEncryptionModeSearch = 0
+                nw.AutomaticEncryptionModeSearch = ENUM_DETECTMODE_TYP.DO_NOT
             End If
 
             Dim Key As String = TB_Key.Text
             Dim IsHex As Boolean = False
 
-            If nw.AutomaticEncryptionModeSearch = 1 Then
+            If nw.AutomaticEncryptionModeSearch = ENUM_DETECTMODE_TYP.DO_IT Then
                 ' With automatic search the key is stored as typed and is never converted to hex,
                 ' so IsHexKey stays False even if WEP is chosen below.
                 nw.Key = Key

@@ -420,7 +420,7 @@ Partial Public Class Wifi
         Public EAAPParameters As OpenNETCF.Net.NetworkInformation.EAPParameters = Nothing
         Public boInfrastructureMode As Boolean = True
         Public EncryptionMode As ENUM_WLANENCRYPTIONMODE_TYP = Wifi.ENUM_WLANENCRYPTIONMODE_TYP.OPEN_Mode
-        Public AutomaticEncryptionModeSearch As Integer = 1
+        Public AutomaticEncryptionModeSearch As Integer = ENUM_DETECTMODE_TYP.DO_IT
 
         ''' <summary>
         ''' EAAPParameters is always created here, so code that sets its fields on a new instance,
@@ -552,7 +552,7 @@ Partial Public Class Wifi
         Public activeProfile As Boolean = True
         Public boInfastructureMode As Boolean = True
         Public EncryptionMode As String = ""
-        Public AutomaticEncryptionModeSearch As Integer = 1
+        Public AutomaticEncryptionModeSearch As Integer = ENUM_DETECTMODE_TYP.DO_IT
 
 #Region "Sub New"
         Public Sub New()
