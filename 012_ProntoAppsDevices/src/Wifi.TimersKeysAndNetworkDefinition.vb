@@ -430,7 +430,7 @@ Partial Public Class Wifi
             MyBase.New()
             EAAPParameters = New OpenNETCF.Net.NetworkInformation.EAPParameters
             EAAPParameters.Enable8021x = False
-            EAAPParameters.EapType = CType(25, OpenNETCF.Net.NetworkInformation.EAPType)
+            EAAPParameters.EapType = OpenNETCF.Net.NetworkInformation.EAPType.PEAP
             EAAPParameters.EapFlags = &HC0000000
 
             EAAPParameters.AuthData = New System.IntPtr(0)
