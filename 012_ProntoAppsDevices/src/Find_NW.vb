@@ -292,8 +292,7 @@ Public Class Find_NW
                 ' collection is not.
                 If ap.SignalStrength.Strength <> OpenNETCF.Net.NetworkInformation.StrengthType.NoSignal Then
 
-                    Dim L_APDisplay As New clsAccessPointDisplay(ap)
-                    LB_VisibleNW.Items.Add(L_APDisplay)
+                    LB_VisibleNW.Items.Add(New clsAccessPointDisplay(ap))
 
                 End If
             Next

@@ -75,9 +75,7 @@ Public Class clsWLANEncryption
          ' Daten als Stream erzeugen
          ' -------------------------
          ' Hier wird aus den Klartextinput ein Array aus Bytes erzeugt, das wir Verschlüsseln können.
-         Dim strInput As String = strOrgText
-
-         Dim plainText As Byte() = System.Text.Encoding.UTF8.GetBytes(strInput)
+         Dim plainText As Byte() = System.Text.Encoding.UTF8.GetBytes(strOrgText)
 
          ' AES-Verschlüsselung
          ' Der Stream wird mit Klartext gefüllt.

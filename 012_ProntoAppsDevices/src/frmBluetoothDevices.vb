@@ -324,13 +324,11 @@ Partial Public Class frmBluetoothDevices
         If SwitchON Then
             strMsg = clsBluetoothDevicesStrings.txt_StartingBluetooth
 
-            Dim i As Integer = 1
-            StatusBox.Show(strMsg, strMsg, AddressOf MyStartBluetooth, i, AddressOf StatusBox_IsBTStarted, AddressOf StatusBoxCallback, 3500, 0, 500)
+            StatusBox.Show(strMsg, strMsg, AddressOf MyStartBluetooth, 1, AddressOf StatusBox_IsBTStarted, AddressOf StatusBoxCallback, 3500, 0, 500)
         Else
             strMsg = clsBluetoothDevicesStrings.txt_StoppingBluetooth
 
-            Dim i As Integer = 1
-            StatusBox.Show(strMsg, strMsg, AddressOf MyStopBluetooth, i, AddressOf StatusBox_IsBTStopped, AddressOf StatusBoxCallback, 3500, 0, 500)
+            StatusBox.Show(strMsg, strMsg, AddressOf MyStopBluetooth, 1, AddressOf StatusBox_IsBTStopped, AddressOf StatusBoxCallback, 3500, 0, 500)
         End If
     End Sub
 

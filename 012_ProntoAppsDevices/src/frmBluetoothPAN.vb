@@ -132,8 +132,7 @@ Public Class frmBluetoothPAN
           If BTDevice IsNot Nothing Then
             ' Only devices with a non-empty PIN and the &H20000 bit set in COD are listed.
             If BTDevice.PIN.Length > 0 AndAlso ((BTDevice.COD And &H20000) = &H20000) Then
-              Dim BTPANDeviceDisplay = New clsBTPANDeviceDisplay(BTDevice.Name, BTDevice.Address.ToString, BTDevice.UserData("username"))
-              LB_RegisteredBluetoothPANDevices.Items.Add(BTPANDeviceDisplay)
+              LB_RegisteredBluetoothPANDevices.Items.Add(New clsBTPANDeviceDisplay(BTDevice.Name, BTDevice.Address.ToString, BTDevice.UserData("username")))
             End If
           End If
         Catch ex As Exception
