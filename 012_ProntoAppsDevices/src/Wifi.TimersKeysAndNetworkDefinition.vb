@@ -61,9 +61,9 @@ Partial Public Class Wifi
                 'Update signal strength
                 If frmDetails.TB_Signal.Focused AndAlso adapter_WirelessZeroConfigNetworkInterface IsNot Nothing Then
                     Dim NewText As String = _
-                        CType(adapter_WirelessZeroConfigNetworkInterface, OpenNETCF.Net.NetworkInformation.WirelessNetworkInterface).SignalStrength.Decibels.ToString & _
+                        adapter_WirelessZeroConfigNetworkInterface.SignalStrength.Decibels.ToString & _
                         Wifi.strings.txt_SignalStrength_Decibels & "(" & _
-                        GetShowString_SignalStrength(CType(adapter_WirelessZeroConfigNetworkInterface, OpenNETCF.Net.NetworkInformation.WirelessNetworkInterface).SignalStrength.Strength) & ")"
+                        GetShowString_SignalStrength(adapter_WirelessZeroConfigNetworkInterface.SignalStrength.Strength) & ")"
 
 
                     ' The text is only replaced and spoken when the value changed, so an unchanged
@@ -420,7 +420,7 @@ Partial Public Class Wifi
         Public EAAPParameters As OpenNETCF.Net.NetworkInformation.EAPParameters = Nothing
         Public boInfrastructureMode As Boolean = True
         Public EncryptionMode As ENUM_WLANENCRYPTIONMODE_TYP = Wifi.ENUM_WLANENCRYPTIONMODE_TYP.OPEN_Mode
-        Public AutomaticEncryptionModeSearch As Integer = 1
+        Public AutomaticEncryptionModeSearch As Integer = ENUM_DETECTMODE_TYP.DO_IT
 
         ''' <summary>
         ''' EAAPParameters is always created here, so code that sets its fields on a new instance,
@@ -430,7 +430,7 @@ Partial Public Class Wifi
             MyBase.New()
             EAAPParameters = New OpenNETCF.Net.NetworkInformation.EAPParameters
             EAAPParameters.Enable8021x = False
-            EAAPParameters.EapType = CType(25, OpenNETCF.Net.NetworkInformation.EAPType)
+            EAAPParameters.EapType = OpenNETCF.Net.NetworkInformation.EAPType.PEAP
             EAAPParameters.EapFlags = &HC0000000
 
             EAAPParameters.AuthData = New System.IntPtr(0)
@@ -552,7 +552,7 @@ Partial Public Class Wifi
         Public activeProfile As Boolean = True
         Public boInfastructureMode As Boolean = True
         Public EncryptionMode As String = ""
-        Public AutomaticEncryptionModeSearch As Integer = 1
+        Public AutomaticEncryptionModeSearch As Integer = ENUM_DETECTMODE_TYP.DO_IT
 
 #Region "Sub New"
         Public Sub New()
