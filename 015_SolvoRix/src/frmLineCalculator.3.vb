@@ -1,4 +1,0 @@
-Partial Public Class frmLineCalculator
-    Inherits System.Windows.Forms.Form
-
-End Class
