@@ -221,9 +221,7 @@ Public Class PhoneSettingData
       ByVal b As Integer) As Integer
         ' ------------------------------------------------------------------
         ' Purpose:  Sets the bit at the specified position
-        Dim z As Integer
-        z = Value1 Or CInt(2 ^ b)
-        SetBit = z
+        SetBit = Value1 Or CInt(2 ^ b)
     End Function
 #End Region
 

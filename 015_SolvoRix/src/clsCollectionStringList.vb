@@ -4,9 +4,7 @@ Public Class clsCollectionStringList
 
 	Default Public Property Item(ByVal index As Integer) As String
         Get
-            Dim b As String
-            b = CType(List(index), String)
-            Return b
+            Return CType(List(index), String)
         End Get
         Set(ByVal Value As String)
             List(index) = Value
@@ -21,18 +19,14 @@ Public Class clsCollectionStringList
     ''' Returns the new entry's zero-based index; Nothing throws.
     ''' </summary>
     Public Function Add(ByVal value As String) As Integer
-        Dim b As Integer
-        b = List.Add(value)
-        Return b
+        Return List.Add(value)
     End Function
 
     ''' <summary>
     ''' Case-sensitive match; returns -1 when absent.
     ''' </summary>
     Public Function IndexOf(ByVal value As String) As Integer
-        Dim b As Integer
-        b = List.IndexOf(value)
-        Return b
+        Return List.IndexOf(value)
     End Function
 
     ''' <summary>
@@ -43,9 +37,7 @@ Public Class clsCollectionStringList
     End Sub
 
     Public Function Contains(ByVal value As String) As Boolean
-        Dim b As Boolean
-        b = List.Contains(value)
-        Return b
+        Return List.Contains(value)
     End Function
 
 End Class

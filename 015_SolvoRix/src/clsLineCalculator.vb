@@ -303,9 +303,7 @@ Public Class clsLineCalculator
     ''' not a copy.
     ''' </summary>
     Public Function Get_LineCalculator_Strings() As LineCalculator_Strings
-        Dim strTemp As LineCalculator_Strings
-        strTemp = str
-        Return strTemp
+        Return str
     End Function
 
     ''' <summary>
@@ -1636,9 +1634,7 @@ Public Class clsLineCalculator
     End Function
 
     Private Function CTypeDoubleToDecimal(ByVal dbVal As Double) As Decimal
-        Dim dc As Decimal
-        dc = Decimal.Parse(dbVal.ToString, Globalization.NumberStyles.Float)
-        Return dc
+        Return Decimal.Parse(dbVal.ToString, Globalization.NumberStyles.Float)
     End Function
 
     Private Sub ChangeCommaAndPoint(ByRef strResult As String, ByVal strSource As String)
@@ -1771,9 +1767,7 @@ Public Class clsLineCalculator
 
     Private Function RadiansToDegree(ByVal rad As Double) As Double
         Try
-            Dim dbDegree As Double
-            dbDegree = rad * (180 / Math.PI)
-            Return dbDegree
+            Return rad * (180 / Math.PI)
         Catch
             Return 0
         End Try
@@ -1781,11 +1775,7 @@ Public Class clsLineCalculator
 
     Private Function DegreeToRadians(ByVal grad As Decimal) As Double
         Try
-            Dim dbRadians As Double
-
-            dbRadians = (Math.PI * Convert.ToDouble(grad)) / 180.0
-
-            Return dbRadians
+            Return (Math.PI * Convert.ToDouble(grad)) / 180.0
         Catch
             Return 0
         End Try

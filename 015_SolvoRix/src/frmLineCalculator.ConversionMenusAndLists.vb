@@ -203,9 +203,7 @@ Partial Public Class frmLineCalculator
     ''' </summary>
     Public Property enStatusCalculationLine() As ENUM_STATUS_CALCULATIONLINE_TYP
         Get
-            Dim enStatusCalculationLineValue As ENUM_STATUS_CALCULATIONLINE_TYP
-            enStatusCalculationLineValue = m_enStatusCalculationLine
-            Return enStatusCalculationLineValue
+            Return m_enStatusCalculationLine
         End Get
         Set(ByVal value As ENUM_STATUS_CALCULATIONLINE_TYP)
             m_enStatusCalculationLine = value
