@@ -753,7 +753,7 @@ Public Class clsLineCalculator
             Loop
             ' objclsCollectionCheckAllowedChars additionally ends with each number character.
             For i = 0 To C_ALLOWEDFIXCHARSIN_TERM.Length - 1
-                objclsCollectionCheckAllowedChars.Add(CType(C_ALLOWEDFIXCHARSIN_TERM.Substring(i, 1), String))
+                objclsCollectionCheckAllowedChars.Add(C_ALLOWEDFIXCHARSIN_TERM.Substring(i, 1))
             Next
 
         Catch ex As Exception

@@ -15,7 +15,7 @@ Partial Public Class frmAppPhoneConfig
     ''' </summary>
     Private Sub MyNew()
         objAppPhoneConfig_Strings = New AppPhoneConfig_Strings
-        FormReader = New Pronto.FormReader(CType(Me, Form), False)
+        FormReader = New Pronto.FormReader(Me, False)
         With FormReader
 
             .LocalizeControls(clsPhoneGlobal.C_PHONE_XML, Nothing)

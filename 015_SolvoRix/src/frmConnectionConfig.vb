@@ -367,7 +367,7 @@ Public Class frmConnectionConfig
   Private Sub SetSMSModeList(ByRef structConnectinProfilePara As ConnectionConfigData.CONNECTIONPROFILE_STRUCT)
     Try
       ' A code mode outside 0..2 throws, and the first entry is selected instead.
-      SMSModeListBox.SelectedIndex = CType(structConnectinProfilePara.intSMSCodeModus, Integer)
+      SMSModeListBox.SelectedIndex = structConnectinProfilePara.intSMSCodeModus
     Catch ex As Exception
       Try
         SMSModeListBox.SelectedIndex = 0

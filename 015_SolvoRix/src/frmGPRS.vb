@@ -275,7 +275,7 @@ Public Class frmGPRS
             ' Another part of the program may still hold a Bluetooth port. The question is
             ' asynchronous, so start continues only from MB_StopMobilePhoneBeforeStartBT.
             If (Not Loader.TheAppPhone Is Nothing) Then
-                If (CBool(Loader.TheAppPhone.Get_IsBTPortCreated())) Then
+                If (Loader.TheAppPhone.Get_IsBTPortCreated()) Then
                     StandardDialogs.MsgBox.Show(Strings.txt_MsgStopMobilePhoneBeforeStartBT, StandardDialogs.MsgBox.enButtons.YesNo, StandardDialogs.MsgBox.enDefaultBt.btYes, New StandardDialogs.MsgBox.MsgBoxDone(AddressOf MB_StopMobilePhoneBeforeStartBT))
                     Exit Sub
                 End If

@@ -12,7 +12,7 @@ Partial Public Class frmLineCalculatorSettings
     End Sub
 
     Private Sub MyNew()
-        FormReader = New Pronto.FormReader(CType(Me, Form), False)
+        FormReader = New Pronto.FormReader(Me, False)
         With FormReader
             .LocalizeControls("LineCalculator.XML", frmLineCalculator.C_SECTION_FORM_LINECALCULATORSETTINGS_COMPONENT)
             .SetDefaultButton(OKButton)
