@@ -424,7 +424,7 @@ Public Class PhoneDeviceLevel
             Dim sParamsComand As vsclsATCommandManager.ATCOMMAND_STRUCT
             sParamsComand = New vsclsATCommandManager.ATCOMMAND_STRUCT()
             ' Mode 3 is text mode. Nothing is queued in that case and 0 is returned.
-            If clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode = 3 Then
+            If clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode = ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_TEXT Then
                 'als text SMS
             Else
                 'als pdu sms
@@ -476,15 +476,15 @@ Public Class PhoneDeviceLevel
                     ' non-zero. Each part except the last takes exactly this many characters and
                     ' the last takes the rest. Example: 400 characters in 7-bit split into 3 parts
                     ' gives 153, 153 and 94.
-                    If clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode = 0 Then
+                    If clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode = ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_PDU_7BIT Then
                         '7 bit
-                        SMSLen = 153
-                    ElseIf clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode = 1 Then
+                        SMSLen = ConnectionConfigData.enSMS_CODEMODUS_MAX_CHARS_CONCATENATED.EN_PDU_7BIT
+                    ElseIf clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode = ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_PDU_8BIT Then
                         '8bit
-                        SMSLen = 134
+                        SMSLen = ConnectionConfigData.enSMS_CODEMODUS_MAX_CHARS_CONCATENATED.EN_PDU_8BIT
                     Else
                         '16-bit
-                        SMSLen = 67
+                        SMSLen = ConnectionConfigData.enSMS_CODEMODUS_MAX_CHARS_CONCATENATED.EN_PDU_UNICODE
                     End If
                     If clsPhoneGlobal.objclsPhoneSettingData.SMSUserDataHeader16Bit <> CInt("0") Then
                         SMSLen -= 1
@@ -1123,7 +1123,7 @@ Public Class PhoneDeviceLevel
         Dim sParams As vsclsATCommandManager.ATCOMMAND_STRUCT
         sParams = New vsclsATCommandManager.ATCOMMAND_STRUCT
         ' Mode 3 selects text mode (AT+CMGF=1); every other mode selects PDU mode.
-        If clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode = 3 Then
+        If clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode = ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_TEXT Then
             'text mode
             vsclsATCommandManager.InitATCommandStruct(6, 2000, "AT+CMGF=1" & vbCr, vbCrLf, sParams)
         Else
@@ -1179,11 +1179,11 @@ Public Class PhoneDeviceLevel
     Public Function GetSMSCodeModusInternID() As Integer
 
         Select Case clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode
-            Case 0 ' Hex 7 Bit
+            Case ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_PDU_7BIT ' Hex 7 Bit
                 Return 0
-            Case 1 ' Hex 8 Bit
+            Case ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_PDU_8BIT ' Hex 8 Bit
                 Return 4
-            Case 2 ' Hex 16 Bit
+            Case ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_PDU_UNICODE ' Hex 16 Bit
                 Return 8
             Case Else
                 Return 0

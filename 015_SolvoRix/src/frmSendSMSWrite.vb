@@ -113,11 +113,11 @@ Partial Public Class frmSendSMSWrite
       ' Modes 0, 1 and 2 add their capacity sentence. Any other mode leaves it out, so the
       ' question starts with the concatenation text.
       Select Case clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode
-        Case 0
+        Case ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_PDU_7BIT
           strMessageText = m_objclsSendSMSWriteStrings.Msg_PDU7BitCapacity & " "
-        Case 1
+        Case ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_PDU_8BIT
           strMessageText = m_objclsSendSMSWriteStrings.Msg_PDU8BitCapacity & " "
-        Case 2
+        Case ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_PDU_UNICODE
           strMessageText = m_objclsSendSMSWriteStrings.Msg_PDUUnicodeCapacity & " "
       End Select
       strMessageText = strMessageText & m_objclsSendSMSWriteStrings.Msg_SendAsConcatenatedSMS & " "
