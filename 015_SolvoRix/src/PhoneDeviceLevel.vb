@@ -687,13 +687,13 @@ Public Class PhoneDeviceLevel
                 ' below.
                 If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, 2) Then
                     If clsPhoneGlobal.objclsPhoneSettingData.propboCMGLParamAll Then
-                        vsclsATCommandManager.InitATCommandStruct(15, 3000, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_ALL_SMS_WAITTIME, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
                         Call vsclsATCommandManager.AddATCommand(sParams)
                     Else
-                        vsclsATCommandManager.InitATCommandStruct(15, 2000, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_UNREAD_SMS_WAITTIME, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
                         Call vsclsATCommandManager.AddATCommand(sParams)
 
-                        vsclsATCommandManager.InitATCommandStruct(15, 2500, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_READ_SMS_WAITTIME, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
                         Call vsclsATCommandManager.AddATCommand(sParams)
                     End If
 
@@ -718,14 +718,14 @@ Public Class PhoneDeviceLevel
                     SetPhoneReadStorage("SM")
                     If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, 2) Then
                         If clsPhoneGlobal.objclsPhoneSettingData.propboCMGLParamAll Then
-                            vsclsATCommandManager.InitATCommandStruct(15, 3000, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_ALL_SMS_WAITTIME, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                         Else
 
-                            vsclsATCommandManager.InitATCommandStruct(15, 2000, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_UNREAD_SMS_WAITTIME, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
 
-                            vsclsATCommandManager.InitATCommandStruct(15, 2500, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_READ_SMS_WAITTIME, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                         End If
 
@@ -742,14 +742,14 @@ Public Class PhoneDeviceLevel
                     SetPhoneReadStorage("ME")
                     If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, 2) Then
                         If clsPhoneGlobal.objclsPhoneSettingData.propboCMGLParamAll Then
-                            vsclsATCommandManager.InitATCommandStruct(15, 3000, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_ALL_SMS_WAITTIME, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                         Else
 
-                            vsclsATCommandManager.InitATCommandStruct(15, 2000, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_UNREAD_SMS_WAITTIME, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
 
-                            vsclsATCommandManager.InitATCommandStruct(15, 2500, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_READ_SMS_WAITTIME, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                         End If
 
@@ -849,13 +849,13 @@ Public Class PhoneDeviceLevel
                 If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, 2) Then
 
                     If clsPhoneGlobal.objclsPhoneSettingData.propboCMGLParamAll Then
-                        vsclsATCommandManager.InitATCommandStruct(15, 3000, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_ALL_SMS_WAITTIME, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
                         Call vsclsATCommandManager.AddATCommand(sParams)
                     Else
-                        vsclsATCommandManager.InitATCommandStruct(15, 2000, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_UNREAD_SMS_WAITTIME, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
                         Call vsclsATCommandManager.AddATCommand(sParams)
 
-                        vsclsATCommandManager.InitATCommandStruct(15, 2500, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_READ_SMS_WAITTIME, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
                         Call vsclsATCommandManager.AddATCommand(sParams)
                     End If
 
@@ -1154,7 +1154,7 @@ Public Class PhoneDeviceLevel
     ''' </summary>
     Private Sub CheckComPollingTimerTimeout()
         If intComPollingTimerStartTime > 0 Then
-            If vsclsATCommandManager.GetTickTime() > intComPollingTimerStartTime + 30000 Then
+            If vsclsATCommandManager.GetTickTime() > intComPollingTimerStartTime + vsclsATCommandManager.C_ATCOMMAND_CMGL_WAIT_ANSWER_TIMEOUT Then
                 ComPollingTimer_Enable(False, 0)
                 vsclsATCommandManager.Init_vsclsATCommandManager()
                 clsPhoneGlobal.objvsclsATCommandManager.MakeEvent_ATCommand_OnSMSReadAllFinished(0)
