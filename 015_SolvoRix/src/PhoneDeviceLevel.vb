@@ -146,11 +146,11 @@ Public Class PhoneDeviceLevel
         ' profile, which would undo any setting sent before it.
         If IO.File.Exists(Pronto.Strings.Pathes.User & "\Phone_Init_ATCommand_No_ATZ.xml") = False AndAlso PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, 1) Then
             'ATZ= AutoAnswer auschalten, Nachricht anzeige auschalten, Echo ausschalten, ResetProfile
-            vsclsATCommandManager.InitATCommandStruct(1, 4000, "ATZ" & vbCr, vbCrLf, objATCommChecked1)
+            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_ATZ, 4000, "ATZ" & vbCr, vbCrLf, objATCommChecked1)
             Call vsclsATCommandManager.AddATCommand(objATCommChecked1)
         End If
         'verbose
-        vsclsATCommandManager.InitATCommandStruct(3, 2000, "ATV1" & vbCr, vbCrLf, objATCommChecked1)
+        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_ATV1, 2000, "ATV1" & vbCr, vbCrLf, objATCommChecked1)
         Call vsclsATCommandManager.AddATCommand(objATCommChecked1)
 
 
@@ -158,14 +158,14 @@ Public Class PhoneDeviceLevel
         Make_SMSCodeModus(clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode)
 
         'Caller-Id aktivieren
-        vsclsATCommandManager.InitATCommandStruct(4, 2000, "AT+CLIP=1" & vbCr, vbCrLf, objATCommChecked1)
+        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CLIP_SET, 2000, "AT+CLIP=1" & vbCr, vbCrLf, objATCommChecked1)
         Call vsclsATCommandManager.AddATCommand(objATCommChecked1)
 
         'Meldung neuer SMS einstellen
         If (clsPhoneGlobal.objclsPhoneSettingData.ATCNMIParamPart.Length = 0) Then
-            vsclsATCommandManager.InitATCommandStruct(7, 2000, "AT+CNMI=1,1" & vbCr, vbCrLf, objATCommChecked1)
+            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CNMI, 2000, "AT+CNMI=1,1" & vbCr, vbCrLf, objATCommChecked1)
         Else
-            vsclsATCommandManager.InitATCommandStruct(7, 2000, "AT+CNMI=" & clsPhoneGlobal.objclsPhoneSettingData.ATCNMIParamPart & vbCr, vbCrLf, objATCommChecked1)
+            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CNMI, 2000, "AT+CNMI=" & clsPhoneGlobal.objclsPhoneSettingData.ATCNMIParamPart & vbCr, vbCrLf, objATCommChecked1)
         End If
         Call vsclsATCommandManager.AddATCommand(objATCommChecked1)
 
@@ -173,16 +173,16 @@ Public Class PhoneDeviceLevel
         StartPhoneStorageCheckout()
 
         'echo an
-        vsclsATCommandManager.InitATCommandStruct(2, 2000, "ATE1" & vbCr, vbCrLf, objATCommChecked1)
+        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_ATE, 2000, "ATE1" & vbCr, vbCrLf, objATCommChecked1)
         Call vsclsATCommandManager.AddATCommand(objATCommChecked1)
 
         ''------------------------------------------------------------------------------------------------------
         'pruefe signalqualiat
-        vsclsATCommandManager.InitATCommandStruct(8, 2000, "AT+CSQ" & vbCr, "", objATCommChecked1)
+        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CSQ, 2000, "AT+CSQ" & vbCr, "", objATCommChecked1)
         Call vsclsATCommandManager.AddATCommand(objATCommChecked1)
 
         'pruefe batterizustand
-        vsclsATCommandManager.InitATCommandStruct(9, 2000, "AT+CBC" & vbCr, "", objATCommChecked1)
+        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CBC, 2000, "AT+CBC" & vbCr, "", objATCommChecked1)
         Call vsclsATCommandManager.AddATCommand(objATCommChecked1)
 
         ''------------------------------------------------------------------------------------------------------
@@ -433,7 +433,7 @@ Public Class PhoneDeviceLevel
 
 
                 'Response auf pdu mode
-                vsclsATCommandManager.InitATCommandStruct(6, 2000, "at+cmgf=0" & vbCr, vbCrLf, sParams)
+                vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGF, 2000, "at+cmgf=0" & vbCr, vbCrLf, sParams)
                 Call vsclsATCommandManager.AddATCommand(sParams)
 
                 Dim strPDUSMS As String
@@ -454,9 +454,9 @@ Public Class PhoneDeviceLevel
                     'laenge/2 denn die laenge in byte
                     Dim SMSLen As Integer = (Len(strPDUSMS) - 2) / 2
                     'eingabemodus (prompt)
-                    vsclsATCommandManager.InitATCommandStruct(13, 4000, "AT+CMGS=" & SMSLen.ToString() & vbCr, "> ", sParamsComand)
+                    vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGS, 4000, "AT+CMGS=" & SMSLen.ToString() & vbCr, "> ", sParamsComand)
                     'sms
-                    vsclsATCommandManager.InitATCommandStruct(14, 8000, strPDUSMS & Chr(26), vbCrLf, sParams)
+                    vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGS_TXT, 8000, strPDUSMS & Chr(26), vbCrLf, sParams)
                     'reihenfolge festlegen
                     sParamsComand.intSequenceID = 1
                     sParams.intSequenceID = 1
@@ -511,9 +511,9 @@ Public Class PhoneDeviceLevel
 
                         Dim SMSLen1 As Integer = (Len(strPDUSMS) - 2) / 2
                         'SMS-Send-command
-                        vsclsATCommandManager.InitATCommandStruct(13, 4000, "AT+CMGS=" & SMSLen1.ToString() & vbCr, "> ", sParamsComand)
+                        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGS, 4000, "AT+CMGS=" & SMSLen1.ToString() & vbCr, "> ", sParamsComand)
                         'SMS data
-                        vsclsATCommandManager.InitATCommandStruct(14, 8000, strPDUSMS & Chr(26), vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGS_TXT, 8000, strPDUSMS & Chr(26), vbCrLf, sParams)
                         'reihenfolge festlegen
                         sParamsComand.intSequenceID = 1
                         sParams.intSequenceID = 1
@@ -550,25 +550,25 @@ Public Class PhoneDeviceLevel
                 'MT Speicher
                 If clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_MT > 0 Then
                     SetPhoneReadStorage(Storage)
-                    vsclsATCommandManager.InitATCommandStruct(11, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
+                    vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
                     Call vsclsATCommandManager.AddATCommand(sParams)
                 Else
                     If clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_ME > SMSIndex Then
                         If clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_SM > SMSIndex Then
                             SetPhoneReadStorage("ME")
-                            vsclsATCommandManager.InitATCommandStruct(11, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                             SetPhoneReadStorage("SM")
-                            vsclsATCommandManager.InitATCommandStruct(11, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                         Else
                             SetPhoneReadStorage("ME")
-                            vsclsATCommandManager.InitATCommandStruct(11, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                             If clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_SM > 0 Then
                                 Dim localSMSIndex_SM As Integer = SMSIndex - clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_SM
 
-                                vsclsATCommandManager.InitATCommandStruct(11, 2000, "at+cmgr=" & localSMSIndex_SM.ToString() & vbCr, vbCrLf, sParams)
+                                vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR, 2000, "at+cmgr=" & localSMSIndex_SM.ToString() & vbCr, vbCrLf, sParams)
                                 Call vsclsATCommandManager.AddATCommand(sParams)
                             End If
 
@@ -579,24 +579,24 @@ Public Class PhoneDeviceLevel
                             SetPhoneReadStorage("SM")
                             If clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_ME > 0 Then
                                 Dim localSMSIndex_ME As Integer = SMSIndex - clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_ME
-                                vsclsATCommandManager.InitATCommandStruct(11, 2000, "at+cmgr=" & localSMSIndex_ME.ToString() & vbCr, vbCrLf, sParams)
+                                vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR, 2000, "at+cmgr=" & localSMSIndex_ME.ToString() & vbCr, vbCrLf, sParams)
                                 Call vsclsATCommandManager.AddATCommand(sParams)
                             End If
 
-                            vsclsATCommandManager.InitATCommandStruct(11, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                         Else
                             If clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_ME > 0 Then
                                 SetPhoneReadStorage("ME")
 
                                 Dim localSMSIndex_ME As Integer = SMSIndex - clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_SM
-                                vsclsATCommandManager.InitATCommandStruct(11, 2000, "at+cmgr=" & localSMSIndex_ME.ToString() & vbCr, vbCrLf, sParams)
+                                vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR, 2000, "at+cmgr=" & localSMSIndex_ME.ToString() & vbCr, vbCrLf, sParams)
                                 Call vsclsATCommandManager.AddATCommand(sParams)
                             End If
                             If clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_SM > 0 Then
                                 SetPhoneReadStorage("SM")
                                 Dim localSMSIndex_SM As Integer = SMSIndex - clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_ME
-                                vsclsATCommandManager.InitATCommandStruct(11, 2000, "at+cmgr=" & localSMSIndex_SM.ToString() & vbCr, vbCrLf, sParams)
+                                vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR, 2000, "at+cmgr=" & localSMSIndex_SM.ToString() & vbCr, vbCrLf, sParams)
                                 Call vsclsATCommandManager.AddATCommand(sParams)
                             End If
 
@@ -608,7 +608,7 @@ Public Class PhoneDeviceLevel
             Else
                 SetPhoneReadStorage(Storage)
 
-                vsclsATCommandManager.InitATCommandStruct(11, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
+                vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
                 Call vsclsATCommandManager.AddATCommand(sParams)
             End If
 
@@ -627,9 +627,9 @@ Public Class PhoneDeviceLevel
     Public Sub SetPhoneReadStorage(ByVal strStorage As String)
         Dim sParams As vsclsATCommandManager.ATCOMMAND_STRUCT
         sParams = New vsclsATCommandManager.ATCOMMAND_STRUCT
-        vsclsATCommandManager.InitATCommandStruct(10, 2000, "AT+CPMS=" & Chr(34) & strStorage & Chr(34) & vbCr, vbCrLf, sParams)
+        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CPMS, 2000, "AT+CPMS=" & Chr(34) & strStorage & Chr(34) & vbCr, vbCrLf, sParams)
         Call vsclsATCommandManager.AddATCommand(sParams)
-        vsclsATCommandManager.InitATCommandStruct(10, 2000, "AT+CPMS?" & vbCr, vbCrLf, sParams)
+        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CPMS, 2000, "AT+CPMS?" & vbCr, vbCrLf, sParams)
         Call vsclsATCommandManager.AddATCommand(sParams)
 
     End Sub
@@ -687,20 +687,20 @@ Public Class PhoneDeviceLevel
                 ' below.
                 If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, 2) Then
                     If clsPhoneGlobal.objclsPhoneSettingData.propboCMGLParamAll Then
-                        vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_ALL_SMS_WAITTIME, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_ALL_SMS_WAITTIME, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
                         Call vsclsATCommandManager.AddATCommand(sParams)
                     Else
-                        vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_UNREAD_SMS_WAITTIME, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_UNREAD_SMS_WAITTIME, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
                         Call vsclsATCommandManager.AddATCommand(sParams)
 
-                        vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_READ_SMS_WAITTIME, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_READ_SMS_WAITTIME, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
                         Call vsclsATCommandManager.AddATCommand(sParams)
                     End If
 
 
                 Else
                     For i = 1 To clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_MT
-                        vsclsATCommandManager.InitATCommandStruct(12, 2000, "AT+CMGR=" & i.ToString() & vbCr, vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR_ALL, 2000, "AT+CMGR=" & i.ToString() & vbCr, vbCrLf, sParams)
                         Call vsclsATCommandManager.AddATCommand(sParams)
                     Next
                     intAnzahlSMS += clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_MT
@@ -718,20 +718,20 @@ Public Class PhoneDeviceLevel
                     SetPhoneReadStorage("SM")
                     If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, 2) Then
                         If clsPhoneGlobal.objclsPhoneSettingData.propboCMGLParamAll Then
-                            vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_ALL_SMS_WAITTIME, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_ALL_SMS_WAITTIME, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                         Else
 
-                            vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_UNREAD_SMS_WAITTIME, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_UNREAD_SMS_WAITTIME, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
 
-                            vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_READ_SMS_WAITTIME, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_READ_SMS_WAITTIME, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                         End If
 
                     Else
                         For i = 1 To clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_SM
-                            vsclsATCommandManager.InitATCommandStruct(12, 2000, "AT+CMGR=" & i.ToString() & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR_ALL, 2000, "AT+CMGR=" & i.ToString() & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                         Next
                         intAnzahlSMS += clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_SM
@@ -742,20 +742,20 @@ Public Class PhoneDeviceLevel
                     SetPhoneReadStorage("ME")
                     If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, 2) Then
                         If clsPhoneGlobal.objclsPhoneSettingData.propboCMGLParamAll Then
-                            vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_ALL_SMS_WAITTIME, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_ALL_SMS_WAITTIME, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                         Else
 
-                            vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_UNREAD_SMS_WAITTIME, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_UNREAD_SMS_WAITTIME, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
 
-                            vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_READ_SMS_WAITTIME, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_READ_SMS_WAITTIME, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                         End If
 
                     Else
                         For i = 1 To clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_ME
-                            vsclsATCommandManager.InitATCommandStruct(12, 2000, "AT+CMGR=" & i.ToString() & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR_ALL, 2000, "AT+CMGR=" & i.ToString() & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                         Next
                         intAnzahlSMS += clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_ME
@@ -768,10 +768,10 @@ Public Class PhoneDeviceLevel
 
             ' The clock query and echo-on are queued after the reads and mark the end of the read
             ' sequence.
-            vsclsATCommandManager.InitATCommandStruct(17, 4000, "AT+CCLK?" & vbCr, vbCrLf, sParams)
+            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CCLK, 4000, "AT+CCLK?" & vbCr, vbCrLf, sParams)
             Call vsclsATCommandManager.AddATCommand(sParams)
             'echo an
-            vsclsATCommandManager.InitATCommandStruct(2, 2000, "ATE1" & vbCr, vbCrLf, sParams)
+            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_ATE, 2000, "ATE1" & vbCr, vbCrLf, sParams)
             Call vsclsATCommandManager.AddATCommand(sParams)
 
 
@@ -819,7 +819,7 @@ Public Class PhoneDeviceLevel
                 Else
                     strActStorage = strStorage.Substring(0, intDelimiter)
 
-                    vsclsATCommandManager.InitATCommandStruct(10, 2000, strActStorage & vbCr, vbCrLf, sParamsComand)
+                    vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CPMS, 2000, strActStorage & vbCr, vbCrLf, sParamsComand)
 
                 End If
                 strStorage = strStorage.Substring(intDelimiter + 1)
@@ -842,26 +842,26 @@ Public Class PhoneDeviceLevel
                 ' storage and everything after it, including the clock and echo commands, is not
                 ' queued.
                 vsclsATCommandManager.AddATCommand(sParamsComand)
-                vsclsATCommandManager.InitATCommandStruct(10, 2000, "AT+CPMS?" & vbCr, vbCrLf, sParamsComand)
+                vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CPMS, 2000, "AT+CPMS?" & vbCr, vbCrLf, sParamsComand)
                 Call vsclsATCommandManager.AddATCommand(sParamsComand)
 
 
                 If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, 2) Then
 
                     If clsPhoneGlobal.objclsPhoneSettingData.propboCMGLParamAll Then
-                        vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_ALL_SMS_WAITTIME, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_ALL_SMS_WAITTIME, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
                         Call vsclsATCommandManager.AddATCommand(sParams)
                     Else
-                        vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_UNREAD_SMS_WAITTIME, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_UNREAD_SMS_WAITTIME, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
                         Call vsclsATCommandManager.AddATCommand(sParams)
 
-                        vsclsATCommandManager.InitATCommandStruct(15, vsclsATCommandManager.C_ATCOMMAND_CMGL_READ_SMS_WAITTIME, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_READ_SMS_WAITTIME, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
                         Call vsclsATCommandManager.AddATCommand(sParams)
                     End If
 
                 Else
                     For intIndex1 = 1 To intIndexMax
-                        vsclsATCommandManager.InitATCommandStruct(12, 4000, "AT+CMGR=" & intIndex1.ToString() & vbCr, vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR_ALL, 4000, "AT+CMGR=" & intIndex1.ToString() & vbCr, vbCrLf, sParams)
                         Call vsclsATCommandManager.AddATCommand(sParams)
                     Next
                     intAnzahlSMS += intIndexMax
@@ -878,10 +878,10 @@ Public Class PhoneDeviceLevel
                 End If
             End While
 
-            vsclsATCommandManager.InitATCommandStruct(17, 4000, "AT+CCLK?" & vbCr, vbCrLf, sParams)
+            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CCLK, 4000, "AT+CCLK?" & vbCr, vbCrLf, sParams)
             Call vsclsATCommandManager.AddATCommand(sParams)
             'echo an
-            vsclsATCommandManager.InitATCommandStruct(2, 2000, "ATE1" & vbCr, vbCrLf, sParams)
+            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_ATE, 2000, "ATE1" & vbCr, vbCrLf, sParams)
             Call vsclsATCommandManager.AddATCommand(sParams)
             clsPhoneGlobal.objclsPhoneSettingData.StorageCounterMax = intAnzahlSMS
 
@@ -903,7 +903,7 @@ Public Class PhoneDeviceLevel
         SetPhoneReadStorage("SM")
         SetPhoneReadStorage("ME")
         SetPhoneReadStorage("MT")
-        vsclsATCommandManager.InitATCommandStruct(10, 2000, "AT+CPMS=?" & vbCr, vbCrLf, sParams)
+        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CPMS, 2000, "AT+CPMS=?" & vbCr, vbCrLf, sParams)
         Call vsclsATCommandManager.AddATCommand(sParams)
     End Sub
 
@@ -918,7 +918,7 @@ Public Class PhoneDeviceLevel
         Dim sParams As vsclsATCommandManager.ATCOMMAND_STRUCT
         sParams = New vsclsATCommandManager.ATCOMMAND_STRUCT
 
-        vsclsATCommandManager.InitATCommandStruct(8, 2000, "AT+CSQ" & vbCr, "", sParams)
+        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CSQ, 2000, "AT+CSQ" & vbCr, "", sParams)
         Call vsclsATCommandManager.AddATCommand(sParams)
 
     End Sub
@@ -933,7 +933,7 @@ Public Class PhoneDeviceLevel
 
         Dim sParams As vsclsATCommandManager.ATCOMMAND_STRUCT
         sParams = New vsclsATCommandManager.ATCOMMAND_STRUCT
-        vsclsATCommandManager.InitATCommandStruct(9, 2000, "AT+CBC" & vbCr, "", sParams)
+        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CBC, 2000, "AT+CBC" & vbCr, "", sParams)
         Call vsclsATCommandManager.AddATCommand(sParams)
 
     End Sub
@@ -948,7 +948,7 @@ Public Class PhoneDeviceLevel
         SetPhoneReadStorage(strStorageName)
         Dim sParams As vsclsATCommandManager.ATCOMMAND_STRUCT
         sParams = New vsclsATCommandManager.ATCOMMAND_STRUCT
-        vsclsATCommandManager.InitATCommandStruct(16, 2000, "AT+CMGD=" & strIndex & vbCr, "", sParams)
+        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGD, 2000, "AT+CMGD=" & strIndex & vbCr, "", sParams)
         Call vsclsATCommandManager.AddATCommand(sParams)
     End Sub
 
@@ -1125,10 +1125,10 @@ Public Class PhoneDeviceLevel
         ' Mode 3 selects text mode (AT+CMGF=1); every other mode selects PDU mode.
         If clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode = ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_TEXT Then
             'text mode
-            vsclsATCommandManager.InitATCommandStruct(6, 2000, "AT+CMGF=1" & vbCr, vbCrLf, sParams)
+            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGF, 2000, "AT+CMGF=1" & vbCr, vbCrLf, sParams)
         Else
             'pdu mode
-            vsclsATCommandManager.InitATCommandStruct(6, 2000, "AT+CMGF=0" & vbCr, vbCrLf, sParams)
+            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGF, 2000, "AT+CMGF=0" & vbCr, vbCrLf, sParams)
         End If
         Call vsclsATCommandManager.AddATCommand(sParams)
 
