@@ -144,7 +144,7 @@ Public Class PhoneDeviceLevel
         ' ATZ is queued only when the file Phone_Init_ATCommand_No_ATZ.xml is absent from the user
         ' folder and bit 1 of ATCommandFlags is set. It comes first because it resets the modem
         ' profile, which would undo any setting sent before it.
-        If IO.File.Exists(Pronto.Strings.Pathes.User & "\Phone_Init_ATCommand_No_ATZ.xml") = False AndAlso PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, 1) Then
+        If IO.File.Exists(Pronto.Strings.Pathes.User & "\Phone_Init_ATCommand_No_ATZ.xml") = False AndAlso PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, PhoneSettingData.enATCOMMANDFLAGS.EN_ACTOMMANDFLAG_USE_ATZ) Then
             'ATZ= AutoAnswer auschalten, Nachricht anzeige auschalten, Echo ausschalten, ResetProfile
             vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_ATZ, 4000, "ATZ" & vbCr, vbCrLf, objATCommChecked1)
             Call vsclsATCommandManager.AddATCommand(objATCommChecked1)
@@ -685,7 +685,7 @@ Public Class PhoneDeviceLevel
                 ' and =1 for received unread and received read, in PDU numbering. Otherwise every
                 ' index is read with AT+CMGR, and only that path adds to the message count stored
                 ' below.
-                If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, 2) Then
+                If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, PhoneSettingData.enATCOMMANDFLAGS.EN_ACTOMMANDFLAG_USE_CMGL) Then
                     If clsPhoneGlobal.objclsPhoneSettingData.propboCMGLParamAll Then
                         vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_ALL_SMS_WAITTIME, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
                         Call vsclsATCommandManager.AddATCommand(sParams)
@@ -716,7 +716,7 @@ Public Class PhoneDeviceLevel
 
                 If clsPhoneGlobal.objclsPhoneSettingData.StorageExist_SM = PhoneSettingData.enAVAILABLE.EN_YES AndAlso clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_SM > 0 Then
                     SetPhoneReadStorage("SM")
-                    If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, 2) Then
+                    If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, PhoneSettingData.enATCOMMANDFLAGS.EN_ACTOMMANDFLAG_USE_CMGL) Then
                         If clsPhoneGlobal.objclsPhoneSettingData.propboCMGLParamAll Then
                             vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_ALL_SMS_WAITTIME, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
@@ -740,7 +740,7 @@ Public Class PhoneDeviceLevel
                 End If
                 If clsPhoneGlobal.objclsPhoneSettingData.StorageExist_ME = PhoneSettingData.enAVAILABLE.EN_YES AndAlso clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_ME > 0 Then
                     SetPhoneReadStorage("ME")
-                    If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, 2) Then
+                    If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, PhoneSettingData.enATCOMMANDFLAGS.EN_ACTOMMANDFLAG_USE_CMGL) Then
                         If clsPhoneGlobal.objclsPhoneSettingData.propboCMGLParamAll Then
                             vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_ALL_SMS_WAITTIME, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
@@ -846,7 +846,7 @@ Public Class PhoneDeviceLevel
                 Call vsclsATCommandManager.AddATCommand(sParamsComand)
 
 
-                If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, 2) Then
+                If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, PhoneSettingData.enATCOMMANDFLAGS.EN_ACTOMMANDFLAG_USE_CMGL) Then
 
                     If clsPhoneGlobal.objclsPhoneSettingData.propboCMGLParamAll Then
                         vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_ALL_SMS_WAITTIME, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
