@@ -345,7 +345,7 @@ Public Class AppPhone
             ' when nothing has changed.
             If clsPhoneGlobal.objConnectionConfigData.ProfileNrActive = 0 Then
                 Manage_SetPort("None")
-                OnConnectionDislayStatusChange(10)
+                OnConnectionDislayStatusChange(PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_CONNECTIONPROFILE_NONE_SELECTED)
                 Exit Sub
             End If
             If boPhonePortChange = False Then Exit Sub
@@ -875,7 +875,7 @@ Public Class AppPhone
             Manage_SetPort(clsPhoneGlobal.objConnectionConfigData.ProfileActivePort)
         Else
             Manage_SetPort("None")
-            OnConnectionDislayStatusChange(4)
+            OnConnectionDislayStatusChange(PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_MANUAL)
         End If
     End Sub
 
@@ -937,7 +937,7 @@ Public Class AppPhone
                 propStatusPhoneConnection = enPort.EN_PORT_NONE
                 clsPhoneGlobal.objclsphoneDeviceLevel.PortSetting = "None"
                 ChangePhPort()
-                OnConnectionDislayStatusChange(11)
+                OnConnectionDislayStatusChange(PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_GPRS)
             Catch ex As Exception
 
             End Try
@@ -1025,7 +1025,7 @@ Public Class AppPhone
 
 
         Manage_SetPort("None")
-        OnConnectionDislayStatusChange(3)
+        OnConnectionDislayStatusChange(PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_CONNECTIONLOST)
 
         Input_InfoList(strRead, enShowInfo.EN_SHOWINFO_STANDARD)
 
@@ -1641,7 +1641,7 @@ Public Class AppPhone
             'the serial connection is lost... delete info to display status
             If clsPhoneGlobal.objclsphoneDeviceLevel.PortSetting <> "None" Then
                 If clsPhoneGlobal.objclsPhoneSettingData.STATUSDISPLAY_CONNECTION = objclsStr.strName_ConnectionState & " " Then
-                    OnConnectionDislayStatusChange(9)
+                    OnConnectionDislayStatusChange(PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_SERIALINTERFACE_NOTRAFFIC)
                 End If
             End If
         Else
@@ -1650,7 +1650,7 @@ Public Class AppPhone
             If clsPhoneGlobal.objclsPhoneSettingData.STATUSDISPLAY_CONNECTION = objclsStr.strName_DisconnectionStateSerialInterfaceNoTraffic Then
                 'init conection
                 If clsPhoneGlobal.objclsphoneDeviceLevel.PortSetting <> "None" Then
-                    OnConnectionDislayStatusChange(1)
+                    OnConnectionDislayStatusChange(PhoneSettingData.enConnectionDisplayStatus.EN_CONNECTION_YES)
                 End If
             End If
         End If
@@ -1763,7 +1763,7 @@ Public Class AppPhone
 
             ' Status 0 is shown before the profile is loaded, so it reflects ProfileActivePort as
             ' it was before the load.
-            OnConnectionDislayStatusChange(0)
+            OnConnectionDislayStatusChange(PhoneSettingData.enConnectionDisplayStatus.EN_CONNECTION_NO)
 
             'Call "Load Configuration" and "Load Configuration for the active profile"
             clsPhoneGlobal.objConnectionConfigData.LoadConnectionProfileActive()
@@ -1954,7 +1954,7 @@ Public Class AppPhone
             propStatusPhoneConnection = enPort.EN_PORT_NONE
             clsPhoneGlobal.objclsphoneDeviceLevel.PortSetting = "None"
             ChangePhPort()
-            OnConnectionDislayStatusChange(2)
+            OnConnectionDislayStatusChange(PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_SUSPEND)
         Catch
         End Try
 
@@ -2010,40 +2010,40 @@ Public Class AppPhone
         ' Bluetooth init, 7 no authorization, 8 serial init failed, 9 no serial traffic, 10 no
         ' profile, 11 stopped for GPRS. Any other code gives an empty status text.
         Select Case ConnectionDisplayStatus
-            Case 0
+            Case PhoneSettingData.enConnectionDisplayStatus.EN_CONNECTION_NO
                 If clsPhoneGlobal.objConnectionConfigData.ProfileActivePort = "None" Then
                     strConnectionInfo = objclsStr.ConnectionStateNoneSelected
                 End If
                 strConnectionInfo = objclsStr.strName_DisconnectionState & " " & strConnectionInfo
-            Case 1
+            Case PhoneSettingData.enConnectionDisplayStatus.EN_CONNECTION_YES
                 strConnectionInfo = objclsStr.strName_ConnectionState & " "
-            Case 10
+            Case PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_CONNECTIONPROFILE_NONE_SELECTED
                 strConnectionInfo = objclsStr.ConnectionStateProfileNoneSelected
                 strConnectionInfo = objclsStr.strName_DisconnectionState & " " & strConnectionInfo
-            Case 9
+            Case PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_SERIALINTERFACE_NOTRAFFIC
                 strConnectionInfo = objclsStr.strName_DisconnectionStateSerialInterfaceNoTraffic
-            Case 7
+            Case PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_BLUETOOTH_AUTHORIZE
                 strConnectionInfo = objclsStr.ConnectionStateBluetoothAuthorize
                 strConnectionInfo = objclsStr.strName_DisconnectionState & " " & strConnectionInfo
-            Case 6
+            Case PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_BLUETOOTH_INIT
                 strConnectionInfo = objclsStr.ConnectionStateBluetoothInit
                 strConnectionInfo = objclsStr.strName_DisconnectionState & " " & strConnectionInfo
-            Case 5
+            Case PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_BLUETOOTH_MASTERSWITCH
                 strConnectionInfo = objclsStr.ConnectionStateMasterswitch
                 strConnectionInfo = objclsStr.strName_DisconnectionState & " " & strConnectionInfo
-            Case 3
+            Case PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_CONNECTIONLOST
                 strConnectionInfo = objclsStr.ConnectionStateConnectionLost
                 strConnectionInfo = objclsStr.strName_DisconnectionState & " " & strConnectionInfo
-            Case 4
+            Case PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_MANUAL
                 strConnectionInfo = objclsStr.ConnectionStateManual
                 strConnectionInfo = objclsStr.strName_DisconnectionState & " " & strConnectionInfo
-            Case 8
+            Case PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_SERIALINTERFACE_INIT
                 strConnectionInfo = objclsStr.ConnectionStateSerialInterfaceInit
                 strConnectionInfo = objclsStr.strName_DisconnectionState & " " & strConnectionInfo
-            Case 2
+            Case PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_SUSPEND
                 strConnectionInfo = objclsStr.ConnectionStateSuspend
                 strConnectionInfo = objclsStr.strName_DisconnectionState & " " & strConnectionInfo
-            Case 11
+            Case PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_GPRS
                 strConnectionInfo = objclsStr.ConnectionStateDisonnectBecauseOfGPRS
                 strConnectionInfo = objclsStr.strName_DisconnectionState & " " & strConnectionInfo
 

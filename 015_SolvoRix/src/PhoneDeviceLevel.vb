@@ -108,7 +108,7 @@ Public Class PhoneDeviceLevel
     Private Function PortReady(ByRef strError As String) As Boolean
 
         If PhoneModemPort = Used_BLUETOOTH_COM_PORT Then
-            RaiseEvent OnConnectionDislayStatusChange(7) 'connect-BT
+            RaiseEvent OnConnectionDislayStatusChange(PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_BLUETOOTH_AUTHORIZE) 'connect-BT
         End If
 
         Dim i As Integer
@@ -118,7 +118,7 @@ Public Class PhoneDeviceLevel
             SerialPortOpen()
         Catch ex As Exception
             strError = ex.Message
-            RaiseEvent OnConnectionDislayStatusChange(8) 'Error - phone
+            RaiseEvent OnConnectionDislayStatusChange(PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_SERIALINTERFACE_INIT) 'Error - phone
             Return False
         End Try
 
@@ -187,7 +187,7 @@ Public Class PhoneDeviceLevel
 
         ''------------------------------------------------------------------------------------------------------
         PhoneStatus = PHONE_STATES.PS_READY
-        RaiseEvent OnConnectionDislayStatusChange(1) 'HYP_AT_Ready
+        RaiseEvent OnConnectionDislayStatusChange(PhoneSettingData.enConnectionDisplayStatus.EN_CONNECTION_YES) 'HYP_AT_Ready
         Return True
 
 
@@ -336,7 +336,7 @@ Public Class PhoneDeviceLevel
 
             Select Case Value.ToUpper
                 Case "NONE"
-                    RaiseEvent OnConnectionDislayStatusChange(0) 'HYP_AT_Not_Connected_Failed
+                    RaiseEvent OnConnectionDislayStatusChange(PhoneSettingData.enConnectionDisplayStatus.EN_CONNECTION_NO) 'HYP_AT_Not_Connected_Failed
 
                 Case "BLUETOOTH"
 
@@ -365,7 +365,7 @@ Public Class PhoneDeviceLevel
                         If res = False Then
                             boIsBTPortCreated = False
                             BluetoothEx.DestroyPort(CInt(PhoneModemPort), "COM")
-                            RaiseEvent OnConnectionDislayStatusChange(6) 'Error -bluetooth
+                            RaiseEvent OnConnectionDislayStatusChange(PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_BLUETOOTH_INIT) 'Error -bluetooth
                             RaiseEvent OnPortError("ERROR Bluetooth Com Port Create")
                         Else
                             If Not PortReady(strError) Then
@@ -375,7 +375,7 @@ Public Class PhoneDeviceLevel
                             End If
                         End If
                     Else
-                        RaiseEvent OnConnectionDislayStatusChange(5) 'Error -bluetooth
+                        RaiseEvent OnConnectionDislayStatusChange(PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_BLUETOOTH_MASTERSWITCH) 'Error -bluetooth
                         ' Thrown out of the property setter, so callers that assign "Bluetooth"
                         ' must catch it. The port is still NONE here because ClosePhonePort ran
                         ' first.
