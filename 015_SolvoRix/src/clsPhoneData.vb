@@ -191,17 +191,17 @@ Public Class vsclsSMS
             ' deliver SMS.
             For intKlar = 0 To aryLiSMSRead.Count - 1       'run through all SMS we have read and decide if we want to show it
                 Select Case intDisplayMode
-                    Case 1      'show unread only
-                        If CType(aryLiSMSRead.Item(intKlar), clsSMSData).Deliver AndAlso CType(aryLiSMSRead.Item(intKlar), clsSMSData).SMSStatus = 0 Then : aryLiSMSShow.Add(aryLiSMSRead.Item(intKlar))      'add SMS unread
+                    Case PhoneSettingData.enSMSSHOWNSTATE.EN_SHOWN_UNREAD      'show unread only
+                        If CType(aryLiSMSRead.Item(intKlar), clsSMSData).Deliver AndAlso CType(aryLiSMSRead.Item(intKlar), clsSMSData).SMSStatus = vsclsATCommandManager.enSMSStatus.EN_REC_UNREAD Then : aryLiSMSShow.Add(aryLiSMSRead.Item(intKlar))      'add SMS unread
                         End If
-                    Case 2      'read only
-                        If CType(aryLiSMSRead.Item(intKlar), clsSMSData).Deliver AndAlso CType(aryLiSMSRead.Item(intKlar), clsSMSData).SMSStatus = 1 Then : aryLiSMSShow.Add(aryLiSMSRead.Item(intKlar))     'add SMS read
+                    Case PhoneSettingData.enSMSSHOWNSTATE.EN_SHOWN_READ      'read only
+                        If CType(aryLiSMSRead.Item(intKlar), clsSMSData).Deliver AndAlso CType(aryLiSMSRead.Item(intKlar), clsSMSData).SMSStatus = vsclsATCommandManager.enSMSStatus.EN_REC_READ Then : aryLiSMSShow.Add(aryLiSMSRead.Item(intKlar))     'add SMS read
                         End If
-                    Case 0
+                    Case PhoneSettingData.enSMSSHOWNSTATE.EN_SHOWN_ALLINCOMING
                         If CType(aryLiSMSRead.Item(intKlar), clsSMSData).Deliver Then
-                            If CType(aryLiSMSRead.Item(intKlar), clsSMSData).SMSStatus = 0 Then : aryLiSMSShow.Add(aryLiSMSRead.Item(intKlar))      'add SMS unread
+                            If CType(aryLiSMSRead.Item(intKlar), clsSMSData).SMSStatus = vsclsATCommandManager.enSMSStatus.EN_REC_UNREAD Then : aryLiSMSShow.Add(aryLiSMSRead.Item(intKlar))      'add SMS unread
                             End If
-                            If CType(aryLiSMSRead.Item(intKlar), clsSMSData).SMSStatus = 1 Then : aryLiSMSShow.Add(aryLiSMSRead.Item(intKlar))      'add SMS read
+                            If CType(aryLiSMSRead.Item(intKlar), clsSMSData).SMSStatus = vsclsATCommandManager.enSMSStatus.EN_REC_READ Then : aryLiSMSShow.Add(aryLiSMSRead.Item(intKlar))      'add SMS read
                             End If
                         End If
                     Case Else
