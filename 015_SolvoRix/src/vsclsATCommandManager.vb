@@ -1370,7 +1370,7 @@ Public Class vsclsATCommandManager
         Dim intSMSCSAddrTypeOfAddress As Integer
         Dim boAccepted As Boolean
         Dim enSMSCodeModus As ConnectionConfigData.enSMSCODEMODUS
-        Dim intSMSCodingScheme As Integer
+        Dim intStatusSMS As Integer
         Dim intCMGLPatternFound As Integer
         Dim strSMSRecord As String
         Dim intStringPositionResponseBegin As Integer
@@ -1422,25 +1422,25 @@ Public Class vsclsATCommandManager
                         strPhoneNO = ""
                         strPhoneSoft = ""
                         strSMSCoded = ""
-                        intSMSCodingScheme = 4
+                        intStatusSMS = 4
                         boAccepted = True
                         strSMS = ""
                         intNoOctets = 0
                         intSMSCSAddrTypeOfAddress = 0
 
                         Try
-                            ' The record status goes into intSMSCodingScheme and is passed on as
+                            ' The record status goes into intStatusSMS and is passed on as
                             ' the status argument; it is 4 when the field is missing.
-                            intSMSCodingScheme = Val(arDelimitedStrings(2))
+                            intStatusSMS = Val(arDelimitedStrings(2))
                         Catch exc As Exception
                             '' do nothing at this stage
-                            intSMSCodingScheme = 4
+                            intStatusSMS = 4
                         End Try
                         ' A record with fewer than seven pieces throws here. The outer handler
                         ' then clears the whole buffer, keeps the records already added, and moves
                         ' a running request to its EN_ERROR_ON_ state.
                         objclsphoneDeviceLevel.objclsPDUSMSCoding.DecodeIncomingPDUSMS(arDelimitedStrings(6), strPhoneNO, strPhoneSoft, strSMSCoded, enSMSCodeModus, boAccepted, strSMS, intNoOctets, intSMSCSAddrTypeOfAddress)
-                        objvsclsSMS.SMSReadAdd(arDelimitedStrings(1), strPhoneNO, strPhoneSoft, strSMSCoded, intSMSCodingScheme, objclsPhoneSettingData.CURRENTPHONEREADSTORAGE, enSMSCodeModus, boAccepted, strSMS, intNoOctets, intSMSCSAddrTypeOfAddress)
+                        objvsclsSMS.SMSReadAdd(arDelimitedStrings(1), strPhoneNO, strPhoneSoft, strSMSCoded, intStatusSMS, objclsPhoneSettingData.CURRENTPHONEREADSTORAGE, enSMSCodeModus, boAccepted, strSMS, intNoOctets, intSMSCSAddrTypeOfAddress)
                         '' adjust strSMSRecord to read  next cmgl record
                         strSMSRecord = strSMSRecord.Substring(intCMGLPatternFound)
                         intStringPositionResponseBegin = 0
