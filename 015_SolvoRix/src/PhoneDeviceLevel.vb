@@ -415,7 +415,7 @@ Public Class PhoneDeviceLevel
     ''' </summary>
     Public Function SendSMS(ByVal NumberPara As String, ByVal TextPara As String) As Integer
         If PhoneStatus <> PHONE_STATES.PS_READY Then Throw New Exception("Phone not ready")
-        Dim intIndex As Integer = 0
+        Dim intSMSCount As Integer = 0
 
         Try
 
@@ -442,9 +442,9 @@ Public Class PhoneDeviceLevel
 
                 ' A count of 0 or 1 sends a single PDU. Anything larger goes through the
                 ' concatenated path.
-                intIndex = objclsPDUSMSCoding.NeedConcatenatedSMSCount(clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode, TextPara.Length, intSen)
+                intSMSCount = objclsPDUSMSCoding.NeedConcatenatedSMSCount(clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode, TextPara.Length, intSen)
                 Dim i As Integer
-                If intIndex <= 1 Then
+                If intSMSCount <= 1 Then
 
                     ' The AT+CMGS length is (hex length - 2) / 2. Example: 50 hex characters give
                     ' 24. The "/" is floating division rounded to Integer, so an odd length such
@@ -500,14 +500,14 @@ Public Class PhoneDeviceLevel
                     End If
 
 
-                    For i = 1 To intIndex
-                        If i = intIndex Then
+                    For i = 1 To intSMSCount
+                        If i = intSMSCount Then
                             strActPart = TextPara.Substring(ParPos)
                         Else
                             strActPart = TextPara.Substring(ParPos, SMSLen)
                             ParPos += SMSLen
                         End If
-                        strPDUSMS = objclsPDUSMSCoding.CodeOutgoingPDUConcatenatedSMS(NumberPara, strActPart, GetSMSCodeModusInternID(), m_intConcatenatedSMSSendID, intIndex, i)
+                        strPDUSMS = objclsPDUSMSCoding.CodeOutgoingPDUConcatenatedSMS(NumberPara, strActPart, GetSMSCodeModusInternID(), m_intConcatenatedSMSSendID, intSMSCount, i)
 
                         Dim SMSLen1 As Integer = (Len(strPDUSMS) - 2) / 2
                         'SMS-Send-command
@@ -532,7 +532,7 @@ Public Class PhoneDeviceLevel
             m_boPhoneBusy = False
 
         End Try
-        Return intIndex
+        Return intSMSCount
     End Function
 
     Public Sub ReadSMS(ByVal Storage As String, ByVal SMSIndex As Integer)
