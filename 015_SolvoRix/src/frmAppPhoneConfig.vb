@@ -119,7 +119,7 @@ Partial Public Class frmAppPhoneConfig
             ProfilListBox.Items.Add(strText)
             ' List index equals profile number. A profile without a name is shown by its number,
             ' so an unnamed profile 3 appears as "3".
-            For intProfilIndex = 1 To 8
+            For intProfilIndex = 1 To ConnectionConfigData.C_CONNECTIONPROFILE_MAX
                 strText = clsPhoneGlobal.objConnectionConfigData.LoadProfileName(intProfilIndex)
                 If strText.Length() = 0 Then
                     strText = intProfilIndex.ToString

@@ -211,7 +211,7 @@ Public Class frmConnectionConfig
       If intProfileNrPara < 0 Then intProfileNrPara = 0
       intProfileNrPara += 1
       ' Maps index 0..7 to profile 1..8. No selection (-1) becomes profile 1.
-      If intProfileNrPara > 8 Then intProfileNrPara = 0
+      If intProfileNrPara > ConnectionConfigData.C_CONNECTIONPROFILE_MAX Then intProfileNrPara = 0
       structConnectinProfileShown.intProfileNr = intProfileNrPara
       structConnectinProfileShown.strProfileName = ProfileNameTextBox.Text
       intProfileNrPara = ModelListBox.SelectedIndex
@@ -283,7 +283,7 @@ Public Class frmConnectionConfig
   End Function
 
   Private Sub FillProfileNrList()
-    For Nr As Integer = 1 To 8
+    For Nr As Integer = 1 To ConnectionConfigData.C_CONNECTIONPROFILE_MAX
       ProfileNrListBox.Items.Add(Nr.ToString)
     Next
   End Sub
@@ -572,7 +572,7 @@ Public Class frmConnectionConfig
         structConnectinProfilePara = structConnectinProfileShown
       Catch ex As Exception
       End Try
-      For Nr As Integer = 1 To 8
+      For Nr As Integer = 1 To ConnectionConfigData.C_CONNECTIONPROFILE_MAX
         Try
           objConnectionConfigData.LoadConnectionProfile(Nr, structConnectinProfilePara)
           ' Compares the stored literal "Bluetooth", not the localized display text.
@@ -902,7 +902,7 @@ Public Class frmConnectionConfig
     End Try
     intProfileNrPara += 1
     If intProfileNrPara <= 0 Then intProfileNrPara = 1
-    If intProfileNrPara > 8 Then intProfileNrPara = 1
+    If intProfileNrPara > ConnectionConfigData.C_CONNECTIONPROFILE_MAX Then intProfileNrPara = 1
 
     intProfileNrShownLast = intProfileNrPara
     ' Persisting the number makes Cancel and the next Load reopen this profile.
