@@ -2063,43 +2063,43 @@ Public Class AppPhone
 
     Private Sub DisplayStatus()
         Dim strSignalQuality As String
-        Dim strA As String
-        Dim strB As String
-        Dim strC As String
-        Dim strD As String
+        Dim strSignalQualityText As String
+        Dim strBatteryText As String
+        Dim strConnectionText As String
+        Dim strStatusText As String
 
         strSignalQuality = clsPhoneGlobal.objclsPhoneSettingData.STATUSDISPLAY_SIGNALQUALITY
 
 
         If strSignalQuality.Length = 0 Then
-            strA = objclsStr.strName_SignalQuality & " " & objclsStr.strName_NotDetermine
+            strSignalQualityText = objclsStr.strName_SignalQuality & " " & objclsStr.strName_NotDetermine
         Else
             ' Any value ending in 99 is shown as unknown. Other values are shown against a maximum
             ' of 31.
             If strSignalQuality.EndsWith("99") Then
-                strA = objclsStr.strName_SignalQuality & " " & objclsStr.strName_Unknown
+                strSignalQualityText = objclsStr.strName_SignalQuality & " " & objclsStr.strName_Unknown
             Else
-                strA = objclsStr.strName_SignalQuality & " " & strSignalQuality & " " & objclsStr.strName_SignalQualityMax
+                strSignalQualityText = objclsStr.strName_SignalQuality & " " & strSignalQuality & " " & objclsStr.strName_SignalQualityMax
             End If
         End If
 
         strSignalQuality = clsPhoneGlobal.objclsPhoneSettingData.STATUSDISPLAY_BATTERY
 
         If strSignalQuality.Length = 0 Then
-            strB = objclsStr.strName_PhoneBatteryQuality & " " & objclsStr.strName_NotDetermine
+            strBatteryText = objclsStr.strName_PhoneBatteryQuality & " " & objclsStr.strName_NotDetermine
         Else
-            strB = objclsStr.strName_PhoneBatteryQuality & " " & strSignalQuality & " %"
+            strBatteryText = objclsStr.strName_PhoneBatteryQuality & " " & strSignalQuality & " %"
         End If
 
-        strC = clsPhoneGlobal.objclsPhoneSettingData.STATUSDISPLAY_CONNECTION
+        strConnectionText = clsPhoneGlobal.objclsPhoneSettingData.STATUSDISPLAY_CONNECTION
 
 
         ' Example: signal "17", battery "80" and connection "connected " give "signal strength 17
         ' of 31  Battery 80 % connected ". There are two blanks between the signal and battery
         ' parts.
-        strD = strA & "  " & strB & " " & strC
+        strStatusText = strSignalQualityText & "  " & strBatteryText & " " & strConnectionText
 
-        StatusTextBox.Text = strD
+        StatusTextBox.Text = strStatusText
 
     End Sub
 
