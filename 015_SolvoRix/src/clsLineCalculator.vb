@@ -736,15 +736,15 @@ Public Class clsLineCalculator
 
             'find biggest operation length
             For i = 0 To objclsCollectionOperands.Count - 1
-                If CType(objclsCollectionOperands.Item(i), String).Length > intLngMax Then
-                    intLngMax = CType(objclsCollectionOperands.Item(i), String).Length
+                If objclsCollectionOperands.Item(i).Length > intLngMax Then
+                    intLngMax = objclsCollectionOperands.Item(i).Length
                 End If
             Next
 
             'fill objclsCollectionOperandsSortedByLength and objclsCollectionCheckAllowedChars
             Do While intLngMax > 0
                 For i = 0 To objclsCollectionOperands.Count - 1
-                    If CType(objclsCollectionOperands.Item(i), String).Length = intLngMax Then
+                    If objclsCollectionOperands.Item(i).Length = intLngMax Then
                         objclsCollectionCheckAllowedChars.Add(objclsCollectionOperands.Item(i))
                         objclsCollectionOperandsSortedByLength.Add(objclsCollectionOperands.Item(i))
                     End If
@@ -1968,7 +1968,7 @@ Public Class clsLineCalculator
 
             intPositionFound = -1
             For i = 0 To Me.objclsCollectionOperandsSortedByLength.Count - 1
-                intPositionFoundTemp = strTerm.IndexOf(CType(Me.objclsCollectionOperandsSortedByLength.Item(i), String))
+                intPositionFoundTemp = strTerm.IndexOf(Me.objclsCollectionOperandsSortedByLength.Item(i))
                 If intPositionFoundTemp >= 0 Then
                     If intPositionFound = -1 Then
                         intPositionFound = intPositionFoundTemp
@@ -2000,9 +2000,9 @@ Public Class clsLineCalculator
                 ' strTerm is this Sub's own ByVal copy, so the masking here does not change the
                 ' caller's search string.
                 Try
-                    intPositionTemp = strTerm.IndexOf(CType(Me.objclsCollectionOperandsSortedByLength.Item(intCount), String))
+                    intPositionTemp = strTerm.IndexOf(Me.objclsCollectionOperandsSortedByLength.Item(intCount))
                     If intPositionTemp >= 0 Then
-                        ReplaceOperationInTerm(CType(Me.objclsCollectionOperandsSortedByLength.Item(intCount), String), intPositionTemp, strTerm)
+                        ReplaceOperationInTerm(Me.objclsCollectionOperandsSortedByLength.Item(intCount), intPositionTemp, strTerm)
                         intPositionTemp = intPositionTemp + intStartPosition
                         enOperationTemp = GetOperation((Me.objclsCollectionOperandsSortedByLength.Item(intCount)))
                         intMathOperationTypTemp = GetMathOperationSort((enOperationTemp))
@@ -2015,11 +2015,11 @@ Public Class clsLineCalculator
             End If
 
             Do Until Not CheckMinusAsMathPreSign(enOperationTemp, intPositionTemp, strTerm)
-                ReplaceOperationInTerm(CType(Me.objclsCollectionOperandsSortedByLength.Item(intCount), String), intPositionTemp, strTerm)
+                ReplaceOperationInTerm(Me.objclsCollectionOperandsSortedByLength.Item(intCount), intPositionTemp, strTerm)
                 Try
-                    intPositionTemp = strTerm.IndexOf(CType(Me.objclsCollectionOperandsSortedByLength.Item(intCount), String))
+                    intPositionTemp = strTerm.IndexOf(Me.objclsCollectionOperandsSortedByLength.Item(intCount))
                     If intPositionTemp >= 0 Then
-                        ReplaceOperationInTerm(CType(Me.objclsCollectionOperandsSortedByLength.Item(intCount), String), intPositionTemp, strTerm)
+                        ReplaceOperationInTerm(Me.objclsCollectionOperandsSortedByLength.Item(intCount), intPositionTemp, strTerm)
                         intPositionTemp = intPositionTemp + intStartPosition
                         enOperationTemp = GetOperation((Me.objclsCollectionOperandsSortedByLength.Item(intCount)))
                         intMathOperationTypTemp = GetMathOperationSort((enOperationTemp))
@@ -2094,9 +2094,9 @@ Public Class clsLineCalculator
                     ' characters. So 'SIN' is never found again inside an already found 'ASIN' or
                     ' 'SINH', and the IndexOf loop moves on to the next occurrence.
                     For intCount = 0 To Me.objclsCollectionOperandsSortedByLength.Count - 1
-                        intPositionTemp = strTerm.IndexOf(CType(Me.objclsCollectionOperandsSortedByLength.Item(intCount), String))
+                        intPositionTemp = strTerm.IndexOf(Me.objclsCollectionOperandsSortedByLength.Item(intCount))
                         Do Until intPositionTemp < 0
-                            ReplaceOperationInTerm(CType(Me.objclsCollectionOperandsSortedByLength.Item(intCount), String), intPositionTemp, strTerm)
+                            ReplaceOperationInTerm(Me.objclsCollectionOperandsSortedByLength.Item(intCount), intPositionTemp, strTerm)
                             intPositionTemp = intPositionTemp + intStartPosition
                             If boMathOrder Then
                                 enOperationTemp = GetOperation((Me.objclsCollectionOperandsSortedByLength.Item(intCount)))
@@ -2113,12 +2113,12 @@ Public Class clsLineCalculator
                                     If intMathOperationTypTemp > intMathOperationTyp Then
                                         intMathOperationTyp = intMathOperationTypTemp
                                         intPosition = intPositionTemp
-                                        strOperation = CType(Me.objclsCollectionOperandsSortedByLength.Item(intCount), String)
+                                        strOperation = Me.objclsCollectionOperandsSortedByLength.Item(intCount)
                                     ElseIf intMathOperationTypTemp = intMathOperationTyp Then
                                         If intPosition = -1 Then
                                             intMathOperationTyp = intMathOperationTypTemp
                                             intPosition = intPositionTemp
-                                            strOperation = CType(Me.objclsCollectionOperandsSortedByLength.Item(intCount), String)
+                                            strOperation = Me.objclsCollectionOperandsSortedByLength.Item(intCount)
                                         ElseIf intMathOperationTypTemp = SolvoRix.clsLineCalculator.ENUM_MATHOPERATIONSORT_TYP.MATHFUNCTION Then
                                             ' Among math functions the rightmost wins, so they
                                             ' evaluate right to left: '2POW3POW2' computes 3POW2 =
@@ -2126,7 +2126,7 @@ Public Class clsLineCalculator
                                             If intPositionTemp > intPosition Then
                                                 intMathOperationTyp = intMathOperationTypTemp
                                                 intPosition = intPositionTemp
-                                                strOperation = CType(Me.objclsCollectionOperandsSortedByLength.Item(intCount), String)
+                                                strOperation = Me.objclsCollectionOperandsSortedByLength.Item(intCount)
                                             End If
                                         Else
                                             ' For + - and * / the leftmost wins, which keeps
@@ -2134,7 +2134,7 @@ Public Class clsLineCalculator
                                             If intPositionTemp < intPosition Then
                                                 intMathOperationTyp = intMathOperationTypTemp
                                                 intPosition = intPositionTemp
-                                                strOperation = CType(Me.objclsCollectionOperandsSortedByLength.Item(intCount), String)
+                                                strOperation = Me.objclsCollectionOperandsSortedByLength.Item(intCount)
                                             End If
                                         End If
                                     End If
@@ -2145,15 +2145,15 @@ Public Class clsLineCalculator
                             If boMathOrder = False AndAlso intPositionTemp >= 0 Then
                                 If intPosition = -1 Then
                                     intPosition = intPositionTemp
-                                    strOperation = CType(Me.objclsCollectionOperandsSortedByLength.Item(intCount), String)
+                                    strOperation = Me.objclsCollectionOperandsSortedByLength.Item(intCount)
                                 Else
                                     If intPositionTemp < intPosition Then
                                         intPosition = intPositionTemp
-                                        strOperation = CType(Me.objclsCollectionOperandsSortedByLength.Item(intCount), String)
+                                        strOperation = Me.objclsCollectionOperandsSortedByLength.Item(intCount)
                                     End If
                                 End If
                             End If
-                            intPositionTemp = strTerm.IndexOf(CType(Me.objclsCollectionOperandsSortedByLength.Item(intCount), String))
+                            intPositionTemp = strTerm.IndexOf(Me.objclsCollectionOperandsSortedByLength.Item(intCount))
                         Loop
                     Next
                 End If
@@ -2171,9 +2171,9 @@ Public Class clsLineCalculator
                     ' already absolute.
                     strTerm = strTerm.Substring(0, intStartPosition)
                     For intCount = 0 To Me.objclsCollectionOperandsSortedByLength.Count - 1
-                        intPositionTemp = strTerm.LastIndexOf(CType(Me.objclsCollectionOperandsSortedByLength.Item(intCount), String))
+                        intPositionTemp = strTerm.LastIndexOf(Me.objclsCollectionOperandsSortedByLength.Item(intCount))
                         Do Until intPositionTemp < 0
-                            ReplaceOperationInTerm(CType(Me.objclsCollectionOperandsSortedByLength.Item(intCount), String), intPositionTemp, strTerm)
+                            ReplaceOperationInTerm(Me.objclsCollectionOperandsSortedByLength.Item(intCount), intPositionTemp, strTerm)
                             If boMathOrder Then
                                 enOperationTemp = GetOperation((Me.objclsCollectionOperandsSortedByLength.Item(intCount)))
                                 intMathOperationTypTemp = GetMathOperationSort((enOperationTemp))
@@ -2184,20 +2184,20 @@ Public Class clsLineCalculator
                                 ElseIf intMathOperationTypTemp > intMathOperationTyp Then
                                     intMathOperationTyp = intMathOperationTypTemp
                                     intPosition = intPositionTemp
-                                    strOperation = CType(Me.objclsCollectionOperandsSortedByLength.Item(intCount), String)
+                                    strOperation = Me.objclsCollectionOperandsSortedByLength.Item(intCount)
                                 ElseIf (intMathOperationTypTemp = intMathOperationTyp AndAlso intPositionTemp > intPosition) Then
                                     intMathOperationTyp = intMathOperationTypTemp
                                     intPosition = intPositionTemp
-                                    strOperation = CType(Me.objclsCollectionOperandsSortedByLength.Item(intCount), String)
+                                    strOperation = Me.objclsCollectionOperandsSortedByLength.Item(intCount)
                                 End If
                             End If
                             ' Without math order the rightmost find wins, which is the operator
                             ' nearest to intStartPosition.
                             If boMathOrder = False AndAlso intPositionTemp > intPosition Then
                                 intPosition = intPositionTemp
-                                strOperation = CType(Me.objclsCollectionOperandsSortedByLength.Item(intCount), String)
+                                strOperation = Me.objclsCollectionOperandsSortedByLength.Item(intCount)
                             End If
-                            intPositionTemp = strTerm.LastIndexOf(CType(Me.objclsCollectionOperandsSortedByLength.Item(intCount), String))
+                            intPositionTemp = strTerm.LastIndexOf(Me.objclsCollectionOperandsSortedByLength.Item(intCount))
                         Loop
                     Next
                 End If
@@ -2319,10 +2319,10 @@ Public Class clsLineCalculator
             Dim intPosition As Integer
             m_strAllowedChars = C_ALLOWEDFIXCHARSIN_TERM
             For intCountI = 0 To Me.objclsCollectionOperands.Count - 1
-                For intCountJ = 0 To CType(Me.objclsCollectionOperands.Item(intCountI), String).Length - 1
-                    intPosition = m_strAllowedChars.IndexOf(CType(Me.objclsCollectionOperands.Item(intCountI), String).Chars(intCountJ))
+                For intCountJ = 0 To Me.objclsCollectionOperands.Item(intCountI).Length - 1
+                    intPosition = m_strAllowedChars.IndexOf(Me.objclsCollectionOperands.Item(intCountI).Chars(intCountJ))
                     If intPosition < 0 Then
-                        m_strAllowedChars = m_strAllowedChars + CStr(CType(Me.objclsCollectionOperands.Item(intCountI), String).Chars(intCountJ))
+                        m_strAllowedChars = m_strAllowedChars + CStr(Me.objclsCollectionOperands.Item(intCountI).Chars(intCountJ))
                     End If
                 Next
             Next
@@ -2389,13 +2389,13 @@ Public Class clsLineCalculator
 
             strCalculateReplace = strCalculatePara
             For intCount = 0 To Me.objclsCollectionCheckAllowedChars.Count - 1
-                boRet = ReplaceMathConstants(CType(Me.objclsCollectionCheckAllowedChars.Item(intCount), String), strCalculateReplace, strCalculatePara)
+                boRet = ReplaceMathConstants(Me.objclsCollectionCheckAllowedChars.Item(intCount), strCalculateReplace, strCalculatePara)
                 If boRet = False Then
                     strReplaceChars = ""
-                    For intCountJ = 1 To CType(Me.objclsCollectionCheckAllowedChars.Item(intCount), String).Length
+                    For intCountJ = 1 To Me.objclsCollectionCheckAllowedChars.Item(intCount).Length
                         strReplaceChars = strReplaceChars + str.strIDReplaceChar
                     Next
-                    strCalculateReplace = strCalculateReplace.Replace(CType(Me.objclsCollectionCheckAllowedChars.Item(intCount), String), strReplaceChars)
+                    strCalculateReplace = strCalculateReplace.Replace(Me.objclsCollectionCheckAllowedChars.Item(intCount), strReplaceChars)
                 End If
             Next
             strCalculateReplace = strCalculateReplace.Replace(str.strIDReplaceChar, "")
@@ -2914,9 +2914,9 @@ Public Class clsLineCalculator
             strTermOperationReplaced = ""
 
             For intCount = 0 To Me.objclsCollectionOperandsSortedByLength.Count - 1
-                intPos = strTerm.IndexOf(CType(Me.objclsCollectionOperandsSortedByLength.Item(intCount), String))
+                intPos = strTerm.IndexOf(Me.objclsCollectionOperandsSortedByLength.Item(intCount))
                 If intPos >= 0 Then
-                    strString = CType(Me.objclsCollectionOperandsSortedByLength.Item(intCount), String)
+                    strString = Me.objclsCollectionOperandsSortedByLength.Item(intCount)
                     If boOnlyInsertSpaceChars Then
                         strReplaceOperation = strString
                     Else
@@ -2937,7 +2937,7 @@ Public Class clsLineCalculator
                         Do Until intPos < 0
                             strTerm = strTerm.Substring(0, intPos) + " " + strTermOperationReplaced + " " + strTerm.Substring(intPos + strString.Length)
                             strTermOperationsOrgChars = strTermOperationsOrgChars.Substring(0, intPos) + " " + strReplaceOperation + " " + strTermOperationsOrgChars.Substring(intPos + strString.Length)
-                            intPos = strTerm.IndexOf(CType(Me.objclsCollectionOperandsSortedByLength.Item(intCount), String))
+                            intPos = strTerm.IndexOf(Me.objclsCollectionOperandsSortedByLength.Item(intCount))
                         Loop
                     End If
                 End If
