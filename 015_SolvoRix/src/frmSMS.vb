@@ -158,14 +158,14 @@ Public Class frmSMS
             Me.DateTextBox.Text = ""
 
         Else
-            Dim strSMSText As String = objvsclsSMS.SMSList(0).SMSText
+            Dim strSMSText As String = objvsclsSMS.SMSList(C_RECENT_SMS_INDEX).SMSText
 
             Dim enSmsCodeModus As ConnectionConfigData.enSMSCODEMODUS
-            enSmsCodeModus = objvsclsSMS.SMSList(0).Coding
+            enSmsCodeModus = objvsclsSMS.SMSList(C_RECENT_SMS_INDEX).Coding
             SMSTextSpecialCharChange(enSmsCodeModus, strSMSText)
 
             Me.SMSTextTextBox.Text = strSMSText
-            Me.DateTextBox.Text = objvsclsSMS.SMSList(0).SMSDateShowString
+            Me.DateTextBox.Text = objvsclsSMS.SMSList(C_RECENT_SMS_INDEX).SMSDateShowString
 
         End If
 
