@@ -108,7 +108,7 @@ Public Class PhoneDeviceLevel
     Private Function PortReady(ByRef strError As String) As Boolean
 
         If PhoneModemPort = Used_BLUETOOTH_COM_PORT Then
-            RaiseEvent OnConnectionDislayStatusChange(7) 'connect-BT
+            RaiseEvent OnConnectionDislayStatusChange(PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_BLUETOOTH_AUTHORIZE) 'connect-BT
         End If
 
         Dim i As Integer
@@ -118,7 +118,7 @@ Public Class PhoneDeviceLevel
             SerialPortOpen()
         Catch ex As Exception
             strError = ex.Message
-            RaiseEvent OnConnectionDislayStatusChange(8) 'Error - phone
+            RaiseEvent OnConnectionDislayStatusChange(PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_SERIALINTERFACE_INIT) 'Error - phone
             Return False
         End Try
 
@@ -144,13 +144,13 @@ Public Class PhoneDeviceLevel
         ' ATZ is queued only when the file Phone_Init_ATCommand_No_ATZ.xml is absent from the user
         ' folder and bit 1 of ATCommandFlags is set. It comes first because it resets the modem
         ' profile, which would undo any setting sent before it.
-        If IO.File.Exists(Pronto.Strings.Pathes.User & "\Phone_Init_ATCommand_No_ATZ.xml") = False AndAlso PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, 1) Then
+        If IO.File.Exists(Pronto.Strings.Pathes.User & "\Phone_Init_ATCommand_No_ATZ.xml") = False AndAlso PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, PhoneSettingData.enATCOMMANDFLAGS.EN_ACTOMMANDFLAG_USE_ATZ) Then
             'ATZ= AutoAnswer auschalten, Nachricht anzeige auschalten, Echo ausschalten, ResetProfile
-            vsclsATCommandManager.InitATCommandStruct(1, 4000, "ATZ" & vbCr, vbCrLf, objATCommChecked1)
+            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_ATZ, 4000, "ATZ" & vbCr, vbCrLf, objATCommChecked1)
             Call vsclsATCommandManager.AddATCommand(objATCommChecked1)
         End If
         'verbose
-        vsclsATCommandManager.InitATCommandStruct(3, 2000, "ATV1" & vbCr, vbCrLf, objATCommChecked1)
+        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_ATV1, 2000, "ATV1" & vbCr, vbCrLf, objATCommChecked1)
         Call vsclsATCommandManager.AddATCommand(objATCommChecked1)
 
 
@@ -158,14 +158,14 @@ Public Class PhoneDeviceLevel
         Make_SMSCodeModus(clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode)
 
         'Caller-Id aktivieren
-        vsclsATCommandManager.InitATCommandStruct(4, 2000, "AT+CLIP=1" & vbCr, vbCrLf, objATCommChecked1)
+        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CLIP_SET, 2000, "AT+CLIP=1" & vbCr, vbCrLf, objATCommChecked1)
         Call vsclsATCommandManager.AddATCommand(objATCommChecked1)
 
         'Meldung neuer SMS einstellen
         If (clsPhoneGlobal.objclsPhoneSettingData.ATCNMIParamPart.Length = 0) Then
-            vsclsATCommandManager.InitATCommandStruct(7, 2000, "AT+CNMI=1,1" & vbCr, vbCrLf, objATCommChecked1)
+            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CNMI, 2000, "AT+CNMI=1,1" & vbCr, vbCrLf, objATCommChecked1)
         Else
-            vsclsATCommandManager.InitATCommandStruct(7, 2000, "AT+CNMI=" & clsPhoneGlobal.objclsPhoneSettingData.ATCNMIParamPart & vbCr, vbCrLf, objATCommChecked1)
+            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CNMI, 2000, "AT+CNMI=" & clsPhoneGlobal.objclsPhoneSettingData.ATCNMIParamPart & vbCr, vbCrLf, objATCommChecked1)
         End If
         Call vsclsATCommandManager.AddATCommand(objATCommChecked1)
 
@@ -173,21 +173,21 @@ Public Class PhoneDeviceLevel
         StartPhoneStorageCheckout()
 
         'echo an
-        vsclsATCommandManager.InitATCommandStruct(2, 2000, "ATE1" & vbCr, vbCrLf, objATCommChecked1)
+        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_ATE, 2000, "ATE1" & vbCr, vbCrLf, objATCommChecked1)
         Call vsclsATCommandManager.AddATCommand(objATCommChecked1)
 
         ''------------------------------------------------------------------------------------------------------
         'pruefe signalqualiat
-        vsclsATCommandManager.InitATCommandStruct(8, 2000, "AT+CSQ" & vbCr, "", objATCommChecked1)
+        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CSQ, 2000, "AT+CSQ" & vbCr, "", objATCommChecked1)
         Call vsclsATCommandManager.AddATCommand(objATCommChecked1)
 
         'pruefe batterizustand
-        vsclsATCommandManager.InitATCommandStruct(9, 2000, "AT+CBC" & vbCr, "", objATCommChecked1)
+        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CBC, 2000, "AT+CBC" & vbCr, "", objATCommChecked1)
         Call vsclsATCommandManager.AddATCommand(objATCommChecked1)
 
         ''------------------------------------------------------------------------------------------------------
         PhoneStatus = PHONE_STATES.PS_READY
-        RaiseEvent OnConnectionDislayStatusChange(1) 'HYP_AT_Ready
+        RaiseEvent OnConnectionDislayStatusChange(PhoneSettingData.enConnectionDisplayStatus.EN_CONNECTION_YES) 'HYP_AT_Ready
         Return True
 
 
@@ -336,7 +336,7 @@ Public Class PhoneDeviceLevel
 
             Select Case Value.ToUpper
                 Case "NONE"
-                    RaiseEvent OnConnectionDislayStatusChange(0) 'HYP_AT_Not_Connected_Failed
+                    RaiseEvent OnConnectionDislayStatusChange(PhoneSettingData.enConnectionDisplayStatus.EN_CONNECTION_NO) 'HYP_AT_Not_Connected_Failed
 
                 Case "BLUETOOTH"
 
@@ -365,7 +365,7 @@ Public Class PhoneDeviceLevel
                         If res = False Then
                             boIsBTPortCreated = False
                             BluetoothEx.DestroyPort(CInt(PhoneModemPort), "COM")
-                            RaiseEvent OnConnectionDislayStatusChange(6) 'Error -bluetooth
+                            RaiseEvent OnConnectionDislayStatusChange(PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_BLUETOOTH_INIT) 'Error -bluetooth
                             RaiseEvent OnPortError("ERROR Bluetooth Com Port Create")
                         Else
                             If Not PortReady(strError) Then
@@ -375,7 +375,7 @@ Public Class PhoneDeviceLevel
                             End If
                         End If
                     Else
-                        RaiseEvent OnConnectionDislayStatusChange(5) 'Error -bluetooth
+                        RaiseEvent OnConnectionDislayStatusChange(PhoneSettingData.enConnectionDisplayStatus.EN_DISCONNECTED_BLUETOOTH_MASTERSWITCH) 'Error -bluetooth
                         ' Thrown out of the property setter, so callers that assign "Bluetooth"
                         ' must catch it. The port is still NONE here because ClosePhonePort ran
                         ' first.
@@ -415,7 +415,7 @@ Public Class PhoneDeviceLevel
     ''' </summary>
     Public Function SendSMS(ByVal NumberPara As String, ByVal TextPara As String) As Integer
         If PhoneStatus <> PHONE_STATES.PS_READY Then Throw New Exception("Phone not ready")
-        Dim intIndex As Integer = 0
+        Dim intSMSCount As Integer = 0
 
         Try
 
@@ -424,7 +424,7 @@ Public Class PhoneDeviceLevel
             Dim sParamsComand As vsclsATCommandManager.ATCOMMAND_STRUCT
             sParamsComand = New vsclsATCommandManager.ATCOMMAND_STRUCT()
             ' Mode 3 is text mode. Nothing is queued in that case and 0 is returned.
-            If clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode = 3 Then
+            If clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode = ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_TEXT Then
                 'als text SMS
             Else
                 'als pdu sms
@@ -433,7 +433,7 @@ Public Class PhoneDeviceLevel
 
 
                 'Response auf pdu mode
-                vsclsATCommandManager.InitATCommandStruct(6, 2000, "at+cmgf=0" & vbCr, vbCrLf, sParams)
+                vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGF, 2000, "at+cmgf=0" & vbCr, vbCrLf, sParams)
                 Call vsclsATCommandManager.AddATCommand(sParams)
 
                 Dim strPDUSMS As String
@@ -442,9 +442,9 @@ Public Class PhoneDeviceLevel
 
                 ' A count of 0 or 1 sends a single PDU. Anything larger goes through the
                 ' concatenated path.
-                intIndex = objclsPDUSMSCoding.NeedConcatenatedSMSCount(clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode, TextPara.Length, intSen)
+                intSMSCount = objclsPDUSMSCoding.NeedConcatenatedSMSCount(clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode, TextPara.Length, intSen)
                 Dim i As Integer
-                If intIndex <= 1 Then
+                If intSMSCount <= 1 Then
 
                     ' The AT+CMGS length is (hex length - 2) / 2. Example: 50 hex characters give
                     ' 24. The "/" is floating division rounded to Integer, so an odd length such
@@ -454,9 +454,9 @@ Public Class PhoneDeviceLevel
                     'laenge/2 denn die laenge in byte
                     Dim SMSLen As Integer = (Len(strPDUSMS) - 2) / 2
                     'eingabemodus (prompt)
-                    vsclsATCommandManager.InitATCommandStruct(13, 4000, "AT+CMGS=" & SMSLen.ToString() & vbCr, "> ", sParamsComand)
+                    vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGS, 4000, "AT+CMGS=" & SMSLen.ToString() & vbCr, "> ", sParamsComand)
                     'sms
-                    vsclsATCommandManager.InitATCommandStruct(14, 8000, strPDUSMS & Chr(26), vbCrLf, sParams)
+                    vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGS_TXT, 8000, strPDUSMS & Chr(26), vbCrLf, sParams)
                     'reihenfolge festlegen
                     sParamsComand.intSequenceID = 1
                     sParams.intSequenceID = 1
@@ -476,15 +476,15 @@ Public Class PhoneDeviceLevel
                     ' non-zero. Each part except the last takes exactly this many characters and
                     ' the last takes the rest. Example: 400 characters in 7-bit split into 3 parts
                     ' gives 153, 153 and 94.
-                    If clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode = 0 Then
+                    If clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode = ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_PDU_7BIT Then
                         '7 bit
-                        SMSLen = 153
-                    ElseIf clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode = 1 Then
+                        SMSLen = ConnectionConfigData.enSMS_CODEMODUS_MAX_CHARS_CONCATENATED.EN_PDU_7BIT
+                    ElseIf clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode = ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_PDU_8BIT Then
                         '8bit
-                        SMSLen = 134
+                        SMSLen = ConnectionConfigData.enSMS_CODEMODUS_MAX_CHARS_CONCATENATED.EN_PDU_8BIT
                     Else
                         '16-bit
-                        SMSLen = 67
+                        SMSLen = ConnectionConfigData.enSMS_CODEMODUS_MAX_CHARS_CONCATENATED.EN_PDU_UNICODE
                     End If
                     If clsPhoneGlobal.objclsPhoneSettingData.SMSUserDataHeader16Bit <> CInt("0") Then
                         SMSLen -= 1
@@ -500,20 +500,20 @@ Public Class PhoneDeviceLevel
                     End If
 
 
-                    For i = 1 To intIndex
-                        If i = intIndex Then
+                    For i = 1 To intSMSCount
+                        If i = intSMSCount Then
                             strActPart = TextPara.Substring(ParPos)
                         Else
                             strActPart = TextPara.Substring(ParPos, SMSLen)
                             ParPos += SMSLen
                         End If
-                        strPDUSMS = objclsPDUSMSCoding.CodeOutgoingPDUConcatenatedSMS(NumberPara, strActPart, GetSMSCodeModusInternID(), m_intConcatenatedSMSSendID, intIndex, i)
+                        strPDUSMS = objclsPDUSMSCoding.CodeOutgoingPDUConcatenatedSMS(NumberPara, strActPart, GetSMSCodeModusInternID(), m_intConcatenatedSMSSendID, intSMSCount, i)
 
                         Dim SMSLen1 As Integer = (Len(strPDUSMS) - 2) / 2
                         'SMS-Send-command
-                        vsclsATCommandManager.InitATCommandStruct(13, 4000, "AT+CMGS=" & SMSLen1.ToString() & vbCr, "> ", sParamsComand)
+                        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGS, 4000, "AT+CMGS=" & SMSLen1.ToString() & vbCr, "> ", sParamsComand)
                         'SMS data
-                        vsclsATCommandManager.InitATCommandStruct(14, 8000, strPDUSMS & Chr(26), vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGS_TXT, 8000, strPDUSMS & Chr(26), vbCrLf, sParams)
                         'reihenfolge festlegen
                         sParamsComand.intSequenceID = 1
                         sParams.intSequenceID = 1
@@ -532,7 +532,7 @@ Public Class PhoneDeviceLevel
             m_boPhoneBusy = False
 
         End Try
-        Return intIndex
+        Return intSMSCount
     End Function
 
     Public Sub ReadSMS(ByVal Storage As String, ByVal SMSIndex As Integer)
@@ -550,25 +550,25 @@ Public Class PhoneDeviceLevel
                 'MT Speicher
                 If clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_MT > 0 Then
                     SetPhoneReadStorage(Storage)
-                    vsclsATCommandManager.InitATCommandStruct(11, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
+                    vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
                     Call vsclsATCommandManager.AddATCommand(sParams)
                 Else
                     If clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_ME > SMSIndex Then
                         If clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_SM > SMSIndex Then
                             SetPhoneReadStorage("ME")
-                            vsclsATCommandManager.InitATCommandStruct(11, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                             SetPhoneReadStorage("SM")
-                            vsclsATCommandManager.InitATCommandStruct(11, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                         Else
                             SetPhoneReadStorage("ME")
-                            vsclsATCommandManager.InitATCommandStruct(11, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                             If clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_SM > 0 Then
                                 Dim localSMSIndex_SM As Integer = SMSIndex - clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_SM
 
-                                vsclsATCommandManager.InitATCommandStruct(11, 2000, "at+cmgr=" & localSMSIndex_SM.ToString() & vbCr, vbCrLf, sParams)
+                                vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR, 2000, "at+cmgr=" & localSMSIndex_SM.ToString() & vbCr, vbCrLf, sParams)
                                 Call vsclsATCommandManager.AddATCommand(sParams)
                             End If
 
@@ -579,24 +579,24 @@ Public Class PhoneDeviceLevel
                             SetPhoneReadStorage("SM")
                             If clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_ME > 0 Then
                                 Dim localSMSIndex_ME As Integer = SMSIndex - clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_ME
-                                vsclsATCommandManager.InitATCommandStruct(11, 2000, "at+cmgr=" & localSMSIndex_ME.ToString() & vbCr, vbCrLf, sParams)
+                                vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR, 2000, "at+cmgr=" & localSMSIndex_ME.ToString() & vbCr, vbCrLf, sParams)
                                 Call vsclsATCommandManager.AddATCommand(sParams)
                             End If
 
-                            vsclsATCommandManager.InitATCommandStruct(11, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                         Else
                             If clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_ME > 0 Then
                                 SetPhoneReadStorage("ME")
 
                                 Dim localSMSIndex_ME As Integer = SMSIndex - clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_SM
-                                vsclsATCommandManager.InitATCommandStruct(11, 2000, "at+cmgr=" & localSMSIndex_ME.ToString() & vbCr, vbCrLf, sParams)
+                                vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR, 2000, "at+cmgr=" & localSMSIndex_ME.ToString() & vbCr, vbCrLf, sParams)
                                 Call vsclsATCommandManager.AddATCommand(sParams)
                             End If
                             If clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_SM > 0 Then
                                 SetPhoneReadStorage("SM")
                                 Dim localSMSIndex_SM As Integer = SMSIndex - clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_ME
-                                vsclsATCommandManager.InitATCommandStruct(11, 2000, "at+cmgr=" & localSMSIndex_SM.ToString() & vbCr, vbCrLf, sParams)
+                                vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR, 2000, "at+cmgr=" & localSMSIndex_SM.ToString() & vbCr, vbCrLf, sParams)
                                 Call vsclsATCommandManager.AddATCommand(sParams)
                             End If
 
@@ -608,7 +608,7 @@ Public Class PhoneDeviceLevel
             Else
                 SetPhoneReadStorage(Storage)
 
-                vsclsATCommandManager.InitATCommandStruct(11, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
+                vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR, 2000, "at+cmgr=" & SMSIndex.ToString() & vbCr, vbCrLf, sParams)
                 Call vsclsATCommandManager.AddATCommand(sParams)
             End If
 
@@ -627,9 +627,9 @@ Public Class PhoneDeviceLevel
     Public Sub SetPhoneReadStorage(ByVal strStorage As String)
         Dim sParams As vsclsATCommandManager.ATCOMMAND_STRUCT
         sParams = New vsclsATCommandManager.ATCOMMAND_STRUCT
-        vsclsATCommandManager.InitATCommandStruct(10, 2000, "AT+CPMS=" & Chr(34) & strStorage & Chr(34) & vbCr, vbCrLf, sParams)
+        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CPMS, 2000, "AT+CPMS=" & Chr(34) & strStorage & Chr(34) & vbCr, vbCrLf, sParams)
         Call vsclsATCommandManager.AddATCommand(sParams)
-        vsclsATCommandManager.InitATCommandStruct(10, 2000, "AT+CPMS?" & vbCr, vbCrLf, sParams)
+        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CPMS, 2000, "AT+CPMS?" & vbCr, vbCrLf, sParams)
         Call vsclsATCommandManager.AddATCommand(sParams)
 
     End Sub
@@ -685,22 +685,22 @@ Public Class PhoneDeviceLevel
                 ' and =1 for received unread and received read, in PDU numbering. Otherwise every
                 ' index is read with AT+CMGR, and only that path adds to the message count stored
                 ' below.
-                If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, 2) Then
+                If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, PhoneSettingData.enATCOMMANDFLAGS.EN_ACTOMMANDFLAG_USE_CMGL) Then
                     If clsPhoneGlobal.objclsPhoneSettingData.propboCMGLParamAll Then
-                        vsclsATCommandManager.InitATCommandStruct(15, 3000, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_ALL_SMS_WAITTIME, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
                         Call vsclsATCommandManager.AddATCommand(sParams)
                     Else
-                        vsclsATCommandManager.InitATCommandStruct(15, 2000, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_UNREAD_SMS_WAITTIME, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
                         Call vsclsATCommandManager.AddATCommand(sParams)
 
-                        vsclsATCommandManager.InitATCommandStruct(15, 2500, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_READ_SMS_WAITTIME, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
                         Call vsclsATCommandManager.AddATCommand(sParams)
                     End If
 
 
                 Else
                     For i = 1 To clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_MT
-                        vsclsATCommandManager.InitATCommandStruct(12, 2000, "AT+CMGR=" & i.ToString() & vbCr, vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR_ALL, 2000, "AT+CMGR=" & i.ToString() & vbCr, vbCrLf, sParams)
                         Call vsclsATCommandManager.AddATCommand(sParams)
                     Next
                     intAnzahlSMS += clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_MT
@@ -716,22 +716,22 @@ Public Class PhoneDeviceLevel
 
                 If clsPhoneGlobal.objclsPhoneSettingData.StorageExist_SM = PhoneSettingData.enAVAILABLE.EN_YES AndAlso clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_SM > 0 Then
                     SetPhoneReadStorage("SM")
-                    If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, 2) Then
+                    If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, PhoneSettingData.enATCOMMANDFLAGS.EN_ACTOMMANDFLAG_USE_CMGL) Then
                         If clsPhoneGlobal.objclsPhoneSettingData.propboCMGLParamAll Then
-                            vsclsATCommandManager.InitATCommandStruct(15, 3000, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_ALL_SMS_WAITTIME, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                         Else
 
-                            vsclsATCommandManager.InitATCommandStruct(15, 2000, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_UNREAD_SMS_WAITTIME, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
 
-                            vsclsATCommandManager.InitATCommandStruct(15, 2500, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_READ_SMS_WAITTIME, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                         End If
 
                     Else
                         For i = 1 To clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_SM
-                            vsclsATCommandManager.InitATCommandStruct(12, 2000, "AT+CMGR=" & i.ToString() & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR_ALL, 2000, "AT+CMGR=" & i.ToString() & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                         Next
                         intAnzahlSMS += clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_SM
@@ -740,22 +740,22 @@ Public Class PhoneDeviceLevel
                 End If
                 If clsPhoneGlobal.objclsPhoneSettingData.StorageExist_ME = PhoneSettingData.enAVAILABLE.EN_YES AndAlso clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_ME > 0 Then
                     SetPhoneReadStorage("ME")
-                    If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, 2) Then
+                    If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, PhoneSettingData.enATCOMMANDFLAGS.EN_ACTOMMANDFLAG_USE_CMGL) Then
                         If clsPhoneGlobal.objclsPhoneSettingData.propboCMGLParamAll Then
-                            vsclsATCommandManager.InitATCommandStruct(15, 3000, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_ALL_SMS_WAITTIME, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                         Else
 
-                            vsclsATCommandManager.InitATCommandStruct(15, 2000, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_UNREAD_SMS_WAITTIME, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
 
-                            vsclsATCommandManager.InitATCommandStruct(15, 2500, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_READ_SMS_WAITTIME, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                         End If
 
                     Else
                         For i = 1 To clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_ME
-                            vsclsATCommandManager.InitATCommandStruct(12, 2000, "AT+CMGR=" & i.ToString() & vbCr, vbCrLf, sParams)
+                            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR_ALL, 2000, "AT+CMGR=" & i.ToString() & vbCr, vbCrLf, sParams)
                             Call vsclsATCommandManager.AddATCommand(sParams)
                         Next
                         intAnzahlSMS += clsPhoneGlobal.objclsPhoneSettingData.StorageIndexMax_ME
@@ -768,10 +768,10 @@ Public Class PhoneDeviceLevel
 
             ' The clock query and echo-on are queued after the reads and mark the end of the read
             ' sequence.
-            vsclsATCommandManager.InitATCommandStruct(17, 4000, "AT+CCLK?" & vbCr, vbCrLf, sParams)
+            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CCLK, 4000, "AT+CCLK?" & vbCr, vbCrLf, sParams)
             Call vsclsATCommandManager.AddATCommand(sParams)
             'echo an
-            vsclsATCommandManager.InitATCommandStruct(2, 2000, "ATE1" & vbCr, vbCrLf, sParams)
+            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_ATE, 2000, "ATE1" & vbCr, vbCrLf, sParams)
             Call vsclsATCommandManager.AddATCommand(sParams)
 
 
@@ -819,7 +819,7 @@ Public Class PhoneDeviceLevel
                 Else
                     strActStorage = strStorage.Substring(0, intDelimiter)
 
-                    vsclsATCommandManager.InitATCommandStruct(10, 2000, strActStorage & vbCr, vbCrLf, sParamsComand)
+                    vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CPMS, 2000, strActStorage & vbCr, vbCrLf, sParamsComand)
 
                 End If
                 strStorage = strStorage.Substring(intDelimiter + 1)
@@ -842,26 +842,26 @@ Public Class PhoneDeviceLevel
                 ' storage and everything after it, including the clock and echo commands, is not
                 ' queued.
                 vsclsATCommandManager.AddATCommand(sParamsComand)
-                vsclsATCommandManager.InitATCommandStruct(10, 2000, "AT+CPMS?" & vbCr, vbCrLf, sParamsComand)
+                vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CPMS, 2000, "AT+CPMS?" & vbCr, vbCrLf, sParamsComand)
                 Call vsclsATCommandManager.AddATCommand(sParamsComand)
 
 
-                If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, 2) Then
+                If PhoneSettingData.CheckBit(clsPhoneGlobal.objclsPhoneSettingData.ATCommandFlags, PhoneSettingData.enATCOMMANDFLAGS.EN_ACTOMMANDFLAG_USE_CMGL) Then
 
                     If clsPhoneGlobal.objclsPhoneSettingData.propboCMGLParamAll Then
-                        vsclsATCommandManager.InitATCommandStruct(15, 3000, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_ALL_SMS_WAITTIME, "AT+CMGL=4" & vbCr, vbCrLf, sParams)
                         Call vsclsATCommandManager.AddATCommand(sParams)
                     Else
-                        vsclsATCommandManager.InitATCommandStruct(15, 2000, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_UNREAD_SMS_WAITTIME, "AT+CMGL=0" & vbCr, vbCrLf, sParams)
                         Call vsclsATCommandManager.AddATCommand(sParams)
 
-                        vsclsATCommandManager.InitATCommandStruct(15, 2500, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGL, vsclsATCommandManager.C_ATCOMMAND_CMGL_READ_SMS_WAITTIME, "AT+CMGL=1" & vbCr, vbCrLf, sParams)
                         Call vsclsATCommandManager.AddATCommand(sParams)
                     End If
 
                 Else
                     For intIndex1 = 1 To intIndexMax
-                        vsclsATCommandManager.InitATCommandStruct(12, 4000, "AT+CMGR=" & intIndex1.ToString() & vbCr, vbCrLf, sParams)
+                        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGR_ALL, 4000, "AT+CMGR=" & intIndex1.ToString() & vbCr, vbCrLf, sParams)
                         Call vsclsATCommandManager.AddATCommand(sParams)
                     Next
                     intAnzahlSMS += intIndexMax
@@ -878,10 +878,10 @@ Public Class PhoneDeviceLevel
                 End If
             End While
 
-            vsclsATCommandManager.InitATCommandStruct(17, 4000, "AT+CCLK?" & vbCr, vbCrLf, sParams)
+            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CCLK, 4000, "AT+CCLK?" & vbCr, vbCrLf, sParams)
             Call vsclsATCommandManager.AddATCommand(sParams)
             'echo an
-            vsclsATCommandManager.InitATCommandStruct(2, 2000, "ATE1" & vbCr, vbCrLf, sParams)
+            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_ATE, 2000, "ATE1" & vbCr, vbCrLf, sParams)
             Call vsclsATCommandManager.AddATCommand(sParams)
             clsPhoneGlobal.objclsPhoneSettingData.StorageCounterMax = intAnzahlSMS
 
@@ -903,7 +903,7 @@ Public Class PhoneDeviceLevel
         SetPhoneReadStorage("SM")
         SetPhoneReadStorage("ME")
         SetPhoneReadStorage("MT")
-        vsclsATCommandManager.InitATCommandStruct(10, 2000, "AT+CPMS=?" & vbCr, vbCrLf, sParams)
+        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CPMS, 2000, "AT+CPMS=?" & vbCr, vbCrLf, sParams)
         Call vsclsATCommandManager.AddATCommand(sParams)
     End Sub
 
@@ -918,7 +918,7 @@ Public Class PhoneDeviceLevel
         Dim sParams As vsclsATCommandManager.ATCOMMAND_STRUCT
         sParams = New vsclsATCommandManager.ATCOMMAND_STRUCT
 
-        vsclsATCommandManager.InitATCommandStruct(8, 2000, "AT+CSQ" & vbCr, "", sParams)
+        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CSQ, 2000, "AT+CSQ" & vbCr, "", sParams)
         Call vsclsATCommandManager.AddATCommand(sParams)
 
     End Sub
@@ -933,7 +933,7 @@ Public Class PhoneDeviceLevel
 
         Dim sParams As vsclsATCommandManager.ATCOMMAND_STRUCT
         sParams = New vsclsATCommandManager.ATCOMMAND_STRUCT
-        vsclsATCommandManager.InitATCommandStruct(9, 2000, "AT+CBC" & vbCr, "", sParams)
+        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CBC, 2000, "AT+CBC" & vbCr, "", sParams)
         Call vsclsATCommandManager.AddATCommand(sParams)
 
     End Sub
@@ -948,7 +948,7 @@ Public Class PhoneDeviceLevel
         SetPhoneReadStorage(strStorageName)
         Dim sParams As vsclsATCommandManager.ATCOMMAND_STRUCT
         sParams = New vsclsATCommandManager.ATCOMMAND_STRUCT
-        vsclsATCommandManager.InitATCommandStruct(16, 2000, "AT+CMGD=" & strIndex & vbCr, "", sParams)
+        vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGD, 2000, "AT+CMGD=" & strIndex & vbCr, "", sParams)
         Call vsclsATCommandManager.AddATCommand(sParams)
     End Sub
 
@@ -1123,12 +1123,12 @@ Public Class PhoneDeviceLevel
         Dim sParams As vsclsATCommandManager.ATCOMMAND_STRUCT
         sParams = New vsclsATCommandManager.ATCOMMAND_STRUCT
         ' Mode 3 selects text mode (AT+CMGF=1); every other mode selects PDU mode.
-        If clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode = 3 Then
+        If clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode = ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_TEXT Then
             'text mode
-            vsclsATCommandManager.InitATCommandStruct(6, 2000, "AT+CMGF=1" & vbCr, vbCrLf, sParams)
+            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGF, 2000, "AT+CMGF=1" & vbCr, vbCrLf, sParams)
         Else
             'pdu mode
-            vsclsATCommandManager.InitATCommandStruct(6, 2000, "AT+CMGF=0" & vbCr, vbCrLf, sParams)
+            vsclsATCommandManager.InitATCommandStruct(vsclsATCommandManager.enCOMMAND_ID.COMMAND_ID_CMGF, 2000, "AT+CMGF=0" & vbCr, vbCrLf, sParams)
         End If
         Call vsclsATCommandManager.AddATCommand(sParams)
 
@@ -1154,7 +1154,7 @@ Public Class PhoneDeviceLevel
     ''' </summary>
     Private Sub CheckComPollingTimerTimeout()
         If intComPollingTimerStartTime > 0 Then
-            If vsclsATCommandManager.GetTickTime() > intComPollingTimerStartTime + 30000 Then
+            If vsclsATCommandManager.GetTickTime() > intComPollingTimerStartTime + vsclsATCommandManager.C_ATCOMMAND_CMGL_WAIT_ANSWER_TIMEOUT Then
                 ComPollingTimer_Enable(False, 0)
                 vsclsATCommandManager.Init_vsclsATCommandManager()
                 clsPhoneGlobal.objvsclsATCommandManager.MakeEvent_ATCommand_OnSMSReadAllFinished(0)
@@ -1179,11 +1179,11 @@ Public Class PhoneDeviceLevel
     Public Function GetSMSCodeModusInternID() As Integer
 
         Select Case clsPhoneGlobal.objConnectionConfigData.ProfileActiveSMSCodeMode
-            Case 0 ' Hex 7 Bit
+            Case ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_PDU_7BIT ' Hex 7 Bit
                 Return 0
-            Case 1 ' Hex 8 Bit
+            Case ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_PDU_8BIT ' Hex 8 Bit
                 Return 4
-            Case 2 ' Hex 16 Bit
+            Case ConnectionConfigData.enSMSCODEMODUS.EN_SMSCODEMODUS_PDU_UNICODE ' Hex 16 Bit
                 Return 8
             Case Else
                 Return 0
