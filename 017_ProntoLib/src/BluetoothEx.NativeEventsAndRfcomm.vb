@@ -204,7 +204,7 @@ Partial Public Class BluetoothEx
 				Case UM_DATA_AVAIL
 					' WParam carries the byte count posted by DataReceived. A count of zero raises
 					' no OnData.
-					Dim length As Integer = CType(m.WParam, IntPtr).ToInt32
+					Dim length As Integer = m.WParam.ToInt32
 					If length > 0 Then
 
 						' Copy out before the next BeginReceive, because in_buff is reused and

@@ -130,7 +130,7 @@ Partial Public Class BluetoothEx
 
         Protected Overrides Sub WndProc(ByRef m As Microsoft.WindowsCE.Forms.Message)
             If m.Msg = UM_BLUETOOTH_STATUS Then
-                Dim Running As Boolean : Running = (CType(m.WParam, IntPtr).ToInt32 <> 0)
+                Dim Running As Boolean : Running = (m.WParam.ToInt32 <> 0)
                 ' Device tracking is started or stopped before OnBluetoothStatus, so handlers see
                 ' the new state.
                 If Running Then StartRemarkableDevices() Else StopRemarkableDevices()
@@ -140,7 +140,7 @@ Partial Public Class BluetoothEx
             ElseIf m.Msg = UM_INQUIRY_END Then
                 ' WParam is the number of inquiry results. They are copied out of inq_buff under
                 ' inq_mtx, and UpdateDevices then runs outside the lock.
-                Dim ctr As Integer : ctr = CType(m.WParam, IntPtr).ToInt32
+                Dim ctr As Integer : ctr = m.WParam.ToInt32
                 If ctr > 0 Then
                     Dim UserInq(ctr - 1) As BTHINQUIRYRESULT
                     inq_mtx.WaitOne() 'Enter the critical section
@@ -163,9 +163,9 @@ Partial Public Class BluetoothEx
                 ' LParam carries the NAP in its low 16 bits and WParam the SAP. Bit 15 is
                 ' sign-extended so the value fits Int16 and CType does not overflow. For example,
                 ' &HABCD becomes &HFFFFABCD, which is -21555.
-                Dim res As Integer = (CType(m.LParam, IntPtr).ToInt32) And CType(&HFFFFI, Int32)
-                If (res And &H8000I) = &H8000I Then res = res Or CType(&HFFFF0000, Int32)
-                Dim bta As New BT_ADDR(CType(m.WParam, IntPtr).ToInt32, CType(res, Int16))
+                Dim res As Integer = (m.LParam.ToInt32) And &HFFFFI
+                If (res And &H8000I) = &H8000I Then res = res Or &HFFFF0000
+                Dim bta As New BT_ADDR(m.WParam.ToInt32, CType(res, Int16))
 
                 ' The requesting device is added or refreshed and streamed before handlers run.
                 ' The config file is saved only after they return.
@@ -177,9 +177,9 @@ Partial Public Class BluetoothEx
             ElseIf m.Msg = UM_BEGIN_UPDATE_DEVICE_DATA Then
                 RaiseEvent OnBeginUpdateDeviceData()
             ElseIf m.Msg = UM_DEVICE_DATA_AVAILABLE Then
-                Dim res As Integer : res = (CType(m.LParam, IntPtr).ToInt32) And CType(&HFFFFI, Int32)
+                Dim res As Integer : res = (m.LParam.ToInt32) And &HFFFFI
                 If (res And &H8000I) = &H8000I Then res = res Or &HFFFF0000I
-                Dim bta As New BT_ADDR(CType(m.WParam, IntPtr).ToInt32, CType(res, Int16))
+                Dim bta As New BT_ADDR(m.WParam.ToInt32, CType(res, Int16))
 
                 ' Data for an address not in UserDevices is dropped without an event.
                 Dim d As BluetoothDevice : d = UserDevices.FindDeviceFromAddress(bta)
@@ -195,19 +195,19 @@ Partial Public Class BluetoothEx
             ElseIf m.Msg = UM_PAN_ADAPTER_TYPE_CHANGED Then
                 RaiseEvent OnPANAdapterTypeChanged(PANAdapterType)
             ElseIf m.Msg = UM_PAN_STATUS_CHANGED Then
-                RaiseEvent OnPANStatusChanged(CType(CType(m.WParam, IntPtr).ToInt32, PAN_STATE))
+                RaiseEvent OnPANStatusChanged(CType(m.WParam.ToInt32, PAN_STATE))
             ElseIf m.Msg = UM_HID_STATUS_CHANGED Then
-                RaiseEvent OnHIDStatusChanged(CType(CType(m.WParam, IntPtr).ToInt32, HID_STATE), CType(m.LParam, IntPtr).ToInt32)
+                RaiseEvent OnHIDStatusChanged(CType(m.WParam.ToInt32, HID_STATE), m.LParam.ToInt32)
             ElseIf m.Msg = UM_PAIRING_RESULT_AVAILABLE Then
-                Dim res As Integer = (CType(m.LParam, IntPtr).ToInt32) And CType(&HFFFFI, Int32)
-                If (res And &H8000I) = &H8000I Then res = res Or CType(&HFFFF0000, Int32)
-                Dim bta As New BT_ADDR(CType(m.WParam, IntPtr).ToInt32, CType(res, Int16))
+                Dim res As Integer = (m.LParam.ToInt32) And &HFFFFI
+                If (res And &H8000I) = &H8000I Then res = res Or &HFFFF0000
+                Dim bta As New BT_ADDR(m.WParam.ToInt32, CType(res, Int16))
 
                 Dim d As BluetoothDevice : d = UserDevices.FindDeviceFromAddress(bta)
                 If Not (d Is Nothing) Then
                     ' The pairing outcome is read from the LParam bits masked by GENERIC_READ. The
                     ' same LParam also carries the NAP in its low 16 bits.
-                    Dim success As Boolean : success = ((CType(m.LParam, IntPtr).ToInt32) And GENERIC_READ) <> 0
+                    Dim success As Boolean : success = ((m.LParam.ToInt32) And GENERIC_READ) <> 0
                     RaiseEvent OnPairingResult(d, success)
                 End If
             End If
@@ -241,21 +241,21 @@ Partial Public Class BluetoothEx
         ''' &amp;H0012ABCDEF01 that gives NAP &amp;H0012 and SAP &amp;HABCDEF01.
         ''' </summary>
         Private Sub InitFromLong(ByVal btal As Long)
-            Dim sapl As Long : sapl = btal And CType(&HFFFFFFFFL, Int64)
-            Dim napl As Long : napl = (btal >> 32) And CType(&HFFFFL, Int64)
+            Dim sapl As Long : sapl = btal And &HFFFFFFFFL
+            Dim napl As Long : napl = (btal >> 32) And &HFFFFL
             ' Values at or above 2^31 get their upper bits set so the narrowing cast yields the
             ' negative Int32 rather than overflowing. &HABCDEF01 becomes -1412567295.
             If sapl < 2147483648 Then
                 Me.SAP = CType(sapl, Int32)
             Else
-                Me.SAP = CType(sapl Or CType(&HFFFFFFFF00000000L, Int64), Int32)
+                Me.SAP = CType(sapl Or &HFFFFFFFF00000000L, Int32)
             End If
             ' Same sign extension for the 16-bit NAP, so 32768 to 65535 map to negative Int16
             ' values.
             If napl < 32768 Then
                 Me.NAP = CType(napl, Int16)
             Else
-                Me.NAP = CType(napl Or CType(&HFFFFFFFFFFFF0000L, Int64), Int16)
+                Me.NAP = CType(napl Or &HFFFFFFFFFFFF0000L, Int16)
             End If
             Me.dummy = 0
         End Sub

@@ -217,7 +217,7 @@ Public Class Mp3Player
             Case XA_MessageCode.XA_MSG_NOTIFY_PLAYER_STATE
                 ' The state is stored before the event is raised, so Play and Pause called from a
                 ' handler already see the new state.
-                iPlayerState = CType(CType(m.WParam, IntPtr).ToInt32, XA_PlayerStates)
+                iPlayerState = CType(m.WParam.ToInt32, XA_PlayerStates)
                 Select Case iPlayerState
                     Case XA_PlayerStates.XA_PLAYER_STATE_PLAYING
                         RaiseEvent OnPlayBegin()
@@ -232,12 +232,12 @@ Public Class Mp3Player
                         RaiseEvent OnPlayComplete()
                 End Select
             Case XA_MessageCode.XA_MSG_NOTIFY_INPUT_POSITION
-                RaiseEvent OnPosition(CType(m.WParam, IntPtr).ToInt32, CType(m.LParam, IntPtr).ToInt32)
+                RaiseEvent OnPosition(m.WParam.ToInt32, m.LParam.ToInt32)
             Case XA_MessageCode.XA_MSG_NOTIFY_INPUT_TIMECODE
                 ' The native side packs the timecode into one word, one byte per field from the
                 ' low end: hours, minutes, seconds, hundredths. For example, &H0A1E0201 gives 1 h,
                 ' 2 min, 30 s and 10 hundredths.
-                RaiseEvent OnTimecode(CType(m.WParam, IntPtr).ToInt32 And &HFF, (CType(m.WParam, IntPtr).ToInt32 >> 8) And &HFF, (CType(m.WParam, IntPtr).ToInt32 >> 16) And &HFF, (CType(m.WParam, IntPtr).ToInt32 >> 24) And &HFF)
+                RaiseEvent OnTimecode(m.WParam.ToInt32 And &HFF, (m.WParam.ToInt32 >> 8) And &HFF, (m.WParam.ToInt32 >> 16) And &HFF, (m.WParam.ToInt32 >> 24) And &HFF)
         End Select
     End Sub
 

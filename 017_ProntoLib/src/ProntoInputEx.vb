@@ -521,7 +521,7 @@ Public Class ProntoInputEx
 
                 Case WM_NETCONNECT
                     ' This is ActiveSync's own message, and a nonzero WParam means connected.
-                    RaiseEvent OnActiveSyncConnection(CType(m.WParam.ToInt32, Integer) <> 0)
+                    RaiseEvent OnActiveSyncConnection(m.WParam.ToInt32 <> 0)
 
                 Case WM_HIBERNATE
                     RaiseEvent OnPrepareToHibernate()
