@@ -660,7 +660,7 @@ Partial Public Class BluetoothEx
 
 		' Without the driver handle, the connect is reported as a missing service.
 		If bt_hid_drv.ToInt32() <> INVALID_HANDLE_VALUE Then
-			Dim ret As Int32 = HIDDeviceIoControl(bt_hid_drv, 1, Info.Device.Address, Marshal.SizeOf(Info.Device.Address), 0, 0, 0, 0)
+			Dim ret As Int32 = HIDDeviceIoControl(bt_hid_drv, BTHHID_IOCTL_HIDConnect, Info.Device.Address, Marshal.SizeOf(Info.Device.Address), 0, 0, 0, 0)
 			If ret = 0 Then
 				Dim E As Int32 = GetLastError()
 				PostMsg(sw.Hwnd, UM_HID_STATUS_CHANGED, HID_STATUS_CONNECT_ERROR, E)
@@ -689,7 +689,7 @@ Partial Public Class BluetoothEx
 			' Only one connect may be in flight. A second call posts an error and returns False
 			' instead of queuing more work.
 			If hid_connecting Then
-				PostMsg(sw.Hwnd, UM_HID_STATUS_CHANGED, HID_STATUS_CONNECT_ERROR, 1056)
+				PostMsg(sw.Hwnd, UM_HID_STATUS_CHANGED, HID_STATUS_CONNECT_ERROR, ERROR_SERVICE_ALREADY_RUNNING)
 			Else
 				hid_connecting = True
 				Dim Info As AsyncHIDConnectParameters
@@ -719,7 +719,7 @@ Partial Public Class BluetoothEx
 				PostMsg(sw.Hwnd, UM_HID_STATUS_CHANGED, HID_STATUS_DISCONNECT_ERROR, HID_STATUS_DISCONNECT_ERROR)
 			Else
 				If bt_hid_drv.ToInt32() <> INVALID_HANDLE_VALUE Then
-					Dim ret As Int32 = HIDDeviceIoControl(bt_hid_drv, 3, Device.Address, 8, 0, 0, 0, 0)
+					Dim ret As Int32 = HIDDeviceIoControl(bt_hid_drv, BTHHID_IOCTL_HIDDisconnect, Device.Address, 8, 0, 0, 0, 0)
 					If ret = 0 Then
 						Dim E As Int32 = GetLastError()
 						PostMsg(sw.Hwnd, UM_HID_STATUS_CHANGED, HID_STATUS_DISCONNECT_ERROR, E)

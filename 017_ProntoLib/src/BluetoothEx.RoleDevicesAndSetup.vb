@@ -299,7 +299,7 @@ Partial Public Class BluetoothEx
 
         ' &HC0000000 asks for read and write access, share mode 3 shares reading and writing, and
         ' creation mode 3 opens only an existing device.
-        BTDriver = CreateFile("BTD0:", &HC0000000, 3, 0, 3, 0, 0)
+        BTDriver = CreateFile("BTD0:", &HC0000000, 3, 0, OPEN_EXISTING, 0, 0)
 
         ' Saved device assignments are loaded from the config file opened above.
         UserDevices = New BluetoothDeviceCollection()
@@ -310,7 +310,7 @@ Partial Public Class BluetoothEx
         bt_hid_dev = ActivateDeviceEx(HID_REGKEY_SZ, 0, 0, HID_CLIENT_REGKEY_SZ)
         ' Zero access opens the device without read or write rights. It is opened after
         ' activation.
-        bt_hid_drv = CreateFile("BHI0:", 0, 0, 0, 3, 0, 0)
+        bt_hid_drv = CreateFile("BHI0:", 0, 0, 0, OPEN_EXISTING, 0, 0)
     End Sub
 
     ''' <summary>

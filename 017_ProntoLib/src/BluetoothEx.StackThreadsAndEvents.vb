@@ -44,7 +44,7 @@ Partial Public Class BluetoothEx
                     ' One signal can stand for several pending requests, so this drains them all
                     ' before waiting again.
                     Do While BthGetPINRequest(addr) = 0
-                        PostMsg(sw.Hwnd, 1056, New IntPtr(addr.SAP), New IntPtr(addr.NAP))
+                        PostMsg(sw.Hwnd, UM_AUTHENTICATION_REQUEST, New IntPtr(addr.SAP), New IntPtr(addr.NAP))
                     Loop
                 Loop
                 ' Unregisters the PIN event before the handle is closed below.

@@ -158,7 +158,7 @@ Partial Public Class BluetoothEx
                 UserDevices.StreamToFile(UserConfig)
                 UserConfig.SaveConfigInfo()
                 RaiseEvent OnDiscoverDevicesEnd(ctr)
-            ElseIf m.Msg = 1056 Then
+            ElseIf m.Msg = UM_AUTHENTICATION_REQUEST Then
 
                 ' LParam carries the NAP in its low 16 bits and WParam the SAP. Bit 15 is
                 ' sign-extended so the value fits Int16 and CType does not overflow. For example,
