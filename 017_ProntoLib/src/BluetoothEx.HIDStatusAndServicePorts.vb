@@ -32,7 +32,7 @@ Partial Public Class BluetoothEx
         params.uiportflags = If(RemoteDCB, 1, 0)
         Dim h As IntPtr = RegisterCOMPort(Prefix, PortNumber, "btd.dll", params)
         If h.ToInt32() = 0 Then Return False
-        COMPortHandles(PortNumber + If(Prefix = SPP_ALT_PREFIX, IOCTL_AG_OPEN_CONTROL, 0)) = h
+        COMPortHandles(PortNumber + If(Prefix = SPP_ALT_PREFIX, 10, 0)) = h
         Return True
     End Function
 
@@ -41,7 +41,7 @@ Partial Public Class BluetoothEx
     ''' </summary>
     Public Shared Function DestroyPort(ByVal PortNumber As Int32, Optional ByVal Prefix As String = "COM") As Boolean
         If PortNumber > 9 Then PortNumber = 9
-        Dim slot As Integer = PortNumber + If(Prefix = SPP_ALT_PREFIX, IOCTL_AG_OPEN_CONTROL, 0)
+        Dim slot As Integer = PortNumber + If(Prefix = SPP_ALT_PREFIX, 10, 0)
         If COMPortHandles(slot).ToInt32() = 0 Then Return False
         DeregisterDevice(COMPortHandles(slot))
         COMPortHandles(slot) = IntPtr.Zero

@@ -426,7 +426,7 @@ Partial Public Class BluetoothEx
 		Public Overrides Function Serialize() As System.Net.SocketAddress
 			Dim sa As SocketAddress = New SocketAddress(System.Net.Sockets.AddressFamily.Unspecified, saLength)
 			' Byte 0 holds the same family value that AddressFamily returns; the two must match.
-			sa.Item(0) = CType(channelOffset, Byte)
+			sa.Item(0) = 32
 			Dim j As Integer
 			For j = 0 To 7
 				sa.Item(addressOffset + j) = Me.deviceAddress(j)
@@ -445,7 +445,7 @@ Partial Public Class BluetoothEx
 
 		Public Overrides ReadOnly Property AddressFamily() As System.Net.Sockets.AddressFamily
 			Get
-				Return CType(channelOffset, System.Net.Sockets.AddressFamily)
+				Return CType(32, System.Net.Sockets.AddressFamily)
 			End Get
 		End Property
 

@@ -253,7 +253,7 @@ Partial Public Class BluetoothEx
 			If Prefix = SPP_ALT_PREFIX Then
 				' Alt-prefix ports are stored at an offset from the plain slots, so both kinds can
 				' use the same port number.
-				COMPortHandles(PortNumber + IOCTL_AG_OPEN_CONTROL) = h
+				COMPortHandles(PortNumber + 10) = h
 			Else
 				COMPortHandles(PortNumber) = h
 			End If
@@ -282,7 +282,7 @@ Partial Public Class BluetoothEx
 		End If
 		Dim h As IntPtr
 		If Prefix = SPP_ALT_PREFIX Then
-			h = COMPortHandles(PortNumber + IOCTL_AG_OPEN_CONTROL)
+			h = COMPortHandles(PortNumber + 10)
 		Else
 			h = COMPortHandles(PortNumber)
 		End If
@@ -318,7 +318,7 @@ Partial Public Class BluetoothEx
 			If Prefix = SPP_ALT_PREFIX Then
 				' The SDP handle uses the same slot scheme as the port handle, so
 				' DestroySerialPortService can find it.
-				BTHRegisterSerialPortService(PortName, ChannelNumber, SDPServiceHandles(PortNumber + IOCTL_AG_OPEN_CONTROL))
+				BTHRegisterSerialPortService(PortName, ChannelNumber, SDPServiceHandles(PortNumber + 10))
 			Else
 				BTHRegisterSerialPortService(PortName, ChannelNumber, SDPServiceHandles(PortNumber))
 			End If
@@ -330,7 +330,7 @@ Partial Public Class BluetoothEx
 		If Prefix = SPP_ALT_PREFIX Then
 			' The service is deregistered before its port is destroyed, so remote devices stop
 			' seeing it first.
-			BTHDeregisterService(SDPServiceHandles(PortNumber + IOCTL_AG_OPEN_CONTROL))
+			BTHDeregisterService(SDPServiceHandles(PortNumber + 10))
 		Else
 			BTHDeregisterService(SDPServiceHandles(PortNumber))
 		End If

@@ -227,7 +227,7 @@ Partial Public Class BluetoothEx
         Dim dwBytesReturned As Integer
         Dim rv As Boolean = False
         rv = DeviceIoControl(BTDriver, IOCTL_SERVICE_START, _
-                                    "card", IOCTL_AG_OPEN_CONTROL, _
+                                    "card", 10, _
                                           "", 0, dwBytesReturned, 0) <> 0
         Return rv
     End Function
@@ -242,7 +242,7 @@ Partial Public Class BluetoothEx
         Dim dwBytesReturned As Integer
         Dim rv As Boolean
         rv = DeviceIoControl(BTDriver, IOCTL_SERVICE_STOP, _
-                        "card", IOCTL_AG_OPEN_CONTROL, _
+                        "card", 10, _
                         "", 0, dwBytesReturned, 0) <> 0
         BTHPower(0)
 

@@ -43,7 +43,7 @@ Partial Public Class BluetoothEx
                 ' EventData is copied into unmanaged memory so each case can reinterpret it as its
                 ' own event structure. The buffer must be at least as large as the biggest of
                 ' those structures.
-                Dim np As IntPtr = Marshal.AllocHGlobal(MAX_BT_DEVICES)
+                Dim np As IntPtr = Marshal.AllocHGlobal(64)
                 Marshal.StructureToPtr(bt_notification.EventData, np, False)
 
                 Select Case bt_notification.dwEventId
