@@ -279,22 +279,22 @@ Public Class SmtpClient
 
         ' IDs are separated by semicolons, and empty entries such as a trailing ";" are skipped.
         ' Each ID adds its own matches. For "a;b", a finds 1 and b finds 2, so the result holds 3.
-        Dim sMessageIDs_a() As String = msgIDs.Split(";"c)
-        Dim lMessages_x As New List(Of Imap.MessageInfo)
-        Dim lSearchResults_x As New List(Of Imap.MessageInfo)
-        For Each sMessageID As String In sMessageIDs_a
+        Dim sMessageIDs() As String = msgIDs.Split(";"c)
+        Dim lMessages As New List(Of Imap.MessageInfo)
+        Dim lSearchResults As New List(Of Imap.MessageInfo)
+        For Each sMessageID As String In sMessageIDs
             If String.IsNullOrEmpty(sMessageID) = False Then
-                lSearchResults_x.Clear()
-                Dim sUIDSearchString_x As New Imap.StringSearchCriteria("HEADER", _
+                lSearchResults.Clear()
+                Dim sUIDSearchString As New Imap.StringSearchCriteria("HEADER", _
                                                                         "Message-ID " & """" & sMessageID & """")
-                lSearchResults_x = oImap.ListMessages(sUIDSearchString_x)
+                lSearchResults = oImap.ListMessages(sUIDSearchString)
                 ' A Nothing result for any single ID discards the earlier matches and returns
                 ' Nothing for the whole list.
-                If lSearchResults_x Is Nothing Then Return Nothing
-                If lSearchResults_x.Count > 0 Then lMessages_x.AddRange(lSearchResults_x)
+                If lSearchResults Is Nothing Then Return Nothing
+                If lSearchResults.Count > 0 Then lMessages.AddRange(lSearchResults)
             End If
         Next
-        Return lMessages_x
+        Return lMessages
     End Function
 
     ''' <summary>        
@@ -309,25 +309,25 @@ Public Class SmtpClient
             If String.IsNullOrEmpty(sIMAPFolderName) Or _
                 String.IsNullOrEmpty(sMessageUID) Then Return False
             'Make a local IMAP Client instance
-            Dim localOIMAPClient_x As New Imap.ImapClient(True)
-            If localOIMAPClient_x Is Nothing Then Return False
+            Dim localOIMAPClient As New Imap.ImapClient(True)
+            If localOIMAPClient Is Nothing Then Return False
             'Connect to the server. Use the default connection
-            If Not ConnectToIMAPServer(oAcc, localOIMAPClient_x) Then Return False
+            If Not ConnectToIMAPServer(oAcc, localOIMAPClient) Then Return False
 
             'Select the specifed folder
-            localOIMAPClient_x.Select(sIMAPFolderName)
+            localOIMAPClient.Select(sIMAPFolderName)
             Dim lMessages As List(Of Imap.MessageInfo) = SearchForMessagesByMessageID(sMessageUID, _
-                                                                                      localOIMAPClient_x)
+                                                                                      localOIMAPClient)
             ' Nothing from the search is treated as nothing to delete, and the method reports
             ' success.
             If lMessages Is Nothing Then Return True
 
             ' DeleteMessages is called only when at least one message matched.
-            If lMessages.Count > 0 Then localOIMAPClient_x.DeleteMessages(lMessages.ToArray)
+            If lMessages.Count > 0 Then localOIMAPClient.DeleteMessages(lMessages.ToArray)
 
-            DisconnectFromIMAPServer(localOIMAPClient_x)
+            DisconnectFromIMAPServer(localOIMAPClient)
             'Remove the active reference from the client
-            localOIMAPClient_x = Nothing
+            localOIMAPClient = Nothing
             Result = True
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
@@ -345,17 +345,17 @@ Public Class SmtpClient
             ' The upload reads the local file, so it must still exist when this runs.
             If Not File.Exists(sEncodedEmailMessageFile) Then Return False
             'Make a local IMAP Client instance
-            Dim localOIMAPClient_x As New Imap.ImapClient(True)
-            If localOIMAPClient_x Is Nothing Then Return False
+            Dim localOIMAPClient As New Imap.ImapClient(True)
+            If localOIMAPClient Is Nothing Then Return False
             'Connect to the server. Use the default connection
-            If Not ConnectToIMAPServer(oAcc, localOIMAPClient_x) Then Return False
+            If Not ConnectToIMAPServer(oAcc, localOIMAPClient) Then Return False
             'Select the specifed folder
-            localOIMAPClient_x.Select(sIMAPFolderName)
-            localOIMAPClient_x.UploadMessage(sIMAPFolderName, _
+            localOIMAPClient.Select(sIMAPFolderName)
+            localOIMAPClient.UploadMessage(sIMAPFolderName, _
                                              sEncodedEmailMessageFile)
-            DisconnectFromIMAPServer(localOIMAPClient_x)
+            DisconnectFromIMAPServer(localOIMAPClient)
             'Remove the active reference from the client
-            localOIMAPClient_x = Nothing
+            localOIMAPClient = Nothing
             Result = True
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
@@ -368,20 +368,20 @@ Public Class SmtpClient
         If String.IsNullOrEmpty(sFolderName) Then Return False
         Dim Result As Boolean = False
         Try
-            Dim FolderInfo_x As New util.IMAPFolderInfoStruct
+            Dim FolderInfo As New util.IMAPFolderInfoStruct
             'Make a local IMAP Client instance
-            Dim localOIMAPClient_x As New Imap.ImapClient(True)
-            If localOIMAPClient_x Is Nothing Then Return False
+            Dim localOIMAPClient As New Imap.ImapClient(True)
+            If localOIMAPClient Is Nothing Then Return False
             'Connect to the server. Use the default connection
-            If Not ConnectToIMAPServer(oAcc, localOIMAPClient_x) Then Return False
+            If Not ConnectToIMAPServer(oAcc, localOIMAPClient) Then Return False
             ' Examine opens the folder read-only, so reading the counts does not change the flags
             ' of any message.
-            Dim mb As Imap.MailboxSelectionInfo = localOIMAPClient_x.Examine(sFolderName)
+            Dim mb As Imap.MailboxSelectionInfo = localOIMAPClient.Examine(sFolderName)
             If Not mb Is Nothing Then
-                FolderInfo_x.iMessagesCount = mb.MessageCount
-                FolderInfo_x.iRecentMessages = mb.Unseen
-                FolderInfo_x.sFolderName = sFolderName
-                FolderInfo_x.sAccountUID = oAcc.sAccountUID
+                FolderInfo.iMessagesCount = mb.MessageCount
+                FolderInfo.iRecentMessages = mb.Unseen
+                FolderInfo.sFolderName = sFolderName
+                FolderInfo.sAccountUID = oAcc.sAccountUID
             End If
 
             Dim cds As util.COPYDATASTRUCT
@@ -394,7 +394,7 @@ Public Class SmtpClient
             cds.cbData = Marshal.SizeOf(GetType(util.IMAPFolderInfoStruct))
             cds.lpData = Marshal.AllocHGlobal(cds.cbData)
             'Fill the unmanaged memory block with a copy of the structure object
-            Marshal.StructureToPtr(FolderInfo_x, cds.lpData, False)
+            Marshal.StructureToPtr(FolderInfo, cds.lpData, False)
 
             Dim pcds As IntPtr = Marshal.AllocHGlobal(Marshal.SizeOf(cds))
             Marshal.StructureToPtr(cds, pcds, False)
@@ -411,9 +411,9 @@ Public Class SmtpClient
             Marshal.FreeHGlobal(cds.lpData)
             Marshal.FreeHGlobal(pcds)
 
-            DisconnectFromIMAPServer(localOIMAPClient_x)
+            DisconnectFromIMAPServer(localOIMAPClient)
             'Remove the active reference from the client
-            localOIMAPClient_x = Nothing
+            localOIMAPClient = Nothing
             Result = True
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
