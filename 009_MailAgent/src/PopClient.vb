@@ -36,7 +36,7 @@ Public Class PopClient
         oSettings = DirectMailClient.Email.Tools.Settings.FromFile(sAccountsData)
         If oSettings Is Nothing Then Return False
 
-        oAcc = CType(oSettings.Accounts.ReturnAccountBasedOnEmailAddress(sAccountEmalAddress), DirectMailClient.Email.Tools.Account)
+        oAcc = oSettings.Accounts.ReturnAccountBasedOnEmailAddress(sAccountEmalAddress)
         If oAcc Is Nothing Then Return False
 
         Dim sMessagesLeftFilePath As String = DirectMailClient.EmailClientAppSettings.Instance.RootDirectoryPath & _

@@ -407,7 +407,7 @@ Public Class SmtpClient
             ' The SendMessage call above is synchronous, it blocks until the
             ' message is processed, then returns the result of the message
             ' processing into the message Result property
-            Dim i As Integer = CInt(msg.Result.ToInt32())
+            Dim i As Integer = msg.Result.ToInt32()
             Marshal.FreeHGlobal(cds.lpData)
             Marshal.FreeHGlobal(pcds)
 
