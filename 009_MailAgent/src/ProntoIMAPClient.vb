@@ -605,9 +605,7 @@ Imports DirectMailClient.Email.Tools
             Marshal.StructureToPtr(cds1, cds2, False)
             reply = Message.Create(clientWnd, DirectMailClient.util.WM_COPYDATA, New System.IntPtr(1), cds2)
             MessageWindow.SendMessage(reply)
-            Dim iact As IntPtr = Nothing
-            iact = reply.Result
-            Dim result As Integer = iact.ToInt32
+            Dim result As Integer = reply.Result.ToInt32
             Marshal.FreeHGlobal(cds1.lpData)
             Marshal.FreeHGlobal(cds2)
         Catch ex As Exception
