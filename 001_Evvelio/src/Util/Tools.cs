@@ -317,8 +317,7 @@ namespace Evvelio.Util
                     }
                     return sb.ToString();
                 case ENCODE_TYPE.BASE64:
-                    string res2 = Convert.ToBase64String(enc.GetBytes(text));
-                    return res2;
+                    return Convert.ToBase64String(enc.GetBytes(text));
                 default:
                     return String.Empty;
             }
