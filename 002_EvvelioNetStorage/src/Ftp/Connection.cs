@@ -29,15 +29,13 @@ namespace Evvelio.Net.Storage.Ftp
             base.Open();
             // The server sends its greeting right after connect and it must be read before any
             // command is sent, or it would be taken as the first command's reply.
-            FtpResponse response = ReadResponse(CONNECTION_TIMEOUT);
-            return response;
+            return ReadResponse(CONNECTION_TIMEOUT);
         }
 
         public FtpResponse SendCommand(string command)
         {
             WriteLine(command);
-            FtpResponse response = ReadResponse();
-            return response;
+            return ReadResponse();
         }
 
         public FtpResponse ReadResponse()
@@ -134,8 +132,7 @@ namespace Evvelio.Net.Storage.Ftp
 
 
             // The PASV reply carries the data host and port on its first line.
-            string responseStr = response.Lines[0];
-            return responseStr;
+            return response.Lines[0];
         }
 
         public bool IsSocketConnected()

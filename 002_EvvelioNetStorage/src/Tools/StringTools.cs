@@ -12,8 +12,7 @@ namespace Evvelio.Net.Storage.Tools
             // breaks, is replaced with a single underscore; "a:*b" becomes "a_b".
             Regex reg = new Regex("[\\\\/:\"*?<>|\\r\\n]+");
             
-            string val = reg.Replace(filename, "_");
-            return val;
+            return reg.Replace(filename, "_");
         }
 
         public static bool ContainsUnicodeCharacter(string input)
