@@ -384,7 +384,7 @@ namespace Evvelio.Net.Storage
             else
             {
                 // The product is computed in long; e.g. 512 of 2048 bytes gives 25.
-                percent = (int)(((long)bytes * 100) / totalBytes);
+                percent = (int)((bytes * 100) / totalBytes);
             }
             OperationProgressEventArgs e = new OperationProgressEventArgs()
             {
