@@ -453,8 +453,7 @@ namespace Evvelio.Net.Storage.Ftp
                     // changing the current folder's contents.
                     this.ListEntry(Operation.RenameEntry, newName);
                     
-                    Entry parent_2 = entry.Parent;
-                    parent_2.RemoveChild(entry);
+                    entry.Parent.RemoveChild(entry);
                 }
             );
         }
