@@ -36,25 +36,25 @@ namespace Evvelio.Net.Storage.Ftp
         protected override FtpResult InternalExecute(Connection connection)
         {
             // Username
-            FtpResponse r1 = connection.SendCommand("USER " + Username);
+            FtpResponse response = connection.SendCommand("USER " + Username);
             // A 2xx reply to USER means no password is needed.
-            if (r1.Type == FtpResponse.FtpResponseType.CompletedOK)
+            if (response.Type == FtpResponse.FtpResponseType.CompletedOK)
             {
                 Authenticated = true;
                 return FtpResult.OK;
             }
-            else if (r1.Type == FtpResponse.FtpResponseType.CompletedPartial)
+            else if (response.Type == FtpResponse.FtpResponseType.CompletedPartial)
             {
                 //Password
-                r1 = connection.SendCommand("PASS " + Password);
+                response = connection.SendCommand("PASS " + Password);
                 // Only 202 and 230 count as logged in; a 332 asking for an account is treated as
                 // failure.
-                Authenticated = r1.Id == 202 || r1.Id == 230;
+                Authenticated = response.Id == 202 || response.Id == 230;
             }
 
             if (!Authenticated)
             {
-                return FtpResult.Error("Authentication failed. Response: ", r1);
+                return FtpResult.Error("Authentication failed. Response: ", response);
             }
 
             // Feature detection runs only after a known system type, since an unknown type aborts
@@ -69,30 +69,30 @@ namespace Evvelio.Net.Storage.Ftp
         private FtpResult DetectSystemType(Connection c)
         {
             //SYST
-            FtpResponse r3 = c.SendCommand("SYST");
+            FtpResponse systResponse = c.SendCommand("SYST");
             // Matching ignores case; the first of UNIX or WINDOWS found wins.
-            if (r3.Contains("UNIX") != null)
+            if (systResponse.Contains("UNIX") != null)
                 ServerType = FtpServerType.Unix;
-            else if (r3.Contains("WINDOWS") != null)
+            else if (systResponse.Contains("WINDOWS") != null)
                 ServerType = FtpServerType.Windows;
 
             if (ServerType == FtpServerType.Unknown)
-                return FtpResult.Error("Could not detect the OS type of the server. Response: ", r3);
+                return FtpResult.Error("Could not detect the OS type of the server. Response: ", systResponse);
 
             return FtpResult.OK;
         }
 
         private FtpResult DetectFeatures(Connection c)
         {
-            FtpResponse r4 = c.SendCommand("FEAT");
+            FtpResponse featResponse = c.SendCommand("FEAT");
             
             // UTF-8 is switched on only if the server accepts it; otherwise the connection keeps
             // its encoding.
-            FtpResponse r5 = c.SendCommand("OPTS UTF8 ON");
-            if (FtpResponse.IsCompletedOK(r5))
+            FtpResponse utf8Response = c.SendCommand("OPTS UTF8 ON");
+            if (FtpResponse.IsCompletedOK(utf8Response))
                 c.Encoding = Encoding.UTF8;
 
-            foreach (string line in r4.Lines)
+            foreach (string line in featResponse.Lines)
             {
                 // Any FEAT line mentioning MLST enables MLSD listings.
                 if (line.Contains("MLST"))
@@ -100,22 +100,22 @@ namespace Evvelio.Net.Storage.Ftp
             }
 
             //Check the working directory
-            FtpResponse r6 = c.SendCommand("PWD");
-            if (!FtpResponse.IsCompletedOK(r6))
-                return FtpResult.Error("Could not get working directory", r6);
+            FtpResponse pwdResponse = c.SendCommand("PWD");
+            if (!FtpResponse.IsCompletedOK(pwdResponse))
+                return FtpResult.Error("Could not get working directory", pwdResponse);
             else
             {
                 // The directory is the text between the first two double quotes of the PWD reply,
                 // for example "/home" gives /home.
-                int index = r6.Lines[0].IndexOf("\"");
+                int index = pwdResponse.Lines[0].IndexOf("\"");
                 int index2 = -1;
                 if( index >= 0 )
-                    index2 = r6.Lines[0].IndexOf("\"", index + 1);
+                    index2 = pwdResponse.Lines[0].IndexOf("\"", index + 1);
 
                 if (index2 > index)
-                	RemoteDirectory = r6.Lines[0].Substring(index + 1, index2 - index - 1);
+                	RemoteDirectory = pwdResponse.Lines[0].Substring(index + 1, index2 - index - 1);
                 else
-                    return FtpResult.Error("Could not get working directory", r6);
+                    return FtpResult.Error("Could not get working directory", pwdResponse);
             }
             
             return FtpResult.OK;
