@@ -109,10 +109,10 @@ Imports DirectMailClient.Email.Tools
             "Port:", oServer.Port, oServer.Security)
         Catch exc As Evvelio.Net.Mail.Imap.ImapException
             LogEC.LogIt(exc.ToString)
-            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50006), IntPtr.Zero))
+            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.IMAP_CONNECTION_FAILED), IntPtr.Zero))
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
-            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50010), IntPtr.Zero))
+            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.IMAP_ERROR), IntPtr.Zero))
         End Try
         Try
             ' Login is tried only if the connect step left the client connected, so a failed
@@ -125,10 +125,10 @@ Imports DirectMailClient.Email.Tools
             End If
         Catch exc As Evvelio.Net.Mail.Imap.ImapException
             LogEC.LogIt(exc.ToString)
-            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50008), IntPtr.Zero))
+            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.IMAP_LOGIN_FAILED), IntPtr.Zero))
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
-            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50010), IntPtr.Zero))
+            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.IMAP_ERROR), IntPtr.Zero))
         End Try
         Return False
     End Function
@@ -146,10 +146,10 @@ Imports DirectMailClient.Email.Tools
             Return True
         Catch exc As Evvelio.Net.Mail.Imap.ImapException
             LogEC.LogIt(exc.ToString)
-            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50007), IntPtr.Zero))
+            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.IMAP_DISCONNECT_FAILED), IntPtr.Zero))
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
-            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50010), IntPtr.Zero))
+            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.IMAP_ERROR), IntPtr.Zero))
         End Try
         Return Nothing
     End Function
@@ -224,7 +224,7 @@ Imports DirectMailClient.Email.Tools
             End Try
         Next
         If bErrors Then
-            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50026), IntPtr.Zero))
+            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.CREATING_DEFAULT_FOLDERS_FAILED), IntPtr.Zero))
         End If
         ' ListMailboxes opens its own connection, so this session is closed first.
         Disconnect()
@@ -243,7 +243,7 @@ Imports DirectMailClient.Email.Tools
             oImap.Subscribe(Me.mailbox_name)
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
-            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50025), IntPtr.Zero))
+            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.CREATING_FOLDER_FAILED), IntPtr.Zero))
             bErrors = True
         End Try
         Disconnect()
@@ -266,7 +266,7 @@ Imports DirectMailClient.Email.Tools
             oImap.Subscribe(Me.partID_or_mailbox_name2)
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
-            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50027), IntPtr.Zero))
+            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.RENAMING_FOLDER_FAILED), IntPtr.Zero))
             bErrors = True
         End Try
         Disconnect()
@@ -285,7 +285,7 @@ Imports DirectMailClient.Email.Tools
 
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
-            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50028), IntPtr.Zero))
+            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.DELETING_FOLDER_FAILED), IntPtr.Zero))
             bErrors = True
         End Try
         Disconnect()
@@ -378,7 +378,7 @@ Imports DirectMailClient.Email.Tools
             bErrors = True
         End Try
         If bErrors Then
-            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50018), IntPtr.Zero))
+            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.COPY_FAILED), IntPtr.Zero))
         End If
         Disconnect()
     End Sub
@@ -406,7 +406,7 @@ Imports DirectMailClient.Email.Tools
             bErrors = True
         End Try
         If bErrors Then
-            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50019), IntPtr.Zero))
+            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.MOVE_FAILED), IntPtr.Zero))
         End If
         Disconnect()
     End Sub
@@ -434,7 +434,7 @@ Imports DirectMailClient.Email.Tools
             bErrors = True
         End Try
         If bErrors Then
-            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50020), IntPtr.Zero))
+            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.DELETE_FAILED), IntPtr.Zero))
         End If
         Disconnect()
     End Sub
@@ -509,20 +509,20 @@ Imports DirectMailClient.Email.Tools
             ' Or evaluates Save even when no folder was found, so a file may be written before
             ' the failure is posted. An empty tree is reported the same way as a failed save.
             If Not oFolderEntries.Save(EmailClientAppSettings.Instance.RootDirectoryPath + "Temporary\IMAPFOLDERSFOR_" + oAcc.sAccountUID) Or oFolderEntries.Count = 0 Then
-                PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50021), IntPtr.Zero))
+                PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.FETCHING_FOLDERS_LIST_FAILED), IntPtr.Zero))
                 Exit Sub
             End If
             If oFolderEntries.Count > 0 Then
                 If bErrors Then
-                    PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50022), IntPtr.Zero))
+                    PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.FETCHING_FOLDERS_LIST_PARTIALY_RECEIVED), IntPtr.Zero))
                 End If
             End If
         Catch exc As IO.IOException
             LogEC.LogIt(exc.ToString)
-            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50011), IntPtr.Zero))
+            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.NOT_ENOUGH_SPACE), IntPtr.Zero))
         Catch exc As Exception
             LogEC.LogIt(exc.ToString)
-            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50021), IntPtr.Zero))
+            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.FETCHING_FOLDERS_LIST_FAILED), IntPtr.Zero))
         Finally
             Me.Disconnect()
         End Try
@@ -546,7 +546,7 @@ Imports DirectMailClient.Email.Tools
                 strPath = EmailClientAppSettings.Instance.RootDirectoryPath + "Temporary\" + util.ConvertStringToValidFileName(Me.messageUID) + ".eml"
             End If
             If Not System.IO.File.Exists(strPath) Then
-                PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50017), IntPtr.Zero))
+                PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.APPEND_FAILED), IntPtr.Zero))
                 Exit Sub
             End If
 
@@ -567,7 +567,7 @@ Imports DirectMailClient.Email.Tools
             bErrors = True
         End Try
         If bErrors Then
-            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50017), IntPtr.Zero))
+            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.APPEND_FAILED), IntPtr.Zero))
         End If
         Disconnect()
     End Sub
@@ -610,7 +610,7 @@ Imports DirectMailClient.Email.Tools
             Marshal.FreeHGlobal(cds2)
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
-            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50021), IntPtr.Zero))
+            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.FETCHING_FOLDERS_LIST_FAILED), IntPtr.Zero))
         End Try
     End Sub
 
@@ -637,7 +637,7 @@ Imports DirectMailClient.Email.Tools
             Next
         Catch ex As Exception
             LogEC.LogIt(ex.ToString())
-            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50010), IntPtr.Zero))
+            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.IMAP_ERROR), IntPtr.Zero))
         End Try
     End Function
 
@@ -760,7 +760,7 @@ Imports DirectMailClient.Email.Tools
             SendFolderInfo(mailbox_name)
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
-            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50023), IntPtr.Zero))
+            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.FETCHING_MESSAGES_INFO_FAILED), IntPtr.Zero))
         End Try
         Disconnect()
     End Sub
@@ -774,7 +774,7 @@ Imports DirectMailClient.Email.Tools
         Dim sMessagePath As String = ""
         Try
             If String.IsNullOrEmpty(mailbox_name) Or String.IsNullOrEmpty(messageUID) Then
-                PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50024), IntPtr.Zero))
+                PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.FETCHING_MESSAGE_FAILED), IntPtr.Zero))
                 Exit Sub
             End If
 
@@ -789,7 +789,7 @@ Imports DirectMailClient.Email.Tools
             oImap.Select(mailbox_name)
             lFoundMessages = oImap.ListMessages(oCriteriaCollection)
             If lFoundMessages Is Nothing OrElse lFoundMessages.Count <= 0 Then
-                PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50024), IntPtr.Zero))
+                PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.FETCHING_MESSAGE_FAILED), IntPtr.Zero))
                 Exit Sub
             End If
 
@@ -799,9 +799,9 @@ Imports DirectMailClient.Email.Tools
                 sMessagePath = EmailClientAppSettings.Instance.RootDirectoryPath + "Temporary\" + util.ConvertStringToValidFileName(oToOperateMessage.Envelope.MessageID) + ".eml"
                 oImap.DownloadMessage(oToOperateMessage, sMessagePath)
             ElseIf util.IsMessageLimitExceeded(oToOperateMessage.Size) Then
-                PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50016), IntPtr.Zero))
+                PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.MESSAGE_LIMIT_EXCEEDED), IntPtr.Zero))
             Else
-                PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50011), IntPtr.Zero))
+                PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.NOT_ENOUGH_SPACE), IntPtr.Zero))
             End If
             Disconnect()
 
@@ -812,7 +812,7 @@ Imports DirectMailClient.Email.Tools
                     IO.File.Delete(sMessagePath)
                 End If
             End If
-            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50024), IntPtr.Zero))
+            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.FETCHING_MESSAGE_FAILED), IntPtr.Zero))
         End Try
 
     End Sub
@@ -825,7 +825,7 @@ Imports DirectMailClient.Email.Tools
         Dim sMessagePath As String = ""
         Try
             If String.IsNullOrEmpty(mailbox_name) Or String.IsNullOrEmpty(messageUID) Then
-                PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50030), IntPtr.Zero))
+                PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.SETTING_FLAGS_FAILED), IntPtr.Zero))
                 Exit Sub
             End If
 
@@ -840,7 +840,7 @@ Imports DirectMailClient.Email.Tools
             oImap.Select(mailbox_name)
             lFoundMessages = oImap.ListMessages(oCriteriaCollection)
             If lFoundMessages Is Nothing OrElse lFoundMessages.Count <= 0 Then
-                PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50030), IntPtr.Zero))
+                PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.SETTING_FLAGS_FAILED), IntPtr.Zero))
                 Exit Sub
             End If
 
@@ -870,7 +870,7 @@ Imports DirectMailClient.Email.Tools
 
         Catch exc As Exception
             LogEC.LogIt(exc.ToString)
-            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(50030), IntPtr.Zero))
+            PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.SETTING_FLAGS_FAILED), IntPtr.Zero))
         End Try
     End Sub
 End Class
