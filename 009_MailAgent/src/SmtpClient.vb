@@ -400,7 +400,7 @@ Public Class SmtpClient
             Marshal.StructureToPtr(cds, pcds, False)
 
             Dim msg As Microsoft.WindowsCE.Forms.Message = Microsoft.WindowsCE.Forms.Message.Create(clientWnd, _
-                                                                                                     &H4A, _
+                                                                                                     util.WM_COPYDATA, _
                                                                                                      New System.IntPtr(1), _
                                                                                                      pcds)
             Microsoft.WindowsCE.Forms.MessageWindow.SendMessage(msg)
