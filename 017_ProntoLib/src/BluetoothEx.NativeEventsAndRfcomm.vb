@@ -196,7 +196,7 @@ Partial Public Class BluetoothEx
 				Case UM_CONNECTION_LOST
 
 					'stop connection ping
-					tmConPing.Change(-1, -1)
+					tmConPing.Change(System.Threading.Timeout.Infinite, System.Threading.Timeout.Infinite)
 
 					'fire an event
 					RaiseEvent OnConnectionLost()

@@ -38,7 +38,7 @@ Partial Public Class BluetoothEx
                 Do
                     ' Waits with no timeout, so stopping this thread needs both UIThreadRunning
                     ' cleared and evAuthReq signalled. Otherwise it blocks here forever.
-                    WaitForSingleObject(evAuthReq, -1)
+                    WaitForSingleObject(evAuthReq, INFINITE)
                     If Not UIThreadRunning Then Exit Do
                     Dim addr As New BluetoothEx.BT_ADDR
                     ' One signal can stand for several pending requests, so this drains them all
@@ -89,8 +89,8 @@ Partial Public Class BluetoothEx
     ''' </summary>
     Private Shared Sub BTNotifProc()
         While True
-            Dim rv As Integer = WaitForSingleObject(BTEvMsgQ, -1)
-            If rv = 0 Then
+            Dim rv As Integer = WaitForSingleObject(BTEvMsgQ, INFINITE)
+            If rv = WAIT_OBJECT_0 Then
                 SendMsg(sw.Hwnd, UM_BT_NOTIFICATION, IntPtr.Zero, IntPtr.Zero)
             End If
         End While

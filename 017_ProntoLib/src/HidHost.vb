@@ -207,7 +207,7 @@ Public Class HidHost
             [Handles](1) = evInTerminate.ToInt32
             pHandles = [Handles]
             While True
-                Select Case WaitForMultipleObjects(2, pHandles, 0, &HFFFFFFFF)
+                Select Case WaitForMultipleObjects(2, pHandles, 0, INFINITE)
                     Case WAIT_OBJECT_0 + 0
                         ' mqIn signaled
                         Result = mqIn.Receive(Message, 0)
