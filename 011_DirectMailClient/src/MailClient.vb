@@ -91,7 +91,7 @@ Public Class MailClient
                 RaiseEvent LOCALConversionProgress(m.WParam.ToInt32, m.LParam.ToInt32)
             ' LParam points to a COPYDATASTRUCT whose lpData carries the payload. Only WParam 1,
             ' an IMAPFolderInfoStruct with folder counts, is handled; other values are ignored.
-            Case 74
+            Case WM_COPYDATA
                 copyData = CType(Marshal.PtrToStructure(m.LParam, GetType(COPYDATASTRUCT)), COPYDATASTRUCT)
                 If m.WParam.ToInt32 = 1 Then
                     folderInfo = CType(Marshal.PtrToStructure(copyData.lpData, GetType(IMAPFolderInfoStruct)), IMAPFolderInfoStruct)
