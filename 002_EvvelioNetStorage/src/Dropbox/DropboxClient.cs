@@ -93,7 +93,7 @@ namespace Evvelio.Net.Storage.Dropbox
 
                     // fire the event so the app can manage the current folder
                     FireOperationComplete(Operation.Connect,
-                        CurrentFolder as Entry);
+                        CurrentFolder);
                 }
             );
         }
@@ -142,7 +142,7 @@ namespace Evvelio.Net.Storage.Dropbox
 
                     // fire the event so the app can manage the current folder
                     FireOperationComplete(Operation.RefreshFolder,
-                        CurrentFolder as Entry);
+                        CurrentFolder);
                 }
             );
         }
@@ -213,7 +213,7 @@ namespace Evvelio.Net.Storage.Dropbox
 
                     CurrentFolder = entry;
                     FireOperationComplete(Operation.RefreshFolder,
-                        CurrentFolder as Entry);
+                        CurrentFolder);
                 }
             );
         }
