@@ -27,7 +27,7 @@ Public Class Radio
         Dim z As Byte
 
         Do
-            z = (CType((I2C.ReadRadio(17) >> 5), Byte) And 7)
+            z = ((I2C.ReadRadio(17) >> 5) And 7)
         Loop While z = 7
     End Sub
 
@@ -97,7 +97,7 @@ Public Class Radio
     Public Shared ReadOnly Property FieldStrength() As Integer
         Get
             ' 3-bit field times 10, so 0 to 70.
-            Return (CType((I2C.ReadRadio(2) >> 1), Byte) And 7) * 10
+            Return ((I2C.ReadRadio(2) >> 1) And 7) * 10
         End Get
     End Property
 
