@@ -345,9 +345,8 @@ Public Class ProntoInputEx
                 Case WM_DEVICECHANGE
                     Select Case m.WParam.ToInt32
                         ' For WM_DEVICECHANGE, &H8000 is device arrival and &H8004 is removal
-                        ' complete. WM_APP has the same value as arrival, which is why it is used
-                        ' here.
-                        Case WM_APP, &H8004
+                        ' complete.
+                        Case &H8000, &H8004
                             Dim length As Integer
                             MyBase.WndProc(m)
                             Try
@@ -357,7 +356,7 @@ Public Class ProntoInputEx
                                     Dim p As IntPtr
                                     p = CType(m.LParam.ToInt64() + 12, IntPtr)
                                     Mt = Marshal.PtrToStringUni(p)
-                                    If m.WParam.ToInt32 = WM_APP Then
+                                    If m.WParam.ToInt32 = &H8000 Then
                                         'Mount
                                         RaiseEvent OnPortChange(True, Mt)
                                     Else
