@@ -128,7 +128,7 @@ Public Class PopClient
 
                 ' Already-received messages count as success but not as received. errMsg keeps
                 ' only the last failing code.
-                If ec = 0 Then
+                If ec = eMailClientErrors.NoError Then
                     If isAlreadyReceived = False Then CountReceivdMessages += 1
                 Else
                     errMsg = ec
@@ -152,7 +152,7 @@ Public Class PopClient
 
         ' The error message carries that last code together with the number of messages received
         ' before it.
-        If errMsg <> 0 Then MessageWindow.PostMessage(Message.Create(clientWnd, util.UWM_MA_POP_ERROR, New IntPtr(errMsg), New IntPtr(CountReceivdMessages)))
+        If errMsg <> eMailClientErrors.NoError Then MessageWindow.PostMessage(Message.Create(clientWnd, util.UWM_MA_POP_ERROR, New IntPtr(errMsg), New IntPtr(CountReceivdMessages)))
 
         Disconnect()
 
