@@ -351,8 +351,8 @@ Public Class PopClient
     ''' </summary>
     Private Sub oPop_OnTransfer(ByVal sender As Object, ByVal e As nsoftware.IPWorks.PopTransferEventArgs) Handles oPop.OnTransfer
         If Me.bHeadersOnly = False AndAlso bLineByLine = True Then
-            Dim sEncoding As String = "Content-Disposition:"
-            If e.Text.Contains(sEncoding & " attachment") Or e.Text.Contains(sEncoding & "attachment") Then Me.bHasAttachments = True
+            Dim sDispositionField As String = "Content-Disposition:"
+            If e.Text.Contains(sDispositionField & " attachment") Or e.Text.Contains(sDispositionField & "attachment") Then Me.bHasAttachments = True
 
             If e.EOL = True Then
                 stream.WriteLine(e.Text)
