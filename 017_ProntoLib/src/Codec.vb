@@ -589,7 +589,7 @@ Public Class Codec
                             Nothing, _
                             Nothing, _
                             BUFF, _
-                            IOCTL_PTO_GET_POT_TO_VOL_TABLE, _
+                            512, _
                             BR, _
                             Nothing)
 
@@ -641,7 +641,7 @@ Public Class Codec
                 SBUFF = DeviceIoControlOut(Dev, _
                         IOCTL_PTO_SET_POT_TO_VOL_TABLE, _
                         BUFF, _
-                        IOCTL_PTO_GET_POT_TO_VOL_TABLE, _
+                        512, _
                         0, _
                         0, _
                         TBL_OUT, _
