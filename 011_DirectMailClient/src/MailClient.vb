@@ -796,8 +796,7 @@ Public Class MailClient
 
             If currentOperation.currentEmailOperationMode = eMailOperationMode.POP Then
 
-                Dim messageObj = New XmlSerializer(GetType(MailMessage)).Deserialize(readXmlFromQueue)
-                mailMessage = TryCast(messageObj, MailMessage)
+                mailMessage = TryCast(New XmlSerializer(GetType(MailMessage)).Deserialize(readXmlFromQueue), MailMessage)
                 If mailMessage Is Nothing Then Return
 
                 ' POP messages are matched on messageID alone, with sequence number 0, so a
@@ -806,8 +805,7 @@ Public Class MailClient
 
             Else
 
-                Dim IMAPMessageInfoObj = New XmlSerializer(GetType(Evvelio.Net.Mail.Imap.MessageInfo)).Deserialize(readXmlFromQueue)
-                Dim IMAPMessageInfo = TryCast(IMAPMessageInfoObj, Evvelio.Net.Mail.Imap.MessageInfo)
+                Dim IMAPMessageInfo = TryCast(New XmlSerializer(GetType(Evvelio.Net.Mail.Imap.MessageInfo)).Deserialize(readXmlFromQueue), Evvelio.Net.Mail.Imap.MessageInfo)
                 If IMAPMessageInfo Is Nothing Then Return
 
                 Dim oAccount = accounts.ReturnAccountBasedOnEmailAddress(currentOperation.sAccountMailAddress)
