@@ -87,7 +87,7 @@ Partial Public Class BluetoothEx
 
 		Private Sub AsyncPair()
 			Dim r As Integer
-			Dim err As Integer = 0
+			Dim successBit As Integer = 0
 
 			If Not dev_pin Is Nothing Then
 				r = BthPairRequest(init_data.ba, dev_pin.Length, dev_pin)
@@ -98,11 +98,11 @@ Partial Public Class BluetoothEx
 				r = BthPairRequest(init_data.ba, 0, Nothing)
 			End If
 			If r = 0 Then
-				err = GENERIC_READ
+				successBit = GENERIC_READ
 			End If
 
 			' WParam carries SAP. LParam carries NAP, ORed with GENERIC_READ when r is 0.
-			PostMsg(sw.Hwnd, UM_PAIRING_RESULT_AVAILABLE, New IntPtr(init_data.ba.SAP), New IntPtr(init_data.ba.NAP Or err))
+			PostMsg(sw.Hwnd, UM_PAIRING_RESULT_AVAILABLE, New IntPtr(init_data.ba.SAP), New IntPtr(init_data.ba.NAP Or successBit))
 		End Sub
 
 		Public Sub Unpair(Optional ByVal RevokePin As Boolean = True)
