@@ -36,7 +36,7 @@ Public Class PopClient
         oSettings = DirectMailClient.Email.Tools.Settings.FromFile(sAccountsData)
         If oSettings Is Nothing Then Return False
 
-        oAcc = CType(oSettings.Accounts.ReturnAccountBasedOnEmailAddress(sAccountEmalAddress), DirectMailClient.Email.Tools.Account)
+        oAcc = oSettings.Accounts.ReturnAccountBasedOnEmailAddress(sAccountEmalAddress)
         If oAcc Is Nothing Then Return False
 
         Dim sMessagesLeftFilePath As String = DirectMailClient.EmailClientAppSettings.Instance.RootDirectoryPath & _
@@ -128,7 +128,7 @@ Public Class PopClient
 
                 ' Already-received messages count as success but not as received. errMsg keeps
                 ' only the last failing code.
-                If ec = 0 Then
+                If ec = eMailClientErrors.NoError Then
                     If isAlreadyReceived = False Then CountReceivdMessages += 1
                 Else
                     errMsg = ec
@@ -152,7 +152,7 @@ Public Class PopClient
 
         ' The error message carries that last code together with the number of messages received
         ' before it.
-        If errMsg <> 0 Then MessageWindow.PostMessage(Message.Create(clientWnd, util.UWM_MA_POP_ERROR, New IntPtr(errMsg), New IntPtr(CountReceivdMessages)))
+        If errMsg <> eMailClientErrors.NoError Then MessageWindow.PostMessage(Message.Create(clientWnd, util.UWM_MA_POP_ERROR, New IntPtr(errMsg), New IntPtr(CountReceivdMessages)))
 
         Disconnect()
 
@@ -351,8 +351,8 @@ Public Class PopClient
     ''' </summary>
     Private Sub oPop_OnTransfer(ByVal sender As Object, ByVal e As nsoftware.IPWorks.PopTransferEventArgs) Handles oPop.OnTransfer
         If Me.bHeadersOnly = False AndAlso bLineByLine = True Then
-            Dim sEncoding As String = "Content-Disposition:"
-            If e.Text.Contains(sEncoding & " attachment") Or e.Text.Contains(sEncoding & "attachment") Then Me.bHasAttachments = True
+            Dim sDispositionField As String = "Content-Disposition:"
+            If e.Text.Contains(sDispositionField & " attachment") Or e.Text.Contains(sDispositionField & "attachment") Then Me.bHasAttachments = True
 
             If e.EOL = True Then
                 stream.WriteLine(e.Text)

@@ -196,7 +196,7 @@ Partial Public Class BluetoothEx
 				Case UM_CONNECTION_LOST
 
 					'stop connection ping
-					tmConPing.Change(-1, -1)
+					tmConPing.Change(System.Threading.Timeout.Infinite, System.Threading.Timeout.Infinite)
 
 					'fire an event
 					RaiseEvent OnConnectionLost()
@@ -204,7 +204,7 @@ Partial Public Class BluetoothEx
 				Case UM_DATA_AVAIL
 					' WParam carries the byte count posted by DataReceived. A count of zero raises
 					' no OnData.
-					Dim length As Integer = CType(m.WParam, IntPtr).ToInt32
+					Dim length As Integer = m.WParam.ToInt32
 					If length > 0 Then
 
 						' Copy out before the next BeginReceive, because in_buff is reused and
@@ -426,7 +426,7 @@ Partial Public Class BluetoothEx
 		Public Overrides Function Serialize() As System.Net.SocketAddress
 			Dim sa As SocketAddress = New SocketAddress(System.Net.Sockets.AddressFamily.Unspecified, saLength)
 			' Byte 0 holds the same family value that AddressFamily returns; the two must match.
-			sa.Item(0) = CType(channelOffset, Byte)
+			sa.Item(0) = 32
 			Dim j As Integer
 			For j = 0 To 7
 				sa.Item(addressOffset + j) = Me.deviceAddress(j)
@@ -445,7 +445,7 @@ Partial Public Class BluetoothEx
 
 		Public Overrides ReadOnly Property AddressFamily() As System.Net.Sockets.AddressFamily
 			Get
-				Return CType(channelOffset, System.Net.Sockets.AddressFamily)
+				Return CType(32, System.Net.Sockets.AddressFamily)
 			End Get
 		End Property
 

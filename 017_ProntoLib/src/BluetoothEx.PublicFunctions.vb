@@ -253,7 +253,7 @@ Partial Public Class BluetoothEx
 			If Prefix = SPP_ALT_PREFIX Then
 				' Alt-prefix ports are stored at an offset from the plain slots, so both kinds can
 				' use the same port number.
-				COMPortHandles(PortNumber + IOCTL_AG_OPEN_CONTROL) = h
+				COMPortHandles(PortNumber + 10) = h
 			Else
 				COMPortHandles(PortNumber) = h
 			End If
@@ -282,7 +282,7 @@ Partial Public Class BluetoothEx
 		End If
 		Dim h As IntPtr
 		If Prefix = SPP_ALT_PREFIX Then
-			h = COMPortHandles(PortNumber + IOCTL_AG_OPEN_CONTROL)
+			h = COMPortHandles(PortNumber + 10)
 		Else
 			h = COMPortHandles(PortNumber)
 		End If
@@ -318,7 +318,7 @@ Partial Public Class BluetoothEx
 			If Prefix = SPP_ALT_PREFIX Then
 				' The SDP handle uses the same slot scheme as the port handle, so
 				' DestroySerialPortService can find it.
-				BTHRegisterSerialPortService(PortName, ChannelNumber, SDPServiceHandles(PortNumber + IOCTL_AG_OPEN_CONTROL))
+				BTHRegisterSerialPortService(PortName, ChannelNumber, SDPServiceHandles(PortNumber + 10))
 			Else
 				BTHRegisterSerialPortService(PortName, ChannelNumber, SDPServiceHandles(PortNumber))
 			End If
@@ -330,7 +330,7 @@ Partial Public Class BluetoothEx
 		If Prefix = SPP_ALT_PREFIX Then
 			' The service is deregistered before its port is destroyed, so remote devices stop
 			' seeing it first.
-			BTHDeregisterService(SDPServiceHandles(PortNumber + IOCTL_AG_OPEN_CONTROL))
+			BTHDeregisterService(SDPServiceHandles(PortNumber + 10))
 		Else
 			BTHDeregisterService(SDPServiceHandles(PortNumber))
 		End If
@@ -660,7 +660,7 @@ Partial Public Class BluetoothEx
 
 		' Without the driver handle, the connect is reported as a missing service.
 		If bt_hid_drv.ToInt32() <> INVALID_HANDLE_VALUE Then
-			Dim ret As Int32 = HIDDeviceIoControl(bt_hid_drv, 1, Info.Device.Address, Marshal.SizeOf(Info.Device.Address), 0, 0, 0, 0)
+			Dim ret As Int32 = HIDDeviceIoControl(bt_hid_drv, BTHHID_IOCTL_HIDConnect, Info.Device.Address, Marshal.SizeOf(Info.Device.Address), 0, 0, 0, 0)
 			If ret = 0 Then
 				Dim E As Int32 = GetLastError()
 				PostMsg(sw.Hwnd, UM_HID_STATUS_CHANGED, HID_STATUS_CONNECT_ERROR, E)
@@ -689,7 +689,7 @@ Partial Public Class BluetoothEx
 			' Only one connect may be in flight. A second call posts an error and returns False
 			' instead of queuing more work.
 			If hid_connecting Then
-				PostMsg(sw.Hwnd, UM_HID_STATUS_CHANGED, HID_STATUS_CONNECT_ERROR, 1056)
+				PostMsg(sw.Hwnd, UM_HID_STATUS_CHANGED, HID_STATUS_CONNECT_ERROR, ERROR_SERVICE_ALREADY_RUNNING)
 			Else
 				hid_connecting = True
 				Dim Info As AsyncHIDConnectParameters
@@ -719,7 +719,7 @@ Partial Public Class BluetoothEx
 				PostMsg(sw.Hwnd, UM_HID_STATUS_CHANGED, HID_STATUS_DISCONNECT_ERROR, HID_STATUS_DISCONNECT_ERROR)
 			Else
 				If bt_hid_drv.ToInt32() <> INVALID_HANDLE_VALUE Then
-					Dim ret As Int32 = HIDDeviceIoControl(bt_hid_drv, 3, Device.Address, 8, 0, 0, 0, 0)
+					Dim ret As Int32 = HIDDeviceIoControl(bt_hid_drv, BTHHID_IOCTL_HIDDisconnect, Device.Address, 8, 0, 0, 0, 0)
 					If ret = 0 Then
 						Dim E As Int32 = GetLastError()
 						PostMsg(sw.Hwnd, UM_HID_STATUS_CHANGED, HID_STATUS_DISCONNECT_ERROR, E)

@@ -38,13 +38,13 @@ Partial Public Class BluetoothEx
                 Do
                     ' Waits with no timeout, so stopping this thread needs both UIThreadRunning
                     ' cleared and evAuthReq signalled. Otherwise it blocks here forever.
-                    WaitForSingleObject(evAuthReq, -1)
+                    WaitForSingleObject(evAuthReq, INFINITE)
                     If Not UIThreadRunning Then Exit Do
                     Dim addr As New BluetoothEx.BT_ADDR
                     ' One signal can stand for several pending requests, so this drains them all
                     ' before waiting again.
                     Do While BthGetPINRequest(addr) = 0
-                        PostMsg(sw.Hwnd, 1056, New IntPtr(addr.SAP), New IntPtr(addr.NAP))
+                        PostMsg(sw.Hwnd, UM_AUTHENTICATION_REQUEST, New IntPtr(addr.SAP), New IntPtr(addr.NAP))
                     Loop
                 Loop
                 ' Unregisters the PIN event before the handle is closed below.
@@ -89,8 +89,8 @@ Partial Public Class BluetoothEx
     ''' </summary>
     Private Shared Sub BTNotifProc()
         While True
-            Dim rv As Integer = WaitForSingleObject(BTEvMsgQ, -1)
-            If rv = 0 Then
+            Dim rv As Integer = WaitForSingleObject(BTEvMsgQ, INFINITE)
+            If rv = WAIT_OBJECT_0 Then
                 SendMsg(sw.Hwnd, UM_BT_NOTIFICATION, IntPtr.Zero, IntPtr.Zero)
             End If
         End While
@@ -227,7 +227,7 @@ Partial Public Class BluetoothEx
         Dim dwBytesReturned As Integer
         Dim rv As Boolean = False
         rv = DeviceIoControl(BTDriver, IOCTL_SERVICE_START, _
-                                    "card", IOCTL_AG_OPEN_CONTROL, _
+                                    "card", 10, _
                                           "", 0, dwBytesReturned, 0) <> 0
         Return rv
     End Function
@@ -242,7 +242,7 @@ Partial Public Class BluetoothEx
         Dim dwBytesReturned As Integer
         Dim rv As Boolean
         rv = DeviceIoControl(BTDriver, IOCTL_SERVICE_STOP, _
-                        "card", IOCTL_AG_OPEN_CONTROL, _
+                        "card", 10, _
                         "", 0, dwBytesReturned, 0) <> 0
         BTHPower(0)
 
