@@ -20,7 +20,7 @@ Partial Public Class Wifi
         Dim boSSIDActiveInAutoSearch As Boolean
         Dim enEncryptionModeNo As Wifi.ENUM_WLANENCRYPTIONMODE_TYP
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: PrepareAutomaticEncryptionModeSearch")
         End If
         Try
@@ -31,7 +31,7 @@ Partial Public Class Wifi
                 'if activate as external: only on definieren: retunr:
                 'for deactivate don't do nothing
                 'can add from external
-                If objclsWifiSettings.intWriteLog >= 2 Then
+                If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then
                     objclsLog.WriteLog("PrepareAutomaticEncryptionModeSearch:: dPara.AutomaticEncryptionModeSearch = Wifi.ENUM_DETECTMODE_TYP.DO_IT")
                 End If
                 Exit Sub
@@ -41,13 +41,13 @@ Partial Public Class Wifi
             ' counter. Only the detected type is refreshed before returning.
             If m_strAutomaticEncryptionModeSearchSSID = dPara.SSID Then
                 boSSIDActiveInAutoSearch = True
-                If objclsWifiSettings.intWriteLog >= 2 Then
+                If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then
                     objclsLog.WriteLog("PrepareAutomaticEncryptionModeSearch:: BoInUse = True")
                 End If
             End If
             m_boAutomaticEncryptionModeSearchActive = True
             m_strAutomaticEncryptionModeSearchSSID = dPara.SSID
-            If objclsWifiSettings.intWriteLog >= 2 Then
+            If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then
                 objclsLog.WriteLog("PrepareAutomaticEncryptionModeSearch:: m_strAutomaticEncryptionModeSearchSSID = " & dPara.SSID)
             End If
             m_enAutomaticEncryptionModeDetectedType = dPara.EncryptionMode
@@ -133,7 +133,7 @@ Partial Public Class Wifi
                     End If
             End Select
 
-            If objclsWifiSettings.intWriteLog >= 2 Then
+            If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then
                 For Each enEncryptionModeNo In m_queueAutomaticEncryptionMode
                     objclsLog.WriteLog("PrepareAutomaticEncryptionModeSearch:: queueAutomaticEncryptionMode : " & enEncryptionModeNo.ToString)
                 Next
@@ -142,7 +142,7 @@ Partial Public Class Wifi
             ' is empty and Dequeue throws InvalidOperationException. The empty Catch then leaves
             ' the search marked active, with the earlier current type and counter.
             m_enAutomaticEncryptionModeCurrentType = CType(m_queueAutomaticEncryptionMode.Dequeue, Wifi.ENUM_WLANENCRYPTIONMODE_TYP)
-            If objclsWifiSettings.intWriteLog >= 2 Then
+            If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then
                 objclsLog.WriteLog("PrepareAutomaticEncryptionModeSearch:: m_enAutomaticEncryptionModeCurrentType = " & m_enAutomaticEncryptionModeCurrentType.ToString)
             End If
             ' Each mode starts with the full tick budget.
@@ -151,7 +151,7 @@ Partial Public Class Wifi
         Catch exp As Exception
         End Try
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: PrepareAutomaticEncryptionModeSearch")
         End If
 
@@ -161,7 +161,7 @@ Partial Public Class Wifi
         'check possible known error:
         '-Wrong key
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: CheckPossibleInternWLANAdapterErrorWrongKey")
         End If
         Try
@@ -213,13 +213,13 @@ Partial Public Class Wifi
         Catch exp As Exception
         End Try
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: CheckPossibleInternWLANAdapterErrorWrongKey")
         End If
     End Sub
     Private Sub MB_PossibleInternWLANAdapterErrorWrongKeyDone(ByVal result As Windows.Forms.DialogResult)
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: MB_PossibleInternWLANAdapterErrorWrongKeyDone")
         End If
 
@@ -232,14 +232,14 @@ Partial Public Class Wifi
                 Me.DeactiveProfile(Me.m_strLastFoundSSID)
         End Select
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: MB_PossibleInternWLANAdapterErrorWrongKeyDone")
         End If
 
     End Sub
     Private Sub DeactiveProfile(ByVal strSSID As String)
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: DeactiveProfile")
         End If
         Try
@@ -296,24 +296,24 @@ Partial Public Class Wifi
         Catch exp As Exception
         End Try
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: DeactiveProfile")
         End If
 
     End Sub
     Private Sub UpdateStatus()
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: UpdateStatus")
         End If
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("Foregroundwindow= " & Wifi_Test.CheckForegroundWindow())
         End If
 
         Try
             ' m_intTestTick advances only at log level 2 or above.
-            If objclsWifiSettings.intWriteLog >= 2 Then
+            If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then
                 m_intTestTick += 1
                 objclsLog.WriteLog("UpdateStatus:: m_intTestTick = " & m_intTestTick.ToString & " intervall = " & Timer1.Interval.ToString)
             End If
@@ -366,7 +366,7 @@ Partial Public Class Wifi
                                     ' Example: a budget of 10 switches the mode on the 15th
                                     ' consecutive tick.
                                     If m_intAutomaticEncryptionModeSearchCounterNoAccessPointFound > objclsWifiSettings.TimerTicksAutomaticEncryptionModeSearchEachModeDetect + 4 Then
-                                        If objclsWifiSettings.intWriteLog >= 1 Then
+                                        If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.BASIC Then
                                             objclsLog.WriteLog("Status NO_ASSOCIATED_ACCESSPOINT AutomaticEncryptionModeSearchActive Change Modus")
                                         End If
                                         m_intAutomaticEncryptionModeSearchCounter = 0
@@ -420,7 +420,7 @@ Partial Public Class Wifi
                             End If
                         Else
                             m_enWLANConnectionStatus = Wifi.ENUM_WLANCONNECTIONSTATUS_TYP.CONNECTED
-                            If objclsWifiSettings.intWriteLog >= 2 Then
+                            If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then
                                 objclsLog.WriteLog("UpdateStatus:: IP = " & adapter_WirelessZeroConfigNetworkInterface.CurrentIpAddress.ToString)
                                 objclsLog.WriteLog("UpdateStatus:: InterfaceOperationalStatus = " & adapter_WirelessZeroConfigNetworkInterface.InterfaceOperationalStatus.ToString)
                                 If adapter_WirelessZeroConfigNetworkInterface.GetIPProperties().GatewayAddresses.Count = 0 Then
@@ -444,7 +444,7 @@ Partial Public Class Wifi
                                 ' PrepareAutomaticEncryptionModeSearch for the same network build
                                 ' a fresh queue.
                                 m_strAutomaticEncryptionModeSearchSSID = ""
-                                If objclsWifiSettings.intWriteLog >= 2 Then
+                                If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then
                                     objclsLog.WriteLog("UpdateStatus:: AdapterConnected ")
                                     objclsLog.WriteLog("UpdateStatus:: m_strAutomaticEncryptionModeSearchSSID = _")
                                     Try
@@ -495,7 +495,7 @@ Partial Public Class Wifi
                 ' transition, not the last tick.
                 m_enWLANConnectionPreviousStatus = strLastStatus
                 Try
-                    If objclsWifiSettings.intWriteLog >= 1 Then
+                    If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.BASIC Then
                         objclsLog.WriteLog("Status changed to = " & m_enWLANConnectionStatus.ToString)
                     End If
                 Catch ex1 As Exception
@@ -520,25 +520,25 @@ Partial Public Class Wifi
                 If CheckStatusChanged Then
                     If Me.IsActive Then
                         FormReader.SpeechOut(strStatus, False, Nothing, False)
-                        If objclsWifiSettings.intWriteLog >= 2 Then
+                        If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then
                             objclsLog.WriteLog("speak " & strStatus)
                         End If
                     End If
                     strStatus &= strChangeState
                     Me.TB_Status.Text = strStatus
-                    If objclsWifiSettings.intWriteLog >= 2 Then
+                    If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then
                         objclsLog.WriteLog("show " & strStatus)
                     End If
                 Else
                     If Me.IsActive Then
                         FormReader.SpeechOut(strChangeState, False, Nothing, False)
-                        If objclsWifiSettings.intWriteLog >= 2 Then
+                        If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then
                             objclsLog.WriteLog("speak " & strChangeState)
                         End If
                     End If
                     strStatus &= strChangeState
                     Me.TB_Status.Text = strStatus
-                    If objclsWifiSettings.intWriteLog >= 2 Then
+                    If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then
                         objclsLog.WriteLog("show " & strStatus)
                     End If
                 End If
@@ -548,12 +548,12 @@ Partial Public Class Wifi
                 ' every tick.
                 If Me.TB_Status.Text <> strStatus Then
                     Me.TB_Status.Text = strStatus
-                    If objclsWifiSettings.intWriteLog >= 2 Then
+                    If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then
                         objclsLog.WriteLog("show " & strStatus)
                     End If
                     If Me.TB_Status.Focused AndAlso Me.IsActive Then
                         FormReader.SpeechOut(strStatus, False, Nothing, False)
-                        If objclsWifiSettings.intWriteLog >= 2 Then
+                        If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then
                             objclsLog.WriteLog("speak " & strStatus)
                         End If
                     End If
@@ -567,7 +567,7 @@ Partial Public Class Wifi
                 Dim strTextOut As String
                 strTextOut = strings.txt_Speak_AutomaticEncryptionModeSearch_ModeNotFound.Replace("_NW_", APName)
                 FormReader.SpeechOut(strTextOut, False, Nothing, False)
-                If objclsWifiSettings.intWriteLog >= 2 Then
+                If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then
                     objclsLog.WriteLog("speak " & strTextOut)
                 End If
             End If
@@ -579,7 +579,7 @@ Partial Public Class Wifi
                         ' CheckStatusChanged limits the system message to one per status change.
                         If CheckStatusChanged AndAlso frmFind.m_IsActive = False Then
                             strSystemMessage = strings.Msg_SystemMessage_WLAN_Application & " " & strSystemMessage
-                            If objclsWifiSettings.intWriteLog >= 2 Then
+                            If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then
                                 objclsLog.WriteLog("UpdateStatus:: boBackgroundStatusChangeAsSystemMsg = True" & strSystemMessage)
                             End If
                             Pronto.StandardDialogs.MsgBox.ShowMessage(strSystemMessage, Pronto.StandardDialogs.MsgBox.enMessageType.WinWarning)
@@ -591,7 +591,7 @@ Partial Public Class Wifi
         Catch exp As Exception
         End Try
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: UpdateStatus")
         End If
 

@@ -22,7 +22,7 @@ Partial Public Class Wifi
         ' Level 3 logs function entry and exit, level 2 adds the list dumps, and level 1 logs the
         ' preferred-list steps. The handlers read these settings through the shared obj, which
         ' must be set before any event fires.
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: BT_Details_Click")
         End If
 
@@ -130,14 +130,14 @@ Partial Public Class Wifi
         End If
         TB_Status.Focus()
         frmDetails.Show()
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: BT_Details_Click")
         End If
     End Sub
 
 
     Private Sub OnEvent_frmDetailsEvent_Done() Handles frmDetails.Event_Done
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: OnEvent_frmDetailsEvent_Done")
         End If
 
@@ -146,7 +146,7 @@ Partial Public Class Wifi
         BringToFront()
         UpdateNWList()
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: OnEvent_frmDetailsEvent_Done")
         End If
 
@@ -154,7 +154,7 @@ Partial Public Class Wifi
 
     Private Sub LB_NWDefinitions_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LB_NWDefinitions.SelectedIndexChanged
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: LB_NWDefinitions_SelectedIndexChanged")
         End If
 
@@ -164,7 +164,7 @@ Partial Public Class Wifi
             UpdateBTVisibility()
         End If
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: LB_NWDefinitions_SelectedIndexChanged")
         End If
 
@@ -172,14 +172,14 @@ Partial Public Class Wifi
 
     Private Sub BT_New_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BT_New.Click
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: BT_New_Click")
         End If
 
         LB_NWDefinitions.Focus()
         frmParam.Show(Edit_NWDef.enCallType.Wifi_New, Nothing, False)
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: BT_New_Click")
         End If
 
@@ -187,7 +187,7 @@ Partial Public Class Wifi
 
     Private Sub BT_Edit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BT_Edit.Click
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: BT_Edit_Click")
         End If
 
@@ -196,14 +196,14 @@ Partial Public Class Wifi
         ' throw here.
         frmParam.Show(Edit_NWDef.enCallType.Wifi_Edit, NWdefs(iNWdefs), False)
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: BT_Edit_Click")
         End If
 
     End Sub
 
     Private Sub OnEvent_frmParamEvent_Done() Handles frmParam.Event_Done
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: OnEvent_frmParamEvent_Done")
         End If
 
@@ -212,14 +212,14 @@ Partial Public Class Wifi
         BringToFront()
         UpdateNWList()
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: OnEvent_frmParamEvent_Done")
         End If
 
     End Sub
 
     Private Sub BT_Deactivate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BT_Deactivate.Click
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: BT_Deactivate_Click")
         End If
 
@@ -251,14 +251,14 @@ Partial Public Class Wifi
         WriteToXML()
         LB_NWDefinitions.Focus()
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: BT_Deactivate_Click")
         End If
 
     End Sub
 
     Private Sub BT_Activate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BT_Activate.Click
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: BT_Activate_Click")
         End If
 
@@ -274,7 +274,7 @@ Partial Public Class Wifi
         WriteToXML()
         LB_NWDefinitions.Focus()
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: BT_Activate_Click")
         End If
 
@@ -282,7 +282,7 @@ Partial Public Class Wifi
 
 
     Private Sub BT_Delete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BT_Delete.Click
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: BT_Delete_Click")
         End If
 
@@ -295,7 +295,7 @@ Partial Public Class Wifi
         WriteToXML()
         LB_NWDefinitions.Focus()
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: BT_Delete_Click")
         End If
 
@@ -303,13 +303,13 @@ Partial Public Class Wifi
 
     Private Sub BT_OK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BT_OK.Click
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: BT_OK_Click")
         End If
 
         Hide()
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: BT_OK_Click")
         End If
 
@@ -324,7 +324,7 @@ Partial Public Class Wifi
 
 
     Friend Sub UpdateAdapter()
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: UpdateAdapter")
         End If
 
@@ -392,13 +392,13 @@ Partial Public Class Wifi
 
         Catch ex As Exception
         End Try
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: UpdateAdapter")
         End If
 
     End Sub
     Public Sub ClearPrefferredList()
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: ClearPrefferredList")
         End If
 
@@ -419,7 +419,7 @@ Partial Public Class Wifi
         Catch ex As Exception
         End Try
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: ClearPrefferredList")
         End If
 
@@ -429,7 +429,7 @@ Partial Public Class Wifi
 
     Public Sub UpdatePreferredList(ByVal boIsSwitchOn As Boolean)
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: UpdatePreferredList")
         End If
 
@@ -442,7 +442,7 @@ Partial Public Class Wifi
         ' Without an adapter the method returns before any logging, and NWPref stays as it was.
         If adapter_WirelessZeroConfigNetworkInterface Is Nothing Then Exit Sub ' nothing to do without adapter
 
-        If objclsWifiSettings.intWriteLog >= 1 Then objclsLog.WriteLog("UpdatePreferredList: BEGIN ")
+        If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.BASIC Then objclsLog.WriteLog("UpdatePreferredList: BEGIN ")
 
         Dim DefaultAP As clsNetworkDefinition
         Dim Change As Boolean = False
@@ -483,7 +483,7 @@ Partial Public Class Wifi
             For Each ap In adapter_WirelessZeroConfigNetworkInterface.PreferredAccessPoints
 
                 Try
-                    If objclsWifiSettings.intWriteLog >= 1 Then objclsLog.WriteLog("UpdatePreferredList: RemovePreferredNetwork  AP Name = " & ap.Name)
+                    If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.BASIC Then objclsLog.WriteLog("UpdatePreferredList: RemovePreferredNetwork  AP Name = " & ap.Name)
                     adapter_WirelessZeroConfigNetworkInterface.RemovePreferredNetwork(ap.Name)
 
                 Catch ex As Exception
@@ -498,7 +498,7 @@ Partial Public Class Wifi
 
 
                 Try
-                    If objclsWifiSettings.intWriteLog >= 1 Then objclsLog.WriteLog("UpdatePreferredList: not working RemovePreferredNetwork  AP Name = " & ap.Name)
+                    If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.BASIC Then objclsLog.WriteLog("UpdatePreferredList: not working RemovePreferredNetwork  AP Name = " & ap.Name)
                 Catch ex As Exception
 
                 End Try
@@ -516,7 +516,7 @@ Partial Public Class Wifi
 
                 Threading.Thread.Sleep(objclsWifiSettings.SleepingOnWLANStartAfterRemovePreferredNetworksInMilliSeconds)
 
-                If objclsWifiSettings.intWriteLog >= 1 Then objclsLog.WriteLog("UpdatePreferredList: done SleepingOnWLANStartAfterRemovePreferredNetworksInMilliSeconds = " & objclsWifiSettings.SleepingOnWLANStartAfterRemovePreferredNetworksInMilliSeconds.ToString)
+                If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.BASIC Then objclsLog.WriteLog("UpdatePreferredList: done SleepingOnWLANStartAfterRemovePreferredNetworksInMilliSeconds = " & objclsWifiSettings.SleepingOnWLANStartAfterRemovePreferredNetworksInMilliSeconds.ToString)
             End If
 
             ' Reset before the walk so PrepareAutomaticEncryptionModeSearch runs for each active
@@ -553,7 +553,7 @@ Partial Public Class Wifi
                     Try
                         ' The key is logged only as "***" or empty. The XXX__ markers show exactly
                         ' where the SSID starts and ends, including any spaces.
-                        If objclsWifiSettings.intWriteLog >= 1 Then objclsLog.WriteLog("UpdatePreferredList: AddPreferredNetwork PARAM : SSID = XXX__" & DefaultAP.SSID & "__XXX InfrastructureMode = " & DefaultAP.boInfrastructureMode.ToString & " Key = " & If(String.IsNullOrEmpty(strWepKey), "", "***") & " Authentication = " & DefaultAP.Authentication.ToString & " Encryption = " & DefaultAP.Encr.ToString & " 8021x = " & DefaultAP.EAAPParameters.Enable8021x.ToString & " EAP Type = " & DefaultAP.EAAPParameters.EapType.ToString)
+                        If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.BASIC Then objclsLog.WriteLog("UpdatePreferredList: AddPreferredNetwork PARAM : SSID = XXX__" & DefaultAP.SSID & "__XXX InfrastructureMode = " & DefaultAP.boInfrastructureMode.ToString & " Key = " & If(String.IsNullOrEmpty(strWepKey), "", "***") & " Authentication = " & DefaultAP.Authentication.ToString & " Encryption = " & DefaultAP.Encr.ToString & " 8021x = " & DefaultAP.EAAPParameters.Enable8021x.ToString & " EAP Type = " & DefaultAP.EAAPParameters.EapType.ToString)
                     Catch ex As Exception
                     End Try
                     Try
@@ -565,7 +565,7 @@ Partial Public Class Wifi
                     End Try
                     Try
                         If Not boAdded Then
-                            If objclsWifiSettings.intWriteLog >= 1 Then objclsLog.WriteLog("UpdatePreferredList: AddPreferredNetwork error ")
+                            If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.BASIC Then objclsLog.WriteLog("UpdatePreferredList: AddPreferredNetwork error ")
                         End If
                     Catch ex As Exception
                     End Try
@@ -594,12 +594,12 @@ Partial Public Class Wifi
         End If
 
         Try
-            If objclsWifiSettings.intWriteLog >= 2 Then
+            If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then
                 objclsLog.WriteLog("UpdatePreferredList: NWdefs List Start: ")
                 counter = 1
                 For Each nwDef As clsNetworkDefinition In NWdefs
                     Try
-                        If objclsWifiSettings.intWriteLog >= 2 Then objclsLog.WriteLog(counter.ToString & " " & nwDef.SSID)
+                        If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then objclsLog.WriteLog(counter.ToString & " " & nwDef.SSID)
                     Catch ex As Exception
                     End Try
                     counter += 1
@@ -608,7 +608,7 @@ Partial Public Class Wifi
                 counter = 1
                 For Each prefDef As clsNetworkDefinition In NWPref
                     Try
-                        If objclsWifiSettings.intWriteLog >= 2 Then objclsLog.WriteLog(counter.ToString & " " & prefDef.SSID)
+                        If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then objclsLog.WriteLog(counter.ToString & " " & prefDef.SSID)
                     Catch ex As Exception
                     End Try
                     counter += 1
@@ -621,9 +621,9 @@ Partial Public Class Wifi
             UpdateNWList()
         End If
 
-        If objclsWifiSettings.intWriteLog >= 1 Then objclsLog.WriteLog("UpdatePreferredList: END ")
+        If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.BASIC Then objclsLog.WriteLog("UpdatePreferredList: END ")
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: UpdatePreferredList")
         End If
 

@@ -10,12 +10,12 @@ Partial Public Class Wifi
 
 #Region "Pinging Router"
     Private Sub PingRouterSend()
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***Start function: PingRouterSend")
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("Foregroundwindow= " & Wifi_Test.CheckForegroundWindow())
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then objclsLog.WriteLog(objclsLog.LogMemory)
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***Start function: PingRouterSend")
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("Foregroundwindow= " & Wifi_Test.CheckForegroundWindow())
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then objclsLog.WriteLog(objclsLog.LogMemory)
         Dim strLogLastError As String
         ' The last error is read only when it will be logged.
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             strLogLastError = objclsLog.LogGetLastError
             If strLogLastError.Length > 0 Then objclsLog.WriteLog(strLogLastError)
         End If
@@ -28,7 +28,7 @@ Partial Public Class Wifi
                 Try
 
                     m_objPingReply = m_objPingRouter.Send(objIf_GatewayIPAddressInformation.Address, m_bytePingBuffer, m_iPingTimeout, m_objPingOptions)
-                    If objclsWifiSettings.intWriteLog >= 2 Then
+                    If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then
                         ' A failure while building this log line is ignored, instead of being
                         ' logged as a ping exception.
                         Try
@@ -38,18 +38,18 @@ Partial Public Class Wifi
                     End If
 
                 Catch ex As Exception
-                    If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("PingRouterSend::Exception " & ex.ToString)
+                    If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("PingRouterSend::Exception " & ex.ToString)
                 End Try
             Next
         Catch ex As Exception
         End Try
 
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***End function: PingRouterSend")
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***End function: PingRouterSend")
     End Sub
 #End Region
 
     Private Sub UpdateNWList()
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***Start function: UpdateNWList")
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***Start function: UpdateNWList")
         ' The flag stays set while the list is rebound and the selection is restored, and is
         ' cleared before the buttons are updated.
         FlagInitNWList = True
@@ -70,18 +70,18 @@ Partial Public Class Wifi
         End Try
         FlagInitNWList = False
         UpdateBTVisibility()
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***End function: UpdateNWList")
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***End function: UpdateNWList")
     End Sub
 
 #Region "UpdateList_AutomaticEncryptionModeSearchSettingFoundFor"
     Private Sub UpdateList_AutomaticEncryptionModeSearchSettingFoundFor(ByVal strAutomaticEncryptionModeSearchSSIDPara As String)
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***Start function: UpdateList_AutomaticEncryptionModeSearchSettingFoundFor")
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***Start function: UpdateList_AutomaticEncryptionModeSearchSettingFoundFor")
         Try
             For Each objNetwork As clsNetworkDefinition In NWdefs
                 If objNetwork.SSID = strAutomaticEncryptionModeSearchSSIDPara Then
                     If objNetwork.AutomaticEncryptionModeSearch = ENUM_DETECTMODE_TYP.DO_IT Then
                         objNetwork.AutomaticEncryptionModeSearch = ENUM_DETECTMODE_TYP.DONE
-                        If Wifi.obj.objclsWifiSettings.intWriteLog >= 2 Then Wifi.obj.objclsLog.WriteLog("UpdateList_AutomaticEncryptionModeSearchSettingFoundFor:: AutomaticEncryptionModeSearch = ENUM_DETECTMODE_TYP.DONE")
+                        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then Wifi.obj.objclsLog.WriteLog("UpdateList_AutomaticEncryptionModeSearchSettingFoundFor:: AutomaticEncryptionModeSearch = ENUM_DETECTMODE_TYP.DONE")
 
                         ' The mode that was being tried when the network was found becomes the
                         ' saved setting.
@@ -101,13 +101,13 @@ Partial Public Class Wifi
             Next
         Catch ex As Exception
         End Try
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***End function: UpdateList_AutomaticEncryptionModeSearchSettingFoundFor")
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***End function: UpdateList_AutomaticEncryptionModeSearchSettingFoundFor")
     End Sub
 #End Region
 
 #Region "UpdateList_AutomaticEncryptionModeSearchChangeSettingFor"
     Private Sub UpdateList_AutomaticEncryptionModeSearchChangeSettingFor(ByVal strAutomaticEncryptionModeSearchSSIDPara As String)
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***Start function: UpdateList_AutomaticEncryptionModeSearchChangeSettingFor")
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***Start function: UpdateList_AutomaticEncryptionModeSearchChangeSettingFor")
         Try
             Dim boFound As Boolean = False
             For Each objNetwork As clsNetworkDefinition In NWdefs
@@ -121,12 +121,12 @@ Partial Public Class Wifi
                             m_boSpeak_AutomaticEncryptionModeSearch_ModeNotFound = True
 
                             objNetwork.AutomaticEncryptionModeSearch = ENUM_DETECTMODE_TYP.DONE
-                            If Wifi.obj.objclsWifiSettings.intWriteLog >= 2 Then Wifi.obj.objclsLog.WriteLog("UpdateList_AutomaticEncryptionModeSearchChangeSettingFor:: AutomaticEncryptionModeSearch = ENUM_DETECTMODE_TYP.DONE")
+                            If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then Wifi.obj.objclsLog.WriteLog("UpdateList_AutomaticEncryptionModeSearchChangeSettingFor:: AutomaticEncryptionModeSearch = ENUM_DETECTMODE_TYP.DONE")
 
                             objNetwork.activeProfile = False
                             m_enAutomaticEncryptionModeCurrentType = m_enAutomaticEncryptionModeDetectedType
                             m_strAutomaticEncryptionModeSearchSSID = ""
-                            If Wifi.obj.objclsWifiSettings.intWriteLog >= 2 Then Wifi.obj.objclsLog.WriteLog("UpdateList_AutomaticEncryptionModeSearchChangeSettingFor:: m_strAutomaticEncryptionModeSearchSSID = _")
+                            If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then Wifi.obj.objclsLog.WriteLog("UpdateList_AutomaticEncryptionModeSearchChangeSettingFor:: m_strAutomaticEncryptionModeSearchSSID = _")
                             boFound = True
                             UpdateNWList()
                             WriteToXML()
@@ -150,14 +150,14 @@ Partial Public Class Wifi
             Next
         Catch ex As Exception
         End Try
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***End function: UpdateList_AutomaticEncryptionModeSearchChangeSettingFor")
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***End function: UpdateList_AutomaticEncryptionModeSearchChangeSettingFor")
     End Sub
 #End Region
 
 #Region "Get_WLANEncrytionMode"
 
     Private Sub Get_WLANEncrytionMode(ByVal encMode As ENUM_WLANENCRYPTIONMODE_TYP, ByVal nwPara As clsNetworkDefinition)
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***Start function: Get_WLANEncrytionMode")
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***Start function: Get_WLANEncrytionMode")
         Try
             ' Each case fills in the full set of radio settings for one mode. The mixed WPA/WPA2
             ' mode is stored with WPA-PSK authentication and TKIP, the same as plain WPA-PSK. Any
@@ -207,13 +207,13 @@ Partial Public Class Wifi
 
         Catch ex As Exception
         End Try
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***End function: Get_WLANEncrytionMode")
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***End function: Get_WLANEncrytionMode")
     End Sub
 
 #End Region 'Get_WLANEncrytionMode
 
     Private Sub UpdateBTVisibility()
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***Start function: UpdateBTVisibility")
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***Start function: UpdateBTVisibility")
         ' Any index outside NWdefs, including 0 on an empty list, counts as no selection, and only
         ' New stays available.
         If iNWdefs < 0 Or iNWdefs >= NWdefs.Count Then
@@ -236,7 +236,7 @@ Partial Public Class Wifi
             BT_Delete.Enabled = True
             BT_New.Enabled = True
         End If
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***End function: UpdateBTVisibility")
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***End function: UpdateBTVisibility")
     End Sub
 
 #Region "Shared functions"
@@ -259,7 +259,7 @@ Partial Public Class Wifi
     End Property
 
     Private Function IsInternalWLANAdapterWirelessZeroConfigNetworkInterface(ByVal objINetworkInterfacePara As INetworkInterface) As Wifi.ENUM_PRONTO_IS_INTERN_WLAN_ADAPTER_TYP
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***Start function: IsInternalWLANAdapterWirelessZeroConfigNetworkInterface")
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***Start function: IsInternalWLANAdapterWirelessZeroConfigNetworkInterface")
         Try
             ' The name is checked first, so a differently named adapter is not internal whatever
             ' its type. A matching name without the zero-config type, or any exception, is
@@ -281,7 +281,7 @@ Partial Public Class Wifi
     End Function
 
     Private Function IsInternalWLANAdapter(ByVal objINetworkInterfacePara As INetworkInterface) As Boolean
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***Start function: IsInternalWLANAdapter")
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***Start function: IsInternalWLANAdapter")
         Try
             ' These are the same tests as IsInternalWLANAdapterWirelessZeroConfigNetworkInterface,
             ' reduced to a Boolean. The error case and any exception both give False.
@@ -304,30 +304,30 @@ Partial Public Class Wifi
     End Function
 
     Private Function IsAccessPointFound() As Boolean
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***Start function: IsAccessPointFound")
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***Start function: IsAccessPointFound")
         Dim FlagAPFound As Boolean
         Dim iCount As Integer = 0
 
         ' The checks run in order: adapter present, a usable signal, an associated access point,
         ' and that access point being an active profile. Any failure returns False.
         If adapter_WirelessZeroConfigNetworkInterface Is Nothing Then
-            If objclsWifiSettings.intWriteLog >= 2 Then objclsLog.WriteLog("IsAccessPointFound:: adapter_WirelessZeroConfigNetworkInterface Is Nothing")
-            If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***End function: IsAccessPointFound")
+            If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then objclsLog.WriteLog("IsAccessPointFound:: adapter_WirelessZeroConfigNetworkInterface Is Nothing")
+            If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***End function: IsAccessPointFound")
             Return False
         Else
-            If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("adapter_WirelessZeroConfigNetworkInterface not nothing")
+            If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("adapter_WirelessZeroConfigNetworkInterface not nothing")
         End If
 
         Dim SignalStrength As OpenNETCF.Net.NetworkInformation.StrengthType = adapter_WirelessZeroConfigNetworkInterface.SignalStrength.Strength
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("SignalStrength=" & SignalStrength.ToString)
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("SignalStrength=" & SignalStrength.ToString)
         If SignalStrength = OpenNETCF.Net.NetworkInformation.StrengthType.NoSignal Then
-            If objclsWifiSettings.intWriteLog >= 2 Then
+            If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then
                 objclsLog.WriteLog("IsAccessPointFound:: adapter_WirelessZeroConfigNetworkInterface.SignalStrength.Strength = OpenNETCF.Net.NetworkInformation.StrengthType.NoSignal")
                 If adapter_WirelessZeroConfigNetworkInterface.AssociatedAccessPoint IsNot Nothing Then objclsLog.WriteLog("IsAccessPointFound:: AssociatedAccessPoint with no signal = " & adapter_WirelessZeroConfigNetworkInterface.AssociatedAccessPoint)
             End If
         End If
         If SignalStrength = OpenNETCF.Net.NetworkInformation.StrengthType.NotAWirelessAdapter Then
-            If objclsWifiSettings.intWriteLog >= 2 Then
+            If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then
                 objclsLog.WriteLog("IsAccessPointFound:: adapter_WirelessZeroConfigNetworkInterface.SignalStrength.Strength = OpenNETCF.Net.NetworkInformation.StrengthType.NotAWirelessAdapter")
                 If adapter_WirelessZeroConfigNetworkInterface.AssociatedAccessPoint IsNot Nothing Then objclsLog.WriteLog("IsAccessPointFound:: AssociatedAccessPoint with NotAWirelessAdapter = " & adapter_WirelessZeroConfigNetworkInterface.AssociatedAccessPoint)
             End If
@@ -335,27 +335,27 @@ Partial Public Class Wifi
         ' NoSignal and NotAWirelessAdapter are logged separately above, but both end the check
         ' here.
         If SignalStrength = OpenNETCF.Net.NetworkInformation.StrengthType.NoSignal Or SignalStrength = OpenNETCF.Net.NetworkInformation.StrengthType.NotAWirelessAdapter Then
-            If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***End function: IsAccessPointFound")
+            If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***End function: IsAccessPointFound")
             Return False
         End If
 
         If adapter_WirelessZeroConfigNetworkInterface.AssociatedAccessPoint Is Nothing Then
-            If objclsWifiSettings.intWriteLog >= 2 Then objclsLog.WriteLog("IsAccessPointFound:: AssociatedAccessPoint Is Nothing")
-            If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***End function: IsAccessPointFound")
+            If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then objclsLog.WriteLog("IsAccessPointFound:: AssociatedAccessPoint Is Nothing")
+            If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***End function: IsAccessPointFound")
             Return False
         Else
-            If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("adapter_WirelessZeroConfigNetworkInterface.AssociatedAccessPoint Is not Nothing")
+            If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("adapter_WirelessZeroConfigNetworkInterface.AssociatedAccessPoint Is not Nothing")
         End If
 
 
         If Not IsAccessPointDefined(adapter_WirelessZeroConfigNetworkInterface.AssociatedAccessPoint) Then
-            If objclsWifiSettings.intWriteLog >= 2 Then objclsLog.WriteLog("IsAccessPointFound:: IsAccessPointDefined(adapter_WirelessZeroConfigNetworkInterface.AssociatedAccessPoint = False)")
+            If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then objclsLog.WriteLog("IsAccessPointFound:: IsAccessPointDefined(adapter_WirelessZeroConfigNetworkInterface.AssociatedAccessPoint = False)")
             Return False
         End If
 
         iCount = 1
         iCount = 2
-        If objclsWifiSettings.intWriteLog >= 2 Then objclsLog.WriteLog("IsAccessPointFound:: ok")
+        If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then objclsLog.WriteLog("IsAccessPointFound:: ok")
 
         ' Past this point the associated access point is an active profile. The remaining steps
         ' run only while a new connection is pending, and they return False only when the
@@ -389,12 +389,12 @@ Partial Public Class Wifi
             Next
         End If
 
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***End function: IsAccessPointFound")
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***End function: IsAccessPointFound")
         Return True
     End Function
 
     Private Function CheckValidMacAddress() As Boolean
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***Start function: CheckValidMacAddress")
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***Start function: CheckValidMacAddress")
 
         ' Without a pending new connection this always succeeds. With one, it fails only when the
         ' associated access point is not an active profile. Finding a nearby entry with that name
@@ -430,7 +430,7 @@ Partial Public Class Wifi
     End Function
 
     Private Function IsAdapterConnected() As Boolean
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***Start function: IsAdapterConnected")
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***Start function: IsAdapterConnected")
         If adapter_WirelessZeroConfigNetworkInterface.CurrentIpAddress.ToString = "0.0.0.0" Then
             Return False
         End If
@@ -439,7 +439,7 @@ Partial Public Class Wifi
     End Function
 
     Private Function IsAdapterConnectedWithGateway() As Boolean
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***Start function: IsAdapterConnectedWithGateway")
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***Start function: IsAdapterConnectedWithGateway")
         Try
             ' No gateway means not connected. An error while reading the gateways is counted as
             ' connected.
@@ -452,7 +452,7 @@ Partial Public Class Wifi
     End Function
 
     Private Function IsAccessPointDefined(ByVal APNamePara As String) As Boolean
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***Start function: IsAccessPointDefined")
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***Start function: IsAccessPointDefined")
         For Each myAP As clsNetworkDefinition In NWdefs
             'For AP to be found, it needs to be activated in the setup
             If (myAP.SSID = APNamePara) And myAP.activeProfile = True Then
@@ -468,7 +468,7 @@ Partial Public Class Wifi
     ''' Example: bytes 00 1A 2B 3C 4D 5E 6F give "00-1A-2B-3C-4D-5E"; an empty array gives "".
     ''' </summary>
     Private Function MacString(ByVal mac() As Byte) As String
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***Start function: MacString")
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***Start function: MacString")
         Dim sresult As String = ""
         Dim scurr As String
         Dim i As Integer = 0
@@ -487,13 +487,13 @@ Partial Public Class Wifi
             End If
             i += 1
         Next
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***End function: MacString")
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***End function: MacString")
         Return sresult
     End Function
 
     Private Function AssociatedAccessPoint() As AccessPoint
 
-        If Wifi.obj.objclsWifiSettings.intWriteLog >= 3 Then Wifi.obj.objclsLog.WriteLog("***Start function: AssociatedAccessPoint")
+        If Wifi.obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then Wifi.obj.objclsLog.WriteLog("***Start function: AssociatedAccessPoint")
         ' IsAccessPointFound may clear FlagConnectNew and set APName as a side effect. Nothing is
         ' returned when its checks fail or when the associated name is not among the nearby access
         ' points.

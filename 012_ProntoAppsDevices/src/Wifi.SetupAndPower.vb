@@ -196,19 +196,19 @@ Partial Public Class Wifi
             ' The log-level files are checked from lowest to highest. When several exist the last
             ' match wins, so Basic plus All gives level 3.
             If System.IO.File.Exists(Pronto.Strings.Pathes.User() & "\Wifi_Log_Level_Basic.xml") Then
-                objclsWifiSettings.intWriteLog = 1
+                objclsWifiSettings.intWriteLog = ENUM_LOGLEVEL_TYP.BASIC
             End If
         Catch ex As Exception
         End Try
         Try
             If System.IO.File.Exists(Pronto.Strings.Pathes.User() & "\Wifi_Log_Level_CaseExt.xml") Then
-                objclsWifiSettings.intWriteLog = 2
+                objclsWifiSettings.intWriteLog = ENUM_LOGLEVEL_TYP.CASE_EXT
             End If
         Catch ex As Exception
         End Try
         Try
             If System.IO.File.Exists(Pronto.Strings.Pathes.User() & "\Wifi_Log_Level_All.xml") Then
-                objclsWifiSettings.intWriteLog = 3
+                objclsWifiSettings.intWriteLog = ENUM_LOGLEVEL_TYP.ALL
             End If
         Catch ex As Exception
         End Try
@@ -216,7 +216,7 @@ Partial Public Class Wifi
         Try
             ' Logging starts only when one of the level files was found or the settings already
             ' held a level of 1 or more.
-            If objclsWifiSettings.intWriteLog >= 1 Then
+            If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.BASIC Then
                 objclsLog.StartLog()
             End If
         Catch ex As Exception
@@ -226,7 +226,7 @@ Partial Public Class Wifi
     '   Show MyInstance
     '************************************************
     Public Sub ShowMe()
-        If objclsWifiSettings.intWriteLog >= 3 Then
+        If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             objclsLog.WriteLog("***Start function: ShowMe")
         End If
         If Not Me.Visible Then
@@ -257,36 +257,36 @@ Partial Public Class Wifi
         Else
             Me.TB_Status.Focus()
         End If
-        If objclsWifiSettings.intWriteLog >= 3 Then
+        If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             objclsLog.WriteLog("***End function: ShowMe")
         End If
     End Sub
 
     Private Sub Wifi_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
-        If objclsWifiSettings.intWriteLog >= 3 Then
+        If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             objclsLog.WriteLog("***Start function: Wifi_Activated")
         End If
         Me.IsActive = True
-        If objclsWifiSettings.intWriteLog >= 2 Then
+        If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then
             objclsLog.WriteLog("Wifi_Activated:: IsActive = True")
         End If
-        If objclsWifiSettings.intWriteLog >= 3 Then
+        If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             objclsLog.WriteLog("***End function: Wifi_Activated")
         End If
     End Sub
 
     Private Sub Wifi_Deactivated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Deactivate
-        If objclsWifiSettings.intWriteLog >= 3 Then
+        If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             objclsLog.WriteLog("***Start function: Wifi_Deactivated")
         End If
         Me.IsActive = False
-        If objclsWifiSettings.intWriteLog >= 2 Then
+        If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.CASE_EXT Then
             objclsLog.WriteLog("Wifi_Deactivated:: IsActive = False")
         End If
         ' The counter starts one tick short of TimerTicksStatusUpdateDialogNotActive. With a
         ' setting of 5 it starts at 4.
         m_intStatusUpdateDialogNotActiveTimerTicksCounter = objclsWifiSettings.TimerTicksStatusUpdateDialogNotActive - 1
-        If objclsWifiSettings.intWriteLog >= 3 Then
+        If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             objclsLog.WriteLog("***End function: Wifi_Deactivated")
         End If
     End Sub
@@ -296,7 +296,7 @@ Partial Public Class Wifi
     ''' success flag are shared, so a second call replaces the first call's callback.
     ''' </summary>
     Friend Shared Sub SwitchWLANChip(ByVal SwitchON As Boolean, ByVal Callback As SwitchWLANChip_Ready)
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: SwitchWLANChip")
         End If
         SwitchWLANChip_Callback = Callback
@@ -315,7 +315,7 @@ Partial Public Class Wifi
             Call Pronto.StandardDialogs.StatusBox.Show(TXT, TXT, New Pronto.StandardDialogs.StatusBox.fnDoWork(AddressOf MyStopWLANChip), 1, Nothing, Nothing, 500, 0, 500)
         End If
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: SwitchWLANChip")
         End If
     End Sub
@@ -325,16 +325,16 @@ Partial Public Class Wifi
     ''' reset at the end.
     ''' </summary>
     Private Shared Sub MyStartWLANChip(ByVal objCookie As Object)
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: MyStartWLANChip")
         End If
         obj.IsSwitchOnOrOff = True
         Try
-            If obj.objclsWifiSettings.intWriteLog >= 3 Then
+            If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
                 obj.objclsLog.WriteLog("Before ProntoLib.WLAN.Power = True")
             End If
             ProntoLib.WLAN.Power = True
-            If obj.objclsWifiSettings.intWriteLog >= 3 Then
+            If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
                 obj.objclsLog.WriteLog("Berhinr ProntoLib.WLAN.Power = True")
             End If
 
@@ -350,7 +350,7 @@ Partial Public Class Wifi
         End Try
 
         obj.IsSwitchOnOrOff = False
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: MyStartWLANChip")
         End If
     End Sub
@@ -360,16 +360,16 @@ Partial Public Class Wifi
     ''' IsSwitchOnOrOff is always reset.
     ''' </summary>
     Private Shared Sub MyStopWLANChip(ByVal objCookie As Object)
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: MyStopWLANChip")
         End If
         obj.IsSwitchOnOrOff = True
         Try
-            If obj.objclsWifiSettings.intWriteLog >= 3 Then
+            If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
                 obj.objclsLog.WriteLog("Before ProntoLib.WLAN.Power = False")
             End If
             ProntoLib.WLAN.Power = False
-            If obj.objclsWifiSettings.intWriteLog >= 3 Then
+            If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
                 obj.objclsLog.WriteLog("Behind ProntoLib.WLAN.Power = False")
             End If
 
@@ -379,13 +379,13 @@ Partial Public Class Wifi
         Catch ex As Exception
         End Try
         obj.IsSwitchOnOrOff = False
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: MyStopWLANChip")
         End If
     End Sub
 
     Private Shared Sub SwitchWLANCHip_MsgBoxCallback(ByVal result As System.Windows.Forms.DialogResult)
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: SwitchWLANCHip_MsgBoxCallback")
         End If
         Try
@@ -395,31 +395,31 @@ Partial Public Class Wifi
         Catch ex As Exception
 
         End Try
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: SwitchWLANCHip_MsgBoxCallback")
         End If
     End Sub
 
     Private Sub StatusBox_Callback(ByVal success As Boolean)
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: StatusBox_Callback")
         End If
         Me.Hide()
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: StatusBox_Callback")
         End If
     End Sub
 
     Private Sub CB_NotifyBackgroundStatusChangesAsSystemMsg_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_NotifyBackgroundStatusChangesAsSystemMsg.CheckStateChanged
         Try
-            If obj.objclsWifiSettings.intWriteLog >= 3 Then
+            If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
                 obj.objclsLog.WriteLog("***Start function: CB_NotifyBackgroundStatusChangesAsSystemMsg_CheckStateChanged")
             End If
             Me.objclsWifiSettings.boBackgroundStatusChangeAsSystemMsg = Me.CB_NotifyBackgroundStatusChangesAsSystemMsg.Checked
             Pronto.FormReader.WriteUserData(Me.objclsWifiSettings, Wifi.XML_USERDEFS, Wifi.XML_USERDEFS_SECTION_SETTINGS)
         Catch ex As Exception
         End Try
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: CB_NotifyBackgroundStatusChangesAsSystemMsg_CheckStateChanged")
         End If
     End Sub
@@ -427,7 +427,7 @@ Partial Public Class Wifi
     ' Check / set wireless status
     '************************************************
     Private Sub CB_Power_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_Power.CheckStateChanged
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: CB_Power_CheckStateChanged")
         End If
         ' Changes made while FlagInitPower is True only mirror the adapter state and must not
@@ -448,7 +448,7 @@ Partial Public Class Wifi
                 ' Sleeps for three seconds on the UI thread while the busy beep plays.
                 Thread.Sleep(3000)
                 Pronto.Audio.BusyBeep_Stop(False)
-                If objclsWifiSettings.intWriteLog >= 1 Then
+                If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.BASIC Then
                     objclsLog.WriteLog("CB_Power_CheckStateChanged:  Switch On End")
                 End If
             Else
@@ -456,7 +456,7 @@ Partial Public Class Wifi
                 Dim boRemovePreferredNetworkExecuted As Boolean = False
                 Try
                     If Not adapter_WirelessZeroConfigNetworkInterface Is Nothing Then
-                        If objclsWifiSettings.intWriteLog >= 1 Then
+                        If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.BASIC Then
                             objclsLog.WriteLog("CB_Power_CheckStateChanged: Before WLAN Switch Off RemovePreferredNetwork Start")
                         End If
                         ' Every preferred network is removed before the radio goes off. Each
@@ -467,7 +467,7 @@ Partial Public Class Wifi
                                 ' still triggers the wait below.
                                 boRemovePreferredNetworkExecuted = True
                                 Try
-                                    If objclsWifiSettings.intWriteLog >= 1 Then
+                                    If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.BASIC Then
                                         objclsLog.WriteLog("CB_Power_CheckStateChanged: Before WLAN Switch Off RemovePreferredNetwork AP Name = " & objAccessPoint.Name)
                                     End If
                                 Catch ex As Exception
@@ -476,7 +476,7 @@ Partial Public Class Wifi
                             Catch ex As Exception
                             End Try
                         Next
-                        If objclsWifiSettings.intWriteLog >= 1 Then
+                        If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.BASIC Then
                             objclsLog.WriteLog("CB_Power_CheckStateChanged: Before WLAN Switch Off RemovePreferredNetwork End")
                         End If
                     End If
@@ -492,12 +492,12 @@ Partial Public Class Wifi
                 SwitchWLANChip(False, New SwitchWLANChip_Ready(AddressOf StatusBox_Callback))
                 Thread.Sleep(1000)
                 Pronto.Audio.BusyBeep_Stop(False)
-                If objclsWifiSettings.intWriteLog >= 1 Then
+                If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.BASIC Then
                     objclsLog.WriteLog("CB_Power_CheckStateChanged:  Switch Off End")
                 End If
             End If
         End If
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: CB_Power_CheckStateChanged")
         End If
     End Sub
@@ -505,7 +505,7 @@ Partial Public Class Wifi
     ' Convert the sigal strengh into readable text.
     '************************************************
     Public Function GetShowString_SignalStrength(ByVal SignalStrengthPara As StrengthType) As String
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: GetShowString_SignalStrength")
         End If
         Try

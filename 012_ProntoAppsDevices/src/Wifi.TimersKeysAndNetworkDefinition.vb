@@ -14,7 +14,7 @@ Partial Public Class Wifi
     Inherits System.Windows.Forms.Form
 
     Private Sub OnTimer1()
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: OnTimer1")
         End If
 
@@ -90,14 +90,14 @@ Partial Public Class Wifi
         Catch ex As Exception
         End Try
         Timer1.Enabled = True
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: OnTimer1")
         End If
     End Sub
 
     'Test if Card is initialized but no radio button is active
     Private Sub TimerPollUnusedWLAN_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles TimerPollUnusedWLAN.Tick
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: TimerPollUnusedWLAN_Tick")
         End If
 
@@ -129,12 +129,12 @@ Partial Public Class Wifi
 
         Catch ex As Exception
         End Try
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: TimerPollUnusedWLAN_Tick")
         End If
     End Sub
     Private Sub MB_UnusedWLAN(ByVal result As System.Windows.Forms.DialogResult)
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: MB_UnusedWLAN")
         End If
 
@@ -147,22 +147,22 @@ Partial Public Class Wifi
                     m_boUnusedWLANProcessSwitchWLANChip = False
                     ' The check box is cleared so that it matches the power state set next.
                     CB_Power.Checked = False
-                    If obj.objclsWifiSettings.intWriteLog >= 3 Then
+                    If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
                         obj.objclsLog.WriteLog("Before ProntoLib.WLAN.Power = False")
                     End If
                     ProntoLib.WLAN.Power = False
-                    If obj.objclsWifiSettings.intWriteLog >= 3 Then
+                    If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
                         obj.objclsLog.WriteLog("Behind ProntoLib.WLAN.Power = False")
                     End If
             End Select
         Catch ex As Exception
         End Try
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: MB_UnusedWLAN")
         End If
     End Sub
     Private Sub TimerPollUnusedWLANEnabled(ByVal boEnabled As Boolean)
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: TimerPollUnusedWLANEnabled")
         End If
 
@@ -178,7 +178,7 @@ Partial Public Class Wifi
             End If
         Catch ex As Exception
         End Try
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: TimerPollUnusedWLANEnabled")
         End If
     End Sub
@@ -203,20 +203,20 @@ Partial Public Class Wifi
     End Function
 
     Private Sub AppManager_On_MenuItemClick(ByVal mi As System.Windows.Forms.MenuItem) Handles AppManager.On_MenuItemClick
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: AppManager_On_MenuItemClick")
         End If
 
         ShowMe()
 
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: AppManager_On_MenuItemClick")
         End If
     End Sub
 
 
     Private Sub AppManager_On_Suspending() Handles AppManager.On_Suspending
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: AppManager_On_Suspending")
         End If
 
@@ -233,7 +233,7 @@ Partial Public Class Wifi
                         boEntryRemoved = True
                         adapter_WirelessZeroConfigNetworkInterface.RemovePreferredNetwork(ap.Name)
 
-                        If objclsWifiSettings.intWriteLog >= 1 Then
+                        If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.BASIC Then
                             objclsLog.WriteLog("AppManager_On_Suspending: RemovePreferredNetwork  AP Name = " & ap.Name)
                         End If
                     Catch ex As Exception
@@ -242,7 +242,7 @@ Partial Public Class Wifi
                 Next
                 adapter_WirelessZeroConfigNetworkInterface.Refresh()
             Else
-                If objclsWifiSettings.intWriteLog >= 1 Then
+                If objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.BASIC Then
                     objclsLog.WriteLog("AppManager_On_Suspending: No adapter_WirelessZeroConfigNetworkInterface")
                 End If
             End If
@@ -256,12 +256,12 @@ Partial Public Class Wifi
             TimerPingEnable(False)
         Catch ex As Exception
         End Try
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: AppManager_On_Suspending")
         End If
     End Sub
     Private Sub UnableAutoPowerOff()
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***Start function: UnableAutoPowerOff")
         End If
 
@@ -270,7 +270,7 @@ Partial Public Class Wifi
         Catch ex As Exception
 
         End Try
-        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
             obj.objclsLog.WriteLog("***End function: UnableAutoPowerOff")
         End If
     End Sub
@@ -361,7 +361,7 @@ Partial Public Class Wifi
     Private Sub FormReader_ON_DeviceKey(ByVal ctrl As Pronto.FormReader.clsControl, ByVal KeyPara As Pronto.Keyboard.clsDeviceKeys, ByRef Consumed As Boolean) Handles FormReader.ON_DeviceKey
         Select Case KeyPara.DeviceKeyString()
             Case "D3"
-                If obj.objclsWifiSettings.intWriteLog >= 3 Then
+                If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
                     obj.objclsLog.WriteLog("***FormReader_ON_DeviceKey D3 pressed")
                 End If
 
@@ -376,9 +376,9 @@ Partial Public Class Wifi
             Dim strKey As String = ie.DeviceKeyString.ToString()
             Select Case strKey
                 Case "W3"
-                    If obj.objclsWifiSettings.intWriteLog >= 3 Then
+                    If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
                         obj.objclsLog.WriteLog("***APPManager_On_GlobalKeys W3 pressed, ForegroundWindow" & Wifi_Test.CheckForegroundWindow)
-                        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+                        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
                             Dim sTemp As String = objclsLog.LogGetLastError
                             If sTemp.Length > 0 Then
                                 objclsLog.WriteLog(sTemp)
@@ -388,9 +388,9 @@ Partial Public Class Wifi
                     End If
 
                 Case "W4"
-                    If obj.objclsWifiSettings.intWriteLog >= 3 Then
+                    If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
                         obj.objclsLog.WriteLog("***APPManager_On_GlobalKeys W2 pressed, ForegroundWindow" & Wifi_Test.CheckForegroundWindow)
-                        If obj.objclsWifiSettings.intWriteLog >= 3 Then
+                        If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
                             Dim sTemp As String = objclsLog.LogGetLastError
                             If sTemp.Length > 0 Then
                                 objclsLog.WriteLog(sTemp)
