@@ -300,6 +300,10 @@ Partial Public Class clsAppTFBrailleDisp
                             If m_intWriteLog > 0 Then
                                 LogBrailleDisplayWrite("StartAll::objRemoteBraille.Start USB, CONN Exception")
                             End If
+                            MI_StartHID.Checked = False
+                            Add2List(ex.Message)
+                            Add2List("Error in Start")
+                            Return
                         End Try
                         If m_intWriteLog > 0 Then
                             LogBrailleDisplayWrite("StartAll::objRemoteBraille.Start USB, CONN End")
@@ -314,13 +318,19 @@ Partial Public Class clsAppTFBrailleDisp
                             If m_intWriteLog > 0 Then
                                 LogBrailleDisplayWrite("StartAll::objRemoteBraille.Start  CONN Exception")
                             End If
+                            MI_StartBluetooth.Checked = False
+                            MI_StartSerial.Checked = False
+                            MI_StartActiveSync.Checked = False
+                            Add2List(ex.Message)
+                            Add2List("Error in Start")
+                            Return
                         End Try
                         If m_intWriteLog > 0 Then
                             LogBrailleDisplayWrite("StartAll::objRemoteBraille.Start  CONN End")
                         End If
                     End If
-                    ' Reached even when Start threw, because each call above catches its own
-                    ' exception. The outer Catch only sees errors from the logging and Select
+                    ' Reached only when Start succeeded, because a failed Start returns from its
+                    ' own Catch. The outer Catch only sees errors from the logging and Select
                     ' code.
                     Call Set_RemoteShowing(True)
                     '
@@ -348,7 +358,7 @@ Partial Public Class clsAppTFBrailleDisp
                 End Try
                 '
                 MI_Stop.Checked = False
-                ' m_Started is set even if Start or Resumee failed, so StopAll must still be used
+                ' m_Started is set even if Resumee failed, so StopAll must still be used
                 ' to clear it.
                 m_Started = True
                 Call Set_ActiveStatus(True)
