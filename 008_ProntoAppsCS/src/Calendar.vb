@@ -47,6 +47,7 @@ Public Class Calendar
         Public DeleteApp As String = "Delete appointment?"
         Public DeleteSeries As String = "Delete series?"
         Public AppDeleted As String = "Appointment deleted."
+        Public Err_AppCouldNotBeDeleted As String = "Appointment could not be deleted."
         Public NoFurtherItemFound As String = "no further item found!"
         Public Sp_Calendar As String = "calendar"
         Public MB_AppointmentCouldNotBeSaved As String = "Appointment could not be saved."
@@ -743,10 +744,13 @@ checkY:
         Select Case result
             Case DialogResult.Yes
                 Try
-                    ' Deletes ShownMyApp as it is when the answer arrives. If delApp throws, the
-                    ' deleted message is skipped and only the shown data is spoken.
-                    mCalendar.delApp(ShownMyApp, False)
-                    speak(strings.AppDeleted)
+                    ' Deletes ShownMyApp as it is when the answer arrives. If delApp fails, the
+                    ' deleted message is skipped and a failure message is spoken instead.
+                    If mCalendar.delApp(ShownMyApp, False) Then
+                        speak(strings.AppDeleted)
+                    Else
+                        speak(strings.Err_AppCouldNotBeDeleted)
+                    End If
                 Catch ex As Exception
                 End Try
             Case Else
@@ -798,8 +802,11 @@ checkY:
         Else
             ' ThisElement deletes only the occurrence. Any other non-cancel result deletes the
             ' whole series.
-            mCalendar.delApp(Obj, result = DeleteElementOrSeries.DlgResult.ThisElement)
-            speak(strings.AppDeleted)
+            If mCalendar.delApp(Obj, result = DeleteElementOrSeries.DlgResult.ThisElement) Then
+                speak(strings.AppDeleted)
+            Else
+                speak(strings.Err_AppCouldNotBeDeleted)
+            End If
         End If
 
         show_act_appointment()

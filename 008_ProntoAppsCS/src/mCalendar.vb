@@ -60,9 +60,9 @@ Public Module mCalendar
     ''' <summary>
     ''' With ThisItem, a recurring appointment loses only the occurrence at OccStart; otherwise the
     ''' whole item is deleted. The ID is read before Delete for the cache update. If anything fails,
-    ''' the view stays as it was.
+    ''' the view stays as it was and False is returned.
     ''' </summary>
-    Public Sub delApp(ByVal myapp As MyApp, ByVal ThisItem As Boolean)
+    Public Function delApp(ByVal myapp As MyApp, ByVal ThisItem As Boolean) As Boolean
         Dim id As ItemId
         Dim a As Appointment
 
@@ -79,7 +79,7 @@ Public Module mCalendar
             SortedApps.ON_AppDeleted(id)
 
         Catch
-            Exit Sub
+            Return False
         End Try
 
 
@@ -101,7 +101,8 @@ Public Module mCalendar
             ShownMyApp = myapp
         End If
 
-    End Sub
+        Return True
+    End Function
 
     ''' <summary>
     ''' The shown appointment is passed as reference, so an appointment at the same start time with
