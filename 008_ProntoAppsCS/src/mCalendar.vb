@@ -72,11 +72,11 @@ Public Module mCalendar
             If myapp.IsRecurring AndAlso (ThisItem) Then
                 a = myapp.app.RecurrencePattern.GetOccurrence(myapp.OccStart)
                 a.Delete()
+                SortedApps.ON_AppChanged(GetApp(id))
             Else
                 myapp.app.Delete()
+                SortedApps.ON_AppDeleted(id)
             End If
-
-            SortedApps.ON_AppDeleted(id)
 
         Catch
             Return False
