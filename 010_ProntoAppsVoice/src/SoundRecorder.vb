@@ -223,9 +223,9 @@ Public Class SoundRecorder
         If is_playing_num <> 0 Then
             ' Released without deletion, so a later StartAud can resume this entry through its
             ' paused flag.
-            ifc.released(is_playing_num, False)
             Dim d As SrData = get_data(is_playing_num)
             If d IsNot Nothing Then d.paused = True
+            ifc.released(is_playing_num, False)
         End If
     End Sub
 
