@@ -67,6 +67,7 @@ Public Class MailClient
             Case UWM_MA_STARTED
                 If currentOperation IsNot Nothing Then currentOperation.bProcessingInMA = True
             Case UWM_MA_EXITED
+                If oDirectMUA IsNot Nothing Then oDirectMUA.Dispose()
                 oDirectMUA = Nothing
                 If currentOperation IsNot Nothing Then
                     currentOperation.bProcessingInMA = False
