@@ -36,7 +36,7 @@ Public Class clsListOfMessagesLeftOnServer
         Dim Settings As clsListOfMessagesLeftOnServer
         Dim fs As IO.Stream = Nothing
         Try
-            fs = IO.File.Open(fileNameWithPath, IO.FileMode.Open, IO.FileAccess.ReadWrite)
+            fs = IO.File.Open(fileNameWithPath, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
         Catch ex As IO.IOException
             If Not fs Is Nothing Then fs.Close()
             Return Nothing
