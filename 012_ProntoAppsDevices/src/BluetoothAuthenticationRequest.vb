@@ -35,12 +35,14 @@ Public Class BluetoothAuthenticationRequest
 
     Private Sub MyNew()
 
-        ' Any failure here is swallowed. If it happens before AddHandler, pairing requests never
+        ' Any failure here is swallowed. The handler is attached first, so pairing requests still
         ' show this dialog.
         Try
 
             ' Istanzio i miei strings
             Me.str = New BluetoothAuthenticationRequest_Strings
+            'add handler for the pairing request event
+            AddHandler BluetoothEx.OnPairingRequest, AddressOf Me.OnPairingRequest
             'Inizializzo il FormReader che mi serve per la gestione della lettura automatica dei titoli
             FormReader = New Pronto.FormReader(Me, False)
 
@@ -54,9 +56,6 @@ Public Class BluetoothAuthenticationRequest
                 .SetCancelButton(Me.RefuseButton)
 
             End With
-
-            'add handler for the pairing request event
-            AddHandler BluetoothEx.OnPairingRequest, AddressOf Me.OnPairingRequest
 
             'set PINTextBox to non-literary context to improve password management and security
             Me.PINTextBox.NonLiteraryContext = True
@@ -181,7 +180,7 @@ Public Class BluetoothAuthenticationRequest
 
                     ' plus-i-speech
                     testo = Me.LabelInfo.Text & " " & testo
-                    content = Me.LabelInfo.Text & " " & testo
+                    content = testo
                     label = Nothing
 
                 End If
