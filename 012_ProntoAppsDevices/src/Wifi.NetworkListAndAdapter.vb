@@ -349,8 +349,8 @@ Partial Public Class Wifi
                     If Not NetworkInterface Is Nothing Then
                         ' The first pass accepts only an internal adapter that is already a
                         ' WirelessZeroConfigNetworkInterface. If the internal adapter is seen in
-                        ' another form, the second pass re-enumerates up to five times with no
-                        ' delay in between.
+                        ' another form, the second pass re-enumerates up to five times, waiting
+                        ' 200 ms before each.
                         Dim ENUM_PRONTO_IS_INTERN_WLAN_ADAPTER As ENUM_PRONTO_IS_INTERN_WLAN_ADAPTER_TYP = IsInternalWLANAdapterWirelessZeroConfigNetworkInterface(NetworkInterface)
                         If ENUM_PRONTO_IS_INTERN_WLAN_ADAPTER = ENUM_PRONTO_IS_INTERN_WLAN_ADAPTER_TYP.INTERNWLANADAPTER Then
                             ' The cast needs the interface to be a
@@ -370,6 +370,7 @@ Partial Public Class Wifi
 
             If bFoundWirelessZeroConfigNetworkInterface Then
                 For i As Integer = 0 To 4
+                    Threading.Thread.Sleep(200)
                     bGetAllNetworkInterfaces_faild = False
                     Try
                         tmpNetworkInterfaces = NetworkInterface.GetAllNetworkInterfaces
