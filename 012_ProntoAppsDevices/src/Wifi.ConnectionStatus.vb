@@ -13,6 +13,9 @@ Imports ProntoAppsMainFunc.Pronto.Main
 Partial Public Class Wifi
     Inherits System.Windows.Forms.Form
 
+    ' SSID named in the open wrong-key dialog.
+    Private m_strWrongKeyDialogSSID As String = ""
+
 
     Private Sub PrepareAutomaticEncryptionModeSearch(ByRef dPara As clsNetworkDefinition)
 
@@ -197,6 +200,7 @@ Partial Public Class Wifi
                     For Each nwDef In Me.NWdefs
                         If nwDef.SSID = Me.m_strLastFoundSSID Then
                             If nwDef.activeProfile Then
+                                m_strWrongKeyDialogSSID = m_strLastFoundSSID
                                 Pronto.StandardDialogs.MsgBox.Show(strings.Msg_PossibleInternWLANAdapterErrorWrongKey.Replace("_NW_", m_strLastFoundSSID), _
                                                                    Pronto.StandardDialogs.MsgBox.enButtons.YesNo, _
                                                                    Pronto.StandardDialogs.MsgBox.enDefaultBt.Button1, _
@@ -224,12 +228,12 @@ Partial Public Class Wifi
         End If
 
 
-        ' The SSID is read when the answer arrives, not when the dialog opened, and UpdateStatus
-        ' may have replaced m_strLastFoundSSID in between. Only Yes changes anything.
+        ' The SSID is the one recorded when the dialog opened, so a later change of
+        ' m_strLastFoundSSID by UpdateStatus does not matter. Only Yes changes anything.
         Select Case result
             Case Windows.Forms.DialogResult.Yes
                 'delete activeprofile
-                Me.DeactiveProfile(Me.m_strLastFoundSSID)
+                Me.DeactiveProfile(Me.m_strWrongKeyDialogSSID)
         End Select
 
         If obj.objclsWifiSettings.intWriteLog >= ENUM_LOGLEVEL_TYP.ALL Then
