@@ -62,7 +62,7 @@ Public Class Wifi_Test
     Private Sub BT_SETSSCR0_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BT_SETSSCR0.Click
         Try
 
-            ' Empty or non-hex text throws here. The Catch drops it, so nothing is written and the
+            ' Empty or non-hex text throws here. The Catch reports it, so nothing is written and the
             ' registry is not saved.
             Dim intNewSSCR0Value As Integer = CInt("&H" & TB_NewSSCR0Value.Text)
 
@@ -81,6 +81,7 @@ Public Class Wifi_Test
             pronto_obj.SaveRegistry()
 
         Catch ex As Exception
+            Pronto.StandardDialogs.MsgBox.Show(ex.Message)
         End Try
 
     End Sub
@@ -127,6 +128,7 @@ Public Class Wifi_Test
             pronto_obj.SaveRegistry()
 
         Catch ex As Exception
+            Pronto.StandardDialogs.MsgBox.Show(ex.Message)
         End Try
     End Sub
 
@@ -262,12 +264,13 @@ Private Shared Function LocalAlloc(ByVal uFlags As Integer, _
 
     ''' <summary>
     ''' EnumWindows visits top-level windows and keeps those of ParentHandle's process. Results are
-    ''' appended to strChildWindows without clearing, so repeated calls accumulate.
+    ''' collected in strChildWindows, which each call clears first.
     ''' </summary>
     Public Shared Sub GetChildWindows(ByVal ParentHandle As IntPtr)
         '   Make it happen
 
         Try
+            strChildWindows = ""
             Dim ep As New EnumWindowProcess(AddressOf MyEnumWindowProc)
             Dim WindowPtr As IntPtr = Marshal.GetFunctionPointerForDelegate(ep)
             Try
