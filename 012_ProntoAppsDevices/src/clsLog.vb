@@ -224,6 +224,7 @@ Public Class clsLog
    Public Shared boChildWindowsDone As Boolean = False
    Public Shared Sub GetChildWindows(ByVal ParentHandle As IntPtr)
       Try
+         strChildWindows = ""
          Dim Callback As clsLog.EnumWindowProcess = New EnumWindowProcess(AddressOf MyEnumWindowProc)
          Dim CallbackPtr As IntPtr = Marshal.GetFunctionPointerForDelegate(Callback)
          Dim dwThreadID As Integer
