@@ -262,6 +262,11 @@ Public Class frmActiveSync
             ManageShowStartBluetoothActiveSyncInsteadOFStopBluetoothActiveSyncButton()
 
         Catch ex As Exception
+            Try
+                MsgBox.Show(ex.Message, MsgBox.enButtons.OK, MsgBox.enDefaultBt.None, Nothing)
+                ManageShowStartBluetoothActiveSyncInsteadOFStopBluetoothActiveSyncButton()
+            Catch
+            End Try
         End Try
     End Sub
 
