@@ -84,7 +84,7 @@ Public Class frmAddBluetoothDevice
             Dim strBTAddress As String
             Dim EndPoint As BluetoothEx.BT_ADDR
 
-            If LB_BTDevicesInRange.SelectedIndex < 0 Then
+            If LB_BTDevicesInRange.SelectedIndex < 0 OrElse Not TypeOf LB_BTDevicesInRange.SelectedItem Is BluetoothEx.BluetoothDevice Then
                 strBTAddress = ""
             Else
                 EndPoint = CType(LB_BTDevicesInRange.SelectedItem, BluetoothEx.BluetoothDevice).Address
