@@ -144,7 +144,7 @@ Public Class frmBluetoothConnectionsRunning
         Try
             If LB_RunningBluetoothDevices.Items.Count = 0 Then GetSelectedBTDeviceAddrAndName = "" : Exit Function
             If LB_RunningBluetoothDevices.SelectedIndex < 0 Then GetSelectedBTDeviceAddrAndName = "" : Exit Function
-            If CType(LB_RunningBluetoothDevices.SelectedItem, clsRunningBluetoothDeviceDisplay).UserName.Length > 0 Then
+            If Len(CType(LB_RunningBluetoothDevices.SelectedItem, clsRunningBluetoothDeviceDisplay).UserName) > 0 Then
                 strName = CType(LB_RunningBluetoothDevices.SelectedItem, clsRunningBluetoothDeviceDisplay).UserName
             Else
                 strName = CType(LB_RunningBluetoothDevices.SelectedItem, clsRunningBluetoothDeviceDisplay).Name
