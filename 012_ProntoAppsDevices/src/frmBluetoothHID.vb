@@ -314,7 +314,8 @@ Public Class frmBluetoothHID
 				Try
 					BluetoothEx.HIDConnect(BlueToothDeviceHIDDevice, True, True)
 				Catch exBTHIDConnect As Exception
-
+					TB_Info.Text = exBTHIDConnect.Message
+					Exit Sub
 				End Try
 
 			Else
@@ -327,7 +328,7 @@ Public Class frmBluetoothHID
 			' Remembers the chosen device as soon as a connect is attempted, not only on OK.
 			SaveShownSetting()
 
-			' This runs even when HIDConnect threw, because that exception is swallowed.
+			' This runs only when HIDConnect did not throw.
 			' ShowMe recomputes the flag from ConnectedDevices.
 			IsBTHIDRunning = True
 
