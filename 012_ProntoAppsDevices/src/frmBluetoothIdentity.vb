@@ -78,7 +78,7 @@ Public Class frmBluetoothIdentity
             Me.Hide()
 
         Catch ex As Exception
-
+            Pronto.StandardDialogs.MsgBox.Show(ex.Message, StandardDialogs.MsgBox.enButtons.OK, , AddressOf MB_SetIdentityDone)
         End Try
     End Sub
 
