@@ -326,6 +326,7 @@ Public Class frmBluetoothPAN
   End Sub
   Private Sub OnDisconnect(ByVal boIsSuspending As Boolean)
     Try
+      Me.IsGoingToSuspend = boIsSuspending
       Try
         ProntoLib.BluetoothEx.DisconnectPAN(ProntoLib.BluetoothEx.PANDevice)
         ' This blocks the UI thread for 300 ms after the disconnect request.
@@ -662,6 +663,7 @@ Public Class frmBluetoothPAN
   End Sub
   Private Sub OnWakeUp() Handles m_AppManager.On_WakeUp
     m_intRequestSuspendCounter = 0
+    Me.IsGoingToSuspend = False
   End Sub
 
 #End Region
