@@ -192,12 +192,12 @@ Public Class frmBluetoothSettings
                     Settings.BluetoothScanVisibility = ENUM_SCANMASK_TYP.INQUIRYSCAN_PAGESCAN
             End Select
 
-            ' Saved before applying. If the write throws, SetScanMask is skipped.
-            Pronto.FormReader.WriteUserData(Settings, "BLUETOOTHDEVICESMANAGER.XML", "")
-
+            ' Applied before saving. If the write throws, the mask is still applied and the error is shown.
             SetScanMask()
-        Catch ex As Exception
 
+            Pronto.FormReader.WriteUserData(Settings, "BLUETOOTHDEVICESMANAGER.XML", "")
+        Catch ex As Exception
+            Pronto.StandardDialogs.MsgBox.Show(ex.Message)
         End Try
     End Sub
 
