@@ -155,6 +155,7 @@ Public Class frmUSBModus
             End If
 
         Catch objException As Exception
+            Pronto.StandardDialogs.MsgBox.Show(objException.Message)
         End Try
 
     End Sub
@@ -192,11 +193,12 @@ Public Class frmUSBModus
         Try
             Dim regKey As RegistryKey
             ' If the key is missing, OpenSubKey returns Nothing. SetValue then throws, the error
-            ' is caught, and no default is saved.
+            ' is passed on to the caller, and no default is saved.
             regKey = Registry.LocalMachine.OpenSubKey("Drivers\USB\FunctionDrivers", True)
             regKey.SetValue("DefaultClientDriver", strModus)
             regKey.Close()
         Catch objException As Exception
+            Throw
         End Try
     End Sub
 
