@@ -686,7 +686,7 @@ Imports Pronto.Applications.Connection
         With Me.oEmailClientStrings
 
             ' Check whether at least an account has been defined
-            If lstFrom.Items.Count < 1 Then
+            If lstFrom.Items.Count < 1 OrElse Not TypeOf lstFrom.Items(0) Is Email.Tools.Account Then
                 sValidationMessage = oEmailClientStrings.msg_NoAccountsDefined
                 bError = True
             ElseIf Not IsValidEmailLine(txtTo.Text) Then
