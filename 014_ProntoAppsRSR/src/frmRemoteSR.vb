@@ -257,6 +257,10 @@ Public Class frmRemoteSR
             formSettings.Dispose()
         End If
 
+        If Not formConnectionSettings Is Nothing Then
+            formConnectionSettings.Dispose()
+        End If
+
     End Sub
 
     ''' <summary>
