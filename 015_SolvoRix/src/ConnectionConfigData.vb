@@ -236,7 +236,7 @@ Public Class ConnectionConfigData
             SetProfileClass(settProfile, structConnectionProfilePara)
             FormReader.WriteUserData(settProfile, "PhoneConnectionConfig.XML", GetProfileSectionName(structConnectionProfilePara.intProfileNr))
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 #End Region

@@ -54,6 +54,7 @@ Public Class frmConnectionConfig
     Public txt_ChannelChoice_Manual As String = "manual"
 
     Public txt_Unregistered_Bluetooth_Device As String = "unregistered Bluetooth device"
+    Public txt_ProfileNotSaved As String = "error profile not saved"
   End Class
   Private str As PhoneConnectionConfig_Strings
 
@@ -703,7 +704,13 @@ Public Class frmConnectionConfig
   ''' </summary>
   Private Sub On_OK()
     GetFormComponentsData()
-    objConnectionConfigData.WriteConnectionProfile(structConnectinProfileShown)
+    Try
+      objConnectionConfigData.WriteConnectionProfile(structConnectinProfileShown)
+    Catch ex As Exception
+      ' A failed write keeps the form and its edits open.
+      Pronto.StandardDialogs.MsgBox.Show(str.txt_ProfileNotSaved)
+      Exit Sub
+    End Try
     Me.Hide()
   End Sub
 
@@ -725,7 +732,11 @@ Public Class frmConnectionConfig
     ResetValues()
     SetFormComponentsData()
     GetFormComponentsData()
-    objConnectionConfigData.WriteConnectionProfile(structConnectinProfileShown)
+    Try
+      objConnectionConfigData.WriteConnectionProfile(structConnectinProfileShown)
+    Catch ex As Exception
+      Pronto.StandardDialogs.MsgBox.Show(str.txt_ProfileNotSaved)
+    End Try
   End Sub
 
   ''' <summary>
