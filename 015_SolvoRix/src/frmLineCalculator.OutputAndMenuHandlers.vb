@@ -258,7 +258,7 @@ Partial Public Class frmLineCalculator
                         SetCalculatorLine(strLineEndWithoutBlanks)
                         boMakeLineCalculatorTextBoxSelection = True
                         If strMark.Length > 0 Then
-                            intPos = strLineEndWithoutBlanks.IndexOf(strMark)
+                            intPos = strLineEndWithoutBlanks.LastIndexOf(strMark)
                             If intPos >= 0 Then
                                 intStartPositionLineCalculatorTextBoxSelection = intPos + 1
                             End If
@@ -288,7 +288,7 @@ Partial Public Class frmLineCalculator
                     SetCalculatorLine(strLineEndWithoutBlanks)
                     boMakeLineCalculatorTextBoxSelection = True
                     If strMark.Length > 0 Then
-                        intPos = strLineEndWithoutBlanks.IndexOf(strMark)
+                        intPos = strLineEndWithoutBlanks.LastIndexOf(strMark)
                         If intPos >= 0 Then
                             intStartPositionLineCalculatorTextBoxSelection = intPos + 1
                         End If
