@@ -395,14 +395,16 @@ Public Class frmRASManager
     End Sub
 
     Private Sub BT_OK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BT_OK.Click
+        Dim strSelectedName As String
         Try
-            ' Listeners run before the form hides. The form is hidden, not closed, so it can be
-            ' shown again.
-            RaiseEvent Event_Done(True, CStr(LB_RASConnectionNames.SelectedItem))
+            strSelectedName = CStr(LB_RASConnectionNames.SelectedItem)
         Catch obEx As Exception
             ' If reading the selection fails, OK still reports success, with an empty name.
-            RaiseEvent Event_Done(True, "")
+            strSelectedName = ""
         End Try
+        ' Listeners run before the form hides. The form is hidden, not closed, so it can be
+        ' shown again.
+        RaiseEvent Event_Done(True, strSelectedName)
         Me.Hide()
     End Sub
 
