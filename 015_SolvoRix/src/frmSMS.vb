@@ -420,20 +420,26 @@ Public Class frmSMS
 
         Try
 
-            Dim strSMSIndexSel As String
+            Dim strSMSIndexSel As String = ""
 
             ' Takes the selected storage index before the deleted entry is removed, so the same
             ' message can be reselected afterwards.
-            strSMSIndexSel = objvsclsSMS.SMSList(Me.SMSPhoneNoListBox.SelectedIndex).StorageIndex
+            Try
+                strSMSIndexSel = objvsclsSMS.SMSList(Me.SMSPhoneNoListBox.SelectedIndex).StorageIndex
+            Catch ex As Exception
+
+            End Try
 
             objvsclsSMS.DleteSMS(strSMSIndex)
 
             FillPhoneList()
 
-            Dim intIndex As Integer = objvsclsSMS.GetIndexFromSMSIndex(strSMSIndexSel)
+            If strSMSIndexSel.Length <> 0 Then
+                Dim intIndex As Integer = objvsclsSMS.GetIndexFromSMSIndex(strSMSIndexSel)
 
-            If intIndex > 0 Then
-                Me.SMSPhoneNoListBox.SelectedIndex = intIndex
+                If intIndex > 0 Then
+                    Me.SMSPhoneNoListBox.SelectedIndex = intIndex
+                End If
             End If
 
         Catch ex As Exception
