@@ -101,16 +101,15 @@ Partial Public Class BluetoothEx
             Return BTAudioDevice
         End Get
         Set(ByVal value As BluetoothDevice)
+            ' A zero return throws before BTAudioDevice is set or the entry is written.
+            If value IsNot Nothing AndAlso BTHRegisterAudioDevice(value.Address) = 0 Then
+                Throw New Exception("Could not register the audio device")
+            End If
             BTAudioDevice = value
             If BTAudioDevice Is Nothing Then
                 UserConfig.WriteConfigInfo("audio", "dev", "ADDR")
             Else
                 UserConfig.WriteConfigInfo("audio", "dev", "ADDR" & BTAudioDevice.Address.ToString())
-                ' A zero return throws. By then BTAudioDevice is already set and the entry already
-                ' written, but this setter has not saved the file.
-                If BTHRegisterAudioDevice(BTAudioDevice.Address) = 0 Then
-                    Throw New Exception("Could not register the audio device")
-                End If
             End If
             UserConfig.SaveConfigInfo()
         End Set
