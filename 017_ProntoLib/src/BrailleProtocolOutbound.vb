@@ -74,8 +74,8 @@ Public MustInherit Class BrailleProtocolOutbound
     End Sub
 
     ''' <summary>
-    ''' Declared as Integer, so tick counts past 2^31 ms read as negative before being widened to
+    ''' Declared as UInteger, so tick counts past 2^31 ms stay positive when widened to
     ''' Long.
     ''' </summary>
-    Private Declare Function GetTickCount Lib "coredll" () As Integer
+    Private Declare Function GetTickCount Lib "coredll" () As UInteger
 End Class
