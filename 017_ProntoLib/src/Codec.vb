@@ -74,6 +74,8 @@ Public Class Codec
         R = CDHReadBit(Register, Bit, V)
         If R = 0 Then
 
+            Throw New System.IO.IOException("Codec register bit read failed.")
+
         End If
         ' V starts at 0, so any nonzero bit value converts to True.
         Return V
