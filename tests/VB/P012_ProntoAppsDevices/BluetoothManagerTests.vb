@@ -148,4 +148,19 @@ Public Class BluetoothManagerTests
         Next
     End Sub
 
+    ''' <summary>The request's device box, focused when the dialog opens, is read after the info text, said once.</summary>
+    <Fact>
+    Public Sub PairingRequestIsReadWithItsInfoOnce()
+        Paired("Phone")
+        Dim phone As BluetoothEx.BluetoothDevice = Peer("Phone")
+        Ui.TakeOutput()
+        Ui.Run(Sub() CType(GetType(BluetoothEx).GetField("OnPairingRequestEvent", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), [Delegate]).DynamicInvoke(phone))
+        Dim r As BluetoothAuthenticationRequest = Dev.Shown(Of BluetoothAuthenticationRequest)()
+        Dim said As String = Ui.TakeOutput()
+        Assert.Contains("speech: Bluetooth request Phone", said)
+        Assert.DoesNotContain("Bluetooth request Bluetooth request", said)
+        Dev.Click(r, "RefuseButton")
+        Assert.True(Ui.WaitFor(Function() Not r.Visible))
+    End Sub
+
 End Class
