@@ -111,6 +111,27 @@ Public Class InterfaceScreensTests
         End Try
     End Sub
 
+    ''' <summary>Without the registry key for the default client driver, the user is told that it was not
+    ''' written.</summary>
+    <Fact>
+    Public Sub UsbModeDefaultThatCannotBeWrittenIsReported()
+        Dim key As String = "Drivers\USB\FunctionDrivers"
+        Ui.Run(Sub() Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(key, False))
+        Pronto.FormReader.WriteUserData("USBMODUS.XML", "", "MakeUSBModusToDefaultOnChange", "1")
+        Dim u As frmUSBModus = Ui.Run(Function() New frmUSBModus())
+        Try
+            Ui.Run(Sub() u.Show())
+            Dev.SelectItem(u, "LB_USBModus", "Active Sync")
+            Dev.ClickToBox(u, "BT_OK")
+            Ui.Answer("OK")
+            Assert.True(Ui.WaitFor(Function() Not u.Visible))
+        Finally
+            Ui.Run(Sub() Microsoft.Win32.Registry.LocalMachine.CreateSubKey(key).Close())
+            Pronto.FormReader.WriteUserData("USBMODUS.XML", "", "MakeUSBModusToDefaultOnChange", "0")
+            Ui.Run(Sub() u.Dispose())
+        End Try
+    End Sub
+
     <Fact>
     Public Sub BrailleDeviceProfileIsAddedEditedSwitchedAndDeleted()
         BluetoothManagerTests.Paired("Braille Display")
