@@ -67,6 +67,28 @@ Public Class PhoneTests
         End Try
     End Sub
 
+    ''' <summary>A profile that can't be written (damaged PhoneConnectionConfig.XML) is reported on OK, and the form stays
+    ''' open with the edits.</summary>
+    <Fact>
+    Public Sub ProfileThatCannotBeSavedIsReportedAndKept()
+        Dim file As String = Pronto.Strings.Pathes.User() & "\PhoneConnectionConfig.XML"
+        Dim saved As String = If(IO.File.Exists(file), IO.File.ReadAllText(file), Nothing)
+        Try
+            Ui.Open("mobile phone profiles...")
+            Dim profiles As Form = Ui.Run(Function() Application.OpenForms("frmConnectionConfig"))
+            IO.File.WriteAllText(file, "<UserData><Section Name=""PROFILE_3"">")
+            Ui.Run(Sub() PhoneModem.Part(Of TextBox)(profiles, "ProfileNameTextBox").Text = "third")
+            Ui.TakeOutput()
+            Ui.Post(Sub() PhoneModem.Part(Of Button)(profiles, "ButtonOK").PerformClick())
+            Ui.Answer("OK")
+            Assert.Contains("speech: error profile not saved", Ui.TakeOutput())
+            Assert.True(Ui.Run(Function() profiles.Visible AndAlso PhoneModem.Part(Of TextBox)(profiles, "ProfileNameTextBox").Text = "third"))
+        Finally
+            If saved Is Nothing Then IO.File.Delete(file) Else IO.File.WriteAllText(file, saved)
+            Ui.Run(Sub() PhoneModem.Part(Of Button)(Application.OpenForms("frmConnectionConfig"), "ButtonCancel").PerformClick())
+        End Try
+    End Sub
+
     <Fact>
     Public Sub StatusLineShowsSignalBatteryAndConnection()
         Modem.Connected()
