@@ -84,6 +84,20 @@ Public Class LineCalculatorTests
         Assert.Equal("", content)
     End Sub
 
+    ''' <summary>An operator typed after a negative result continues from the result; the caret stays after the
+    ''' operator, so the next key goes behind it.</summary>
+    <Fact>
+    Public Sub OperatorAfterANegativeResultKeepsTheCaretBehindIt()
+        Assert.Equal("2-7=-5", Calculate("2-7"))
+        Type("-")
+        Assert.Equal("-5-", Line())
+        ' the form's timer places the caret on its next tick
+        Ui.Run(Sub() Calc.GetType().GetMethod("LineCalculatorTimer_Tick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Calc, {Nothing, EventArgs.Empty}))
+        Ui.Run(Sub() Box("LineCalculatorTextBox").SelectedText = "2")
+        Click("MI_execute_calculation")
+        Assert.Equal("-5-2=-7", Line())
+    End Sub
+
     <Fact>
     Public Sub UserConstantsXYZ()
         Calculate("2+3")
