@@ -58,7 +58,7 @@ Public Class clsListOfMessagesLeftOnServer
         Try
             ' FileMode.Create truncates any existing file, so each save rewrites the whole list.
             fs = IO.File.Open(fileNameWithPath, IO.FileMode.Create, IO.FileAccess.ReadWrite)
-        Catch ex As IO.IOException
+        Catch ex As Exception
             If Not fs Is Nothing Then fs.Close()
             Return False
         End Try
