@@ -179,6 +179,23 @@ Public Class CalendarTests
     End Sub
 
     <Fact>
+    Public Sub AfterDeletingAnOccurrenceTheNextAppointmentIsTheSeriesNextOne()
+        Ui.Run(Sub()
+                   Cal.Reset()
+                   Weekly("Choir", Day1.AddHours(19), 3)
+               End Sub)
+        Ui.Open("Calendar")
+        Ui.Run(Sub()
+                   Cal.JumpTo(Day1.AddDays(7))
+                   Cal.Click(Cal.Form(), "MI_DeleteAppointment")
+                   Cal.Click(Cal.Member(Cal.Form(), "frmDeleteElOrSer"), "BT_ThisElement")
+                   Cal.Click(Cal.Form(), "MI_NavAppFw")
+                   Assert.NotNull(mCalendar.ShownMyApp)
+                   Assert.Equal(Day1.AddDays(14).AddHours(19), mCalendar.ShownMyApp.InstStart)
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub FindsAndFindsAgain()
         Ui.Run(Sub()
                    Cal.Reset()
