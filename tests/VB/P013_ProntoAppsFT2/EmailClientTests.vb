@@ -398,6 +398,25 @@ Public Class EmailClientTests
     End Sub
 
     <Fact>
+    Public Sub SendIsRefusedWhenNoAccountIsIncludedForSending()
+        Ready()
+        Dim senders As List(Of Account) = Ui.Run(Function() Engine().accounts.Items.Where(Function(a) a.oSMTPSettings.bActive).ToList())
+        Try
+            Ui.Run(Sub() senders.ForEach(Sub(a) a.oSMTPSettings.bActive = False))
+            Dim f As Form = Compose("bob@test.local", "Nobody sends this")
+            Forget()
+            Press(f, "btnSend")
+            Assert.True(Heard("No accounts defined."), Forget())
+            Press(Dialog("formMyMessageBox"), "btnOK")
+            Press(EmailForm(), "mi_email_CloseEmail")
+            Ui.Answer("No")
+            Assert.Null(Sent("Subject: Nobody sends this"))
+        Finally
+            Ui.Run(Sub() senders.ForEach(Sub(a) a.oSMTPSettings.bActive = True))
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ReplyAndForwardAMessage()
         Ready()
         Receive(MailEngine.Mail("rep1", "Answer me", 1))
