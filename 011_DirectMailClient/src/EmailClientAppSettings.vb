@@ -25,9 +25,9 @@ Public Class EmailClientAppSettings
         Dim fs As IO.Stream = Nothing
         Try
             ' The path is fixed and FileMode.Create overwrites the file. False comes back only
-            ' for an IOException while opening.
+            ' for an error while opening.
             fs = IO.File.Open("\Flashdisk\User\EmailClientAppSettings.xml", IO.FileMode.Create, IO.FileAccess.ReadWrite)
-        Catch ex As IO.IOException
+        Catch ex As Exception
             Return False
         End Try
 
@@ -47,7 +47,7 @@ Public Class EmailClientAppSettings
         Dim fs As IO.Stream = Nothing
         If IO.File.Exists("\Flashdisk\User\EmailClientAppSettings.xml") Then
             Try
-                fs = IO.File.Open("\Flashdisk\User\EmailClientAppSettings.xml", IO.FileMode.Open, IO.FileAccess.ReadWrite)
+                fs = IO.File.Open("\Flashdisk\User\EmailClientAppSettings.xml", IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
             Catch ex As IO.IOException
                 Return Settings
             End Try
