@@ -28,11 +28,11 @@ Module RichEdSrv
     ''' runs Main.
     ''' </summary>
     Public _Exit As Boolean = False
-    Public Sub Main(ByVal attributes() As String)
+    Public Sub Main(ByVal args() As String)
         Dim cmdline As String = ""
         ' The arguments are joined with no separator, so the command line must be one decimal
         ' window handle.
-        For Each elem As String In attributes
+        For Each elem As String In args
             cmdline += elem
         Next elem
         Dim reds As New RichEdServer(cmdline)
