@@ -218,8 +218,7 @@ Public Class PlsDlg
             sLastFolderPath = oFileDlg.Directory
             LoadFolder(fullname)
         Else
-            Dim sExt As String = IO.Path.GetExtension(fullname).ToLower()
-            Select Case sExt
+            Select Case IO.Path.GetExtension(fullname).ToLower()
                 Case ".mp3", ".wma", ".wav"
                     sLastMp3Path = oFileDlg.Directory
                     LoadFile(fullname)
@@ -287,11 +286,9 @@ Public Class PlsDlg
         Dim arrSongs() As String = IO.Directory.GetFiles(sPath)
 
         For Each sSong As String In arrSongs
-            Dim sExt As String = IO.Path.GetExtension(sSong.ToLower)
-            Select Case sExt
+            Select Case IO.Path.GetExtension(sSong.ToLower)
                 Case ".mp3", ".wma", ".wav"
-                    Dim oMf As New MediaFile(sSong, Nothing)
-                    oPlaylist.AddSong(oMf, False)
+                    oPlaylist.AddSong(New MediaFile(sSong, Nothing), False)
                 Case Else
 
             End Select
