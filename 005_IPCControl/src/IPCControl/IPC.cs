@@ -205,8 +205,7 @@ namespace IPCControl
 					// BeginInvoke runs the callback on the control's interface thread. EndInvoke
 					// holds this thread until the callback returns, so messages are delivered one
 					// at a time and in order.
-					IAsyncResult result = this.BeginInvoke( func, new object[]{msg} );
-					this.EndInvoke( result );
+					this.EndInvoke( this.BeginInvoke( func, new object[]{msg} ) );
 				}
 			}
 		}
