@@ -233,9 +233,9 @@ namespace System.MsgQueue
 
 					// With a zero timeout, only messages already queued are read. An empty queue
 					// makes the call fail and ends the loop.
-					bool b = Win32Api.ReadMsgQueue( Q, buf, MAX_MSG_LEN, out len, 0, out flag );
+					bool readOk = Win32Api.ReadMsgQueue( Q, buf, MAX_MSG_LEN, out len, 0, out flag );
 
-					if ( b == false ) {
+					if ( readOk == false ) {
 						break;
 					}
 
