@@ -59,18 +59,14 @@ Public Class Strings
     ''' "zh-CHS" (the service's code) with the value "Chinese (Simplified)".
     ''' </summary>
     Friend Function GetLangs() As Dictionary(Of String, String)
-        Dim value As String
         Dim langs As Dictionary(Of String, String)
-        Dim fields As FieldInfo()
         langs = New Dictionary(Of String, String)
         ' GetFields without binding flags returns only public fields, so a non-public lng_ field
         ' would not appear.
-        fields = Me.GetType().GetFields()
-        For Each info As FieldInfo In fields
+        For Each info As FieldInfo In Me.GetType().GetFields()
             If info.Name.StartsWith("lng_") Then
                 ' A field left as Nothing would make ToString throw here.
-                value = info.GetValue(Me).ToString
-                langs.Add(info.Name.Substring(4).Replace("_"c, "-"c), value)
+                langs.Add(info.Name.Substring(4).Replace("_"c, "-"c), info.GetValue(Me).ToString)
             End If
         Next info
         Return langs
