@@ -133,11 +133,9 @@ Public Class main
             ' can drive the login.
             WB_1.Visible = Not auto
 
-            Dim wbUrlString As Uri
             Dim Err As Integer = 0
             Try
-                wbUrlString = dropboxAuth.BuildAuthorizeUri(token)
-                WB_1.Url = wbUrlString
+                WB_1.Url = dropboxAuth.BuildAuthorizeUri(token)
             Catch ex As Exception
                 ' Any exception while building the URI is reported as no server connection.
                 Err = 1
