@@ -285,9 +285,9 @@ Public Class main
 
         '3. Versuchen die Keydatei anzulegen
         '4. Wenn keydatei angelegt wurde: Fenster weg damit, Datei anlegen und Info anzeigen
-        Dim f = createKeyfile()
-        If f <> "" Then
-            MessageBox.Show(strings.Info_FileCreated.Replace("_FILE_", f))
+        Dim sKeyFile = createKeyfile()
+        If sKeyFile <> "" Then
+            MessageBox.Show(strings.Info_FileCreated.Replace("_FILE_", sKeyFile))
         End If
 
 
