@@ -401,7 +401,7 @@ Public Class main
             Timer1.Enabled = False
 
             'Prepare Filename
-            Dim nm As String
+            Dim sContent As String
             Dim c As Char
 
             Dim fname As String = TB_Path.Text
@@ -420,9 +420,9 @@ Public Class main
 
             ' File layout is the trimmed name, CRLF, then the encrypted block on the following
             ' line.
-            nm = TB_Name.Text.Trim & vbCr & vbLf
-            nm = nm & Encryption.AESEncrypt("VALID_KEYFILE" & vbCr & vbLf & "YOUR_DROPBOX_APP_KEY" & vbCr & vbLf & "YOUR_DROPBOX_APP_SECRET" & vbCr & vbLf & token.Token & vbCr & vbLf & token.Secret)
-            For Each c In nm
+            sContent = TB_Name.Text.Trim & vbCr & vbLf
+            sContent = sContent & Encryption.AESEncrypt("VALID_KEYFILE" & vbCr & vbLf & "YOUR_DROPBOX_APP_KEY" & vbCr & vbLf & "YOUR_DROPBOX_APP_SECRET" & vbCr & vbLf & token.Token & vbCr & vbLf & token.Secret)
+            For Each c In sContent
                 ' Each character becomes one byte (ISO 8859-1); a character above U+00FF, which the
                 ' name check lets through, has no such byte and is written as "?".
                 f.WriteByte(CByte(If(AscW(c) > 255, AscW("?"c), AscW(c))))
