@@ -473,58 +473,58 @@ Public Class main
 
         'Funktion zum Konfiguriert der Texte
         Public Sub readXML(ByVal fname As String, ByVal f As main)
-            Dim c As New localization
-            c.OpenConfigInfo(fname)
+            Dim langFile As New localization
+            langFile.OpenConfigInfo(fname)
 
             'Menu
-            f.MI_File.Text = c.GetOrInitString("controls", "MI_File", "File")
-            f.MI_Exit.Text = c.GetOrInitString("controls", "MI_Exit", "Exit")
-            f.MI_Settings.Text = c.GetOrInitString("controls", "MI_Settings", "Settings")
-            f.MI_UseBrowserWindow.Text = c.GetOrInitString("controls", "MI_UseBrowserWindow", "Use Browser Window")
+            f.MI_File.Text = langFile.GetOrInitString("controls", "MI_File", "File")
+            f.MI_Exit.Text = langFile.GetOrInitString("controls", "MI_Exit", "Exit")
+            f.MI_Settings.Text = langFile.GetOrInitString("controls", "MI_Settings", "Settings")
+            f.MI_UseBrowserWindow.Text = langFile.GetOrInitString("controls", "MI_UseBrowserWindow", "Use Browser Window")
 
             'Labels
-            f.L_Name.Text = c.GetOrInitString("controls", "L_Name", "Name shown on Pronto for this Dropbox-Account:")
-            f.L_Path.Text = c.GetOrInitString("controls", "L_Path", "Path where the keyfile will be stored on this computer:")
-            f.L_Email.Text = c.GetOrInitString("controls", "L_Email", "Email of your Dropbox-account:")
-            f.L_PW.Text = c.GetOrInitString("controls", "L_Password", "Password of your Dropbox-account:")
-            f.L_Info.Text = c.GetOrInitString("controls", "L_Info", "Info:")
+            f.L_Name.Text = langFile.GetOrInitString("controls", "L_Name", "Name shown on Pronto for this Dropbox-Account:")
+            f.L_Path.Text = langFile.GetOrInitString("controls", "L_Path", "Path where the keyfile will be stored on this computer:")
+            f.L_Email.Text = langFile.GetOrInitString("controls", "L_Email", "Email of your Dropbox-account:")
+            f.L_PW.Text = langFile.GetOrInitString("controls", "L_Password", "Password of your Dropbox-account:")
+            f.L_Info.Text = langFile.GetOrInitString("controls", "L_Info", "Info:")
 
             'Buttons
-            f.MI_UseBrowserWindow.Text = c.GetOrInitString("controls", "MI_UseBrowserWindow", "use a browser-window to login")
-            f.BT_Browse.Text = c.GetOrInitString("controls", "BT_browse", "Browse")
-            f.BT_CreateKeyfile.Text = c.GetOrInitString("controls", "BT_CreateKeyfile", "create keyfile")
-            f.BT_StartWebbrowser.Text = c.GetOrInitString("controls", "BT_StartWebbrowser", "open browser-window")
-            f.BT_Exit.Text = c.GetOrInitString("controls", "BT_Exit", "exit")
+            f.MI_UseBrowserWindow.Text = langFile.GetOrInitString("controls", "MI_UseBrowserWindow", "use a browser-window to login")
+            f.BT_Browse.Text = langFile.GetOrInitString("controls", "BT_browse", "Browse")
+            f.BT_CreateKeyfile.Text = langFile.GetOrInitString("controls", "BT_CreateKeyfile", "create keyfile")
+            f.BT_StartWebbrowser.Text = langFile.GetOrInitString("controls", "BT_StartWebbrowser", "open browser-window")
+            f.BT_Exit.Text = langFile.GetOrInitString("controls", "BT_Exit", "exit")
 
 
             'Die Werte für die Strings
-            TB_HelpAuto = c.GetOrInitString("controls", "TB_HelpAuto", TB_HelpAuto)
-            TB_HelpManual = c.GetOrInitString("controls", "TB_HelpManual", TB_HelpManual)
+            TB_HelpAuto = langFile.GetOrInitString("controls", "TB_HelpAuto", TB_HelpAuto)
+            TB_HelpManual = langFile.GetOrInitString("controls", "TB_HelpManual", TB_HelpManual)
 
 
             'Kultur einsetzen
-            culture = c.GetOrInitString("Dropbox", "culture", culture)
+            culture = langFile.GetOrInitString("Dropbox", "culture", culture)
 
             'Dialog
-            DLG_Browse_Filter = c.GetOrInitString("DLG_Browse", "filter", DLG_Browse_Filter)
-            DLG_Browse_Title = c.GetOrInitString("DLG_Browse", "title", DLG_Browse_Title)
-            DLG_Browse_InvalidPath = c.GetOrInitString("DLG_Browse", "invalidPath", DLG_Browse_InvalidPath)
+            DLG_Browse_Filter = langFile.GetOrInitString("DLG_Browse", "filter", DLG_Browse_Filter)
+            DLG_Browse_Title = langFile.GetOrInitString("DLG_Browse", "title", DLG_Browse_Title)
+            DLG_Browse_InvalidPath = langFile.GetOrInitString("DLG_Browse", "invalidPath", DLG_Browse_InvalidPath)
 
             'Infohinweise
-            Info_RequestingServer = c.GetOrInitString("Info", "requestingServer", Info_RequestingServer)
-            Info_FileCreated = c.GetOrInitString("Info", "fileCreated", Info_FileCreated)
-            Info_LoggingIn = c.GetOrInitString("Info", "loggingIn", Info_LoggingIn)
-            Info_LoginFailed = c.GetOrInitString("Info", "loginFailed", Info_LoginFailed)
-            Info_FetchingKeydata = c.GetOrInitString("Info", "fetchingKeydata", Info_FetchingKeydata)
-            Info_CouldntCreate = c.GetOrInitString("Info", "couldntCreate", Info_CouldntCreate)
+            Info_RequestingServer = langFile.GetOrInitString("Info", "requestingServer", Info_RequestingServer)
+            Info_FileCreated = langFile.GetOrInitString("Info", "fileCreated", Info_FileCreated)
+            Info_LoggingIn = langFile.GetOrInitString("Info", "loggingIn", Info_LoggingIn)
+            Info_LoginFailed = langFile.GetOrInitString("Info", "loginFailed", Info_LoginFailed)
+            Info_FetchingKeydata = langFile.GetOrInitString("Info", "fetchingKeydata", Info_FetchingKeydata)
+            Info_CouldntCreate = langFile.GetOrInitString("Info", "couldntCreate", Info_CouldntCreate)
             ' Language files must use the key exactly as written here.
-            Info_NoServerConnection = c.GetOrInitString("Info", "noSeverConnection", Info_NoServerConnection)
+            Info_NoServerConnection = langFile.GetOrInitString("Info", "noSeverConnection", Info_NoServerConnection)
 
             'Fehler
-            Err_InvalidName = c.GetOrInitString("Err", "invalidName", Err_InvalidName)
-            Err_InvalidPath = c.GetOrInitString("Err", "invalidPath", Err_InvalidPath)
-            Err_InvalidEmail = c.GetOrInitString("Err", "invalidEmail", Err_InvalidEmail)
-            Err_InvalidPW = c.GetOrInitString("Err", "invalidPassword", Err_InvalidPW)
+            Err_InvalidName = langFile.GetOrInitString("Err", "invalidName", Err_InvalidName)
+            Err_InvalidPath = langFile.GetOrInitString("Err", "invalidPath", Err_InvalidPath)
+            Err_InvalidEmail = langFile.GetOrInitString("Err", "invalidEmail", Err_InvalidEmail)
+            Err_InvalidPW = langFile.GetOrInitString("Err", "invalidPassword", Err_InvalidPW)
         End Sub
     End Class
 End Class
