@@ -47,8 +47,7 @@ Public Class main
         ElseIf Directory.Exists("localize") Then
             ' Reached when neither file exists; without a localize folder relative to the working
             ' directory the built-in texts stay.
-            Dim D As New DirectoryInfo("localize")
-            Dim FL As FileInfo() = D.GetFiles("*.xml")
+            Dim FL As FileInfo() = New DirectoryInfo("localize").GetFiles("*.xml")
             If FL.Length > 0 Then fname = FL(0).FullName
         End If
 
