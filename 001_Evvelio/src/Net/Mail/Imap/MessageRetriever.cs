@@ -26,48 +26,48 @@ namespace Evvelio.Net.Mail.Imap
             return this.file;
         }
 
-        internal override bool ParseResponse(Response stream)
+        internal override bool ParseResponse(Response response)
         {
-            if (stream.Status != Response.ResponseStatus.Ok)
+            if (response.Status != Response.ResponseStatus.Ok)
             {
-                return base.ParseResponse(stream);
+                return base.ParseResponse(response);
             }
 
             if (this.firstResponse)
             {
-                if (!Evvelio.Util.Tools.Compare(stream.Id, "FETCH"))
+                if (!Evvelio.Util.Tools.Compare(response.Id, "FETCH"))
                 {
                     return false;
                 }
-                stream.SkipSpaces();
-                stream.AssertStartOfList();
+                response.SkipSpaces();
+                response.AssertStartOfList();
             }
 
-            while (!stream.EOS)
+            while (!response.EOS)
             {
-                String item = stream.ReadItem();
+                String item = response.ReadItem();
 
                 if (Evvelio.Util.Tools.Compare(item, "UID"))
                 {
-                    stream.ReadNumber();
+                    response.ReadNumber();
                 }
                 else if (Evvelio.Util.Tools.Compare(item, "FLAGS"))
                 {
-                    stream.ReadFlagList();
+                    response.ReadFlagList();
                 }
                 else if (item.StartsWith("BODY[", StringComparison.OrdinalIgnoreCase))
                 {
-                    stream.SkipSpaces();
-                    if (stream.PeekChar() == '{')
+                    response.SkipSpaces();
+                    if (response.PeekChar() == '{')
                     {
-                        stream.ReadChar(); // skip '{'
-                        this.BytesNeeded = stream.ReadNumber();
-                        stream.ReadChar(); // skip '}'
+                        response.ReadChar(); // skip '{'
+                        this.BytesNeeded = response.ReadNumber();
+                        response.ReadChar(); // skip '}'
                         this.firstResponse = false;
                     }
-                    else if (stream.PeekChar() == '"')
+                    else if (response.PeekChar() == '"')
                     {
-                        String literal = stream.ReadListValue();
+                        String literal = response.ReadListValue();
                         Byte[] bytes = System.Text.Encoding.ASCII.GetBytes(literal);
                         this.file.Write(bytes, 0, bytes.Length);
                         this.file.Flush();
