@@ -332,19 +332,19 @@ namespace Evvelio.Util
             // shifted left by 2, so its index stays below 64.
             buffer.Add((Byte)chars[(b & 0xF0) >> 4]);
             buffer.Add((Byte)chars[(b & 0xF) << 2]);
-            byte[] u7buffer = Encoding.UTF8.GetBytes(text);
+            byte[] utf8Bytes = Encoding.UTF8.GetBytes(text);
 
-            StringBuilder utf7 = new StringBuilder(u7buffer.Length / 2 * 7 + 6);
+            StringBuilder utf7 = new StringBuilder(utf8Bytes.Length / 2 * 7 + 6);
             int encode = 0;
             int qty = 0;
             bool plg = false;
-            int remaining = u7buffer.Length;
+            int remaining = utf8Bytes.Length;
             int j = 0;
-            int len = u7buffer.Length;
+            int len = utf8Bytes.Length;
             while (j < len)
             {
                 // Delimiter
-                if (!plg && (u7buffer[j] == hierarchySeparator))
+                if (!plg && (utf8Bytes[j] == hierarchySeparator))
                 {
                     utf7.Append('&');
                     utf7.Append(Encoding.ASCII.GetString(buffer.ToArray()));
@@ -360,35 +360,35 @@ namespace Evvelio.Util
                     // UTF-8 lead-byte decoding. The number of continuation bytes follows from the
                     // lead byte's range, and any malformed sequence makes the whole result an
                     // empty string.
-                    if (u7buffer[j] < 0x80)
+                    if (utf8Bytes[j] < 0x80)
                     {
-                        U = u7buffer[j];
+                        U = utf8Bytes[j];
                         bytes = 0;
                     }
-                    else if (u7buffer[j] < 0xC2) return "";
-                    else if (u7buffer[j] < 0xE0)
+                    else if (utf8Bytes[j] < 0xC2) return "";
+                    else if (utf8Bytes[j] < 0xE0)
                     {
-                        U = u7buffer[j] & 0x1F;
+                        U = utf8Bytes[j] & 0x1F;
                         bytes = 1;
                     }
-                    else if (u7buffer[j] < 0xF0)
+                    else if (utf8Bytes[j] < 0xF0)
                     {
-                        U = u7buffer[j] & 0x0F;
+                        U = utf8Bytes[j] & 0x0F;
                         bytes = 2;
                     }
-                    else if (u7buffer[j] < 0xF8)
+                    else if (utf8Bytes[j] < 0xF8)
                     {
-                        U = u7buffer[j] & 0x07;
+                        U = utf8Bytes[j] & 0x07;
                         bytes = 3;
                     }
-                    else if (u7buffer[j] < 0xFC)
+                    else if (utf8Bytes[j] < 0xFC)
                     {
-                        U = u7buffer[j] & 0x03;
+                        U = utf8Bytes[j] & 0x03;
                         bytes = 4;
                     }
-                    else if (u7buffer[j] < 0xFE)
+                    else if (utf8Bytes[j] < 0xFE)
                     {
-                        U = u7buffer[j] & 0x01;
+                        U = utf8Bytes[j] & 0x01;
                         bytes = 5;
                     }
                     else return "";
@@ -401,9 +401,9 @@ namespace Evvelio.Util
                     --remaining;
                     for (int k = 0; k < bytes; ++k)
                     {
-                        if ((u7buffer[j + k] & 0xC0) != 0x80) return "";
+                        if ((utf8Bytes[j + k] & 0xC0) != 0x80) return "";
 
-                        U = U << 6 | u7buffer[j + k] & 0x3F;
+                        U = U << 6 | utf8Bytes[j + k] & 0x3F;
                     }
 
                     if (bytes > 1)
