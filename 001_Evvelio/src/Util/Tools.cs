@@ -220,7 +220,7 @@ namespace Evvelio.Util
             }
 
             List<Byte> utf7 = new List<Byte>(encodedText.Length);
-            Boolean plg = false;
+            Boolean inShiftedRun = false;
             char last = '\0';
 
             for (int i = 0; i < encodedText.Length; i++)
@@ -228,9 +228,9 @@ namespace Evvelio.Util
                 switch (encodedText[i])
                 {
                     case '&':
-                        if (!plg)
+                        if (!inShiftedRun)
                         {
-                            plg = true;
+                            inShiftedRun = true;
                             utf7.Add((Byte)'+');
                         }
                         else
@@ -241,7 +241,7 @@ namespace Evvelio.Util
                     case '-':
                         // A '-' straight after the opening '&' is treated as the escape for a
                         // literal ampersand.
-                        if ((plg) && (last == '&'))
+                        if ((inShiftedRun) && (last == '&'))
                         {
                             utf7.Add((Byte)'&');
                         }
@@ -249,10 +249,10 @@ namespace Evvelio.Util
                         {
                             utf7.Add((Byte)'-');
                         }
-                        plg = false;
+                        inShiftedRun = false;
                         break;
                     case ',':
-                        utf7.Add(plg ? (Byte)'/' : (Byte)',');
+                        utf7.Add(inShiftedRun ? (Byte)'/' : (Byte)',');
                         break;
                     default:
                         utf7.Add((Byte)encodedText[i]);
@@ -337,14 +337,14 @@ namespace Evvelio.Util
             StringBuilder utf7 = new StringBuilder(utf8Bytes.Length / 2 * 7 + 6);
             int encode = 0;
             int qty = 0;
-            bool plg = false;
+            bool inShiftedRun = false;
             int remaining = utf8Bytes.Length;
             int j = 0;
             int len = utf8Bytes.Length;
             while (j < len)
             {
                 // Delimiter
-                if (!plg && (utf8Bytes[j] == hierarchySeparator))
+                if (!inShiftedRun && (utf8Bytes[j] == hierarchySeparator))
                 {
                     utf7.Append('&');
                     utf7.Append(Encoding.ASCII.GetString(buffer.ToArray()));
@@ -421,10 +421,10 @@ namespace Evvelio.Util
                     // Visualizable chars
                     if ((U < 0x20) || (U >= 0x7f))
                     {
-                        if (!plg)
+                        if (!inShiftedRun)
                         {
                             utf7.Append('&');
-                            plg = true;
+                            inShiftedRun = true;
                             encode = 0;
                             qty = 10;
                         }
@@ -451,7 +451,7 @@ namespace Evvelio.Util
                     }
                     else
                     {
-                        if (plg)
+                        if (inShiftedRun)
                         {
                             // qty above 10 means leftover bits are pending, so a final padded
                             // group is written before the closing '-'.
@@ -460,7 +460,7 @@ namespace Evvelio.Util
                                 utf7.Append(chars[encode]);
                             }
                             utf7.Append('-');
-                            plg = false;
+                            inShiftedRun = false;
                         }
                         utf7.Append((char)U);
                         if (U == '&')
@@ -474,7 +474,7 @@ namespace Evvelio.Util
             }
 
             // A shifted run still open at the end is closed the same way.
-            if (plg) 
+            if (inShiftedRun) 
             {
                 if (qty > 10)
                 {
