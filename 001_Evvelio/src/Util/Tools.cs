@@ -183,12 +183,9 @@ namespace Evvelio.Util
                         {
                             // The list is shared across runs, so it is cleared before each one.
                             bytes.Clear();
-                            MatchCollection matches = bytesRgx.Matches(qpm.Value);
-                            foreach (Match byteMatch in matches)
+                            foreach (Match byteMatch in bytesRgx.Matches(qpm.Value))
                             {
-                                String b = byteMatch.Groups[2].Value;
-                                int iByte = Convert.ToInt32(b, 16);
-                                bytes.Add(Convert.ToByte(iByte));
+                                bytes.Add(Convert.ToByte(Convert.ToInt32(byteMatch.Groups[2].Value, 16)));
                             }
                             byte[] byteText = bytes.ToArray();
                             return enc.GetString(byteText, 0, byteText.Length);
@@ -260,8 +257,7 @@ namespace Evvelio.Util
                 }
                 last = encodedText[i];
             }
-            byte[] b = Encoding.Convert(Encoding.UTF7, Encoding.Unicode, utf7.ToArray());
-            return Encoding.Unicode.GetString(b);
+            return Encoding.Unicode.GetString(Encoding.Convert(Encoding.UTF7, Encoding.Unicode, utf7.ToArray()));
         }
 
         public enum ENCODE_TYPE
