@@ -237,7 +237,6 @@ Public Class AlarmReminder
     End Sub
 
     Private Sub check_alarms(ByVal t As Date)
-        Dim iIndex As Integer
         Dim r As clsRemindItem
         Dim sel_r As clsRemindItem
         Dim newReminders As ArrayList
@@ -248,8 +247,7 @@ Public Class AlarmReminder
         ' new item.
         For Each r In AllReminders
             If r.NextAlarmTime.CompareTo(t) <= 0 Then
-                iIndex = ShownReminders.IndexOf(r)
-                If iIndex < 0 Then
+                If ShownReminders.IndexOf(r) < 0 Then
                     PlayReminderSound()
                     newReminders.Add(r)
                 End If
@@ -355,16 +353,12 @@ Public Class AlarmReminder
 
     Private Sub PlayReminderSound()
         If sett.RemindWithSound Then
-            Dim s As String
-            s = Pronto.Strings.Pathes.Beep & "\" & "notify.wav"
-            Pronto.Audio.play_wav_or_mp3(s, True)
+            Pronto.Audio.play_wav_or_mp3(Pronto.Strings.Pathes.Beep & "\" & "notify.wav", True)
         End If
     End Sub
     Private Sub PlayTimeoutSound()
         If sett.RemindWithSound Then
-            Dim s As String
-            s = Pronto.Strings.Pathes.Beep & "\" & "calalarm.wav"
-            Pronto.Audio.play_wav_or_mp3(s, True)
+            Pronto.Audio.play_wav_or_mp3(Pronto.Strings.Pathes.Beep & "\" & "calalarm.wav", True)
         End If
     End Sub
 
@@ -490,13 +484,11 @@ Public Class AlarmReminder
     ''' </summary>
     Private Sub OnAlarm(ByVal AlarmItems() As Pronto.AlarmManager.clsAlarmItem)
         If sett.RemindMe Then
-            Dim new_t As Date
             Dim upb As Integer
             Array.Sort(Of Pronto.AlarmManager.clsAlarmItem)(AlarmItems)
             upb = AlarmItems.GetUpperBound(0)
             If upb >= 0 Then
-                new_t = AlarmItems(upb).time
-                check_alarms(new_t)
+                check_alarms(AlarmItems(upb).time)
             End If
         Else
             ShownReminders.Clear()
@@ -511,11 +503,9 @@ Public Class AlarmReminder
     ''' </summary>
     Private Sub OnAlarmShowAgain(ByVal AlarmItems() As Pronto.AlarmManager.clsAlarmItem)
         If sett.RemindMe Then
-            Dim new_t As Date
             If AlarmItems.GetUpperBound(0) >= 0 Then
                 ShownReminders.Clear()
-                new_t = AlarmItems(0).time
-                check_alarms(new_t)
+                check_alarms(AlarmItems(0).time)
             End If
         Else
             ShownReminders.Clear()

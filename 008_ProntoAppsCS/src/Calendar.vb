@@ -675,10 +675,7 @@ checkY:
     End Sub
 
     Private Sub AlarmReminder_RequestShowAppointment(ByVal AppID As ItemId, ByVal OccStart As DateTime) Handles AlarmReminder.RequestShowAppointment
-        Dim RequestedApp As MyApp
-
-        RequestedApp = mCalendar.SortedApps.GetObj(AppID, OccStart, False, Nothing, Nothing)
-        show_edit(RequestedApp)
+        show_edit(mCalendar.SortedApps.GetObj(AppID, OccStart, False, Nothing, Nothing))
     End Sub
 
     Private Sub View_done(ByVal result As System.Windows.Forms.DialogResult) Handles View.done
@@ -1024,7 +1021,6 @@ checkY:
         ' GetNextAlarmAppointments as its span.
         Dim t As DateTime = LastSignaledAlarmTime.AddSeconds(1)
         Dim alar As clsAlarmListItem
-        Dim ls As List(Of clsAlarmListItem)
         Dim NextAlarmList As List(Of clsAlarmListItem)
         Dim ts As TimeSpan = New TimeSpan(1, 0, 0)
 
@@ -1036,8 +1032,7 @@ checkY:
         ' BeginUpdate/EndUpdate. Alarms for items that are no longer returned do not stay armed.
         Pronto.AlarmManager.ClearAlarms(AddressOf OnAlarm)
 
-        ls = NextAlarmList
-        For Each alar In ls
+        For Each alar In NextAlarmList
             Pronto.AlarmManager.SetAlarm(alar.AlarmDateTime, AddressOf OnAlarm, alar)
         Next
         Pronto.AlarmManager.EndUpdate()

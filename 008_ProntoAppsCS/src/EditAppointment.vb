@@ -460,8 +460,7 @@ Public Class EditAppointment
                 app.Duration = endTimeSpan 'Dauer einer Instanz
                 ' If Duration reads back different from what was written, the span is applied
                 ' through End instead.
-                Dim dur_check As TimeSpan = app.Duration
-                If dur_check.CompareTo(endTimeSpan) <> 0 Then
+                If app.Duration.CompareTo(endTimeSpan) <> 0 Then
                     app.End = app.Start.Add(endTimeSpan).AddDays(-1) 'Dauer des Termins insgesamt
                 End If
             Else

@@ -64,14 +64,12 @@ Public Module mCalendar
     ''' </summary>
     Public Function delApp(ByVal myapp As MyApp, ByVal ThisItem As Boolean) As Boolean
         Dim id As ItemId
-        Dim a As Appointment
 
         Try
             id = myapp.ID
 
             If myapp.IsRecurring AndAlso (ThisItem) Then
-                a = myapp.app.RecurrencePattern.GetOccurrence(myapp.OccStart)
-                a.Delete()
+                myapp.app.RecurrencePattern.GetOccurrence(myapp.OccStart).Delete()
                 SortedApps.ON_AppChanged(GetApp(id))
             Else
                 myapp.app.Delete()
@@ -977,14 +975,12 @@ Public Module mCalendar
         Private Shared Sub DelApp(ByVal ID As InTheHand.WindowsMobile.PocketOutlook.ItemId)
             If IsValid Then
                 Dim n As Int32
-                Dim temp As MyApp
                 n = Apps.Count - 1
 
                 ' The walk runs from the end so RemoveAt does not shift unvisited entries. Every
                 ' entry with the ID is removed, continuations included.
                 While n >= 0
-                    temp = Apps.Item(n)
-                    If temp.ID.Equals(ID) Then
+                    If Apps.Item(n).ID.Equals(ID) Then
                         Apps.RemoveAt(n)
                     End If
                     n -= 1

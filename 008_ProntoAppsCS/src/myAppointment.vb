@@ -441,11 +441,9 @@ Module MyAppointment
         End Select
     End Function
     Private Function GetInstanceValue(ByVal d As Date) As WeekOfMonth
-        Dim x As Integer
         ' Each block of seven days is one instance. Days 1–7 give 1, day 8 gives 2, and days 29–31
         ' give 5.
-        x = (d.Day - 1) \ 7 + 1
-        Select Case x
+        Select Case (d.Day - 1) \ 7 + 1
             Case 1
                 Return WeekOfMonth.First
             Case 2
