@@ -249,10 +249,7 @@ Public Class Voice
     End Sub
 
     Private Sub ShowSelectedFile()
-        Dim s As String
-
-        s = ActualFile()
-        If (s <> "") Then
+        If (ActualFile() <> "") Then
             SpeakFileName = True
             FormReader.GotInfo()
         Else
@@ -576,7 +573,6 @@ Public Class Voice
 
     Private Sub start_recording()
         Dim path As String = Nothing
-        Dim filename As String
 
         ' The form must not hide during the recording.
         StopHideTimer()
@@ -599,8 +595,7 @@ Public Class Voice
                 Return
         End Select
 
-        filename = getRecFilename(path)
-        record_file(path & "\" & filename, False)
+        record_file(path & "\" & getRecFilename(path), False)
     End Sub
 
     ''' <summary>
