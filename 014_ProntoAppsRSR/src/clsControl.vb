@@ -21,8 +21,7 @@ Public Class clsControl
         Dim Options As New clsRSROptions
         Dim Password As String = Options.TCPIPOptions.Password
         If Options.GeneralOptions.ConnectionType = eConnectionType.ACTIVESYNC Then Password = Options.ActiveSyncOptions.Password
-        Dim Buff() As Byte = oControlProtocol.EncodePasswordCommand(Password)
-        RaiseEvent OnControlCommandToSend(Buff)
+        RaiseEvent OnControlCommandToSend(oControlProtocol.EncodePasswordCommand(Password))
     End Sub
 
     Private Sub oControlProtocol_OnAuthenticationSuccessfull() Handles oControlProtocol.OnAuthenticationSuccessfull

@@ -35,8 +35,7 @@ Public Class clsControlProtocol
 	''' </summary>
 	Public Sub DecodeCommand(ByRef CommandBuff As Byte())
 		Dim iStart As Integer = 0
-		Dim iEvent As Integer = modUtils.DecodeGenericInt(CommandBuff, iStart)
-		Select Case iEvent
+		Select Case modUtils.DecodeGenericInt(CommandBuff, iStart)
 			Case eAuthEvents.AUTH_PASS
 				RaiseEvent OnPasswordRequest()
 			Case eAuthEvents.AUTH_IS_SUCCESFULL

@@ -16,13 +16,11 @@ Public Class clsRemoteKeyboard
 	Public Sub HandlePS2Keys(ByVal vKeyCode As Integer, ByVal KeyType As Integer)
 		' The key code and key type are passed unchanged to the encoder, which writes them in
 		' that order.
-		Dim buff As Byte() = Me.oRemoteKeyboadProtocol.EncodeKeybordKey(vKeyCode, KeyType)
-		RaiseEvent OnKeyboardCommandToSend(buff)
+		RaiseEvent OnKeyboardCommandToSend(Me.oRemoteKeyboadProtocol.EncodeKeybordKey(vKeyCode, KeyType))
 	End Sub
 	
 	Public Sub HandlePS2ScanCode(ByVal ScanCode As Byte)
-		Dim buff As Byte() = Me.oRemoteKeyboadProtocol.EncodeKeybordScanCode(ScanCode)
-		RaiseEvent OnKeyboardCommandToSend(buff)
+		RaiseEvent OnKeyboardCommandToSend(Me.oRemoteKeyboadProtocol.EncodeKeybordScanCode(ScanCode))
 	End Sub
 	
 End Class

@@ -96,18 +96,15 @@ Public Class clsRemoteSpeaker
     End Sub
 
     Private Sub SendSpeechStopConfirmation(ByVal VoiceID As Integer, ByVal StringID As Integer)
-        Dim Buff() As Byte = oRemoteSpeakerProtocol.EncodeSpeechEndConfirmation(VoiceID, StringID)
-        SendPackage(Buff)
+        SendPackage(oRemoteSpeakerProtocol.EncodeSpeechEndConfirmation(VoiceID, StringID))
     End Sub
 
     Private Sub SendSpeechEvent(ByVal iStringID As Integer, ByVal iMarkerType As Integer, ByVal iPos As Integer)
-        Dim Buff() As Byte = oRemoteSpeakerProtocol.EncodeSpeechEvent(iStringID, iMarkerType, iPos)
-        SendPackage(Buff)
+        SendPackage(oRemoteSpeakerProtocol.EncodeSpeechEvent(iStringID, iMarkerType, iPos))
     End Sub
 
     Private Sub SendSpeechParametersRequest(ByVal VoiceID As Integer)
-        Dim Buff() As Byte = oRemoteSpeakerProtocol.EncodeSpeechParametersRequest(VoiceID)
-        SendPackage(Buff)
+        SendPackage(oRemoteSpeakerProtocol.EncodeSpeechParametersRequest(VoiceID))
     End Sub
 
     Private Sub oRemoteSpeakerProtocol_VolumeSet(ByVal iVoiceID As Integer, ByVal iVolume As Integer) Handles oRemoteSpeakerProtocol.VolumeSet
