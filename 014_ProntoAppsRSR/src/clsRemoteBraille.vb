@@ -307,22 +307,22 @@ Public Class clsRemoteBraille
 	''' Or 4 = 5. Repeated keys leave the mask unchanged, and the Sensor type always yields 0.
 	''' </summary>
 	Private Function GetRawDataForTheKeys(ByRef KeysString As String, ByVal type As KeyType) As Integer
-		Dim rk As Integer = 0
+		Dim keyMask As Integer = 0
 		For Each c As Char In KeysString
 			Select Case type
 				Case KeyType.Braille
 					Dim keyname As String = "B" & c
-					rk = rk Or ConvertBKeyCode(keyname)
+					keyMask = keyMask Or ConvertBKeyCode(keyname)
 				Case KeyType.Display
 					Dim keyname As String = "D" & c
-					rk = rk Or ConvertDKeyCode(keyname)
+					keyMask = keyMask Or ConvertDKeyCode(keyname)
 				Case KeyType.Joystick
 					Dim keyname As String = "J" & c
-					rk = rk Or ConvertJKeyCode(keyname)
+					keyMask = keyMask Or ConvertJKeyCode(keyname)
 				Case KeyType.Sensor
 			End Select
 		Next
-		Return rk
+		Return keyMask
 	End Function
 	
 	''' <summary>
