@@ -183,12 +183,9 @@ namespace Evvelio.Util
                         {
                             // The list is shared across runs, so it is cleared before each one.
                             bytes.Clear();
-                            MatchCollection matches = bytesRgx.Matches(qpm.Value);
-                            foreach (Match byteMatch in matches)
+                            foreach (Match byteMatch in bytesRgx.Matches(qpm.Value))
                             {
-                                String b = byteMatch.Groups[2].Value;
-                                int iByte = Convert.ToInt32(b, 16);
-                                bytes.Add(Convert.ToByte(iByte));
+                                bytes.Add(Convert.ToByte(Convert.ToInt32(byteMatch.Groups[2].Value, 16)));
                             }
                             byte[] byteText = bytes.ToArray();
                             return enc.GetString(byteText, 0, byteText.Length);
@@ -220,7 +217,7 @@ namespace Evvelio.Util
             }
 
             List<Byte> utf7 = new List<Byte>(encodedText.Length);
-            Boolean plg = false;
+            Boolean inShiftedRun = false;
             char last = '\0';
 
             for (int i = 0; i < encodedText.Length; i++)
@@ -228,9 +225,9 @@ namespace Evvelio.Util
                 switch (encodedText[i])
                 {
                     case '&':
-                        if (!plg)
+                        if (!inShiftedRun)
                         {
-                            plg = true;
+                            inShiftedRun = true;
                             utf7.Add((Byte)'+');
                         }
                         else
@@ -241,7 +238,7 @@ namespace Evvelio.Util
                     case '-':
                         // A '-' straight after the opening '&' is treated as the escape for a
                         // literal ampersand.
-                        if ((plg) && (last == '&'))
+                        if ((inShiftedRun) && (last == '&'))
                         {
                             utf7.Add((Byte)'&');
                         }
@@ -249,10 +246,10 @@ namespace Evvelio.Util
                         {
                             utf7.Add((Byte)'-');
                         }
-                        plg = false;
+                        inShiftedRun = false;
                         break;
                     case ',':
-                        utf7.Add(plg ? (Byte)'/' : (Byte)',');
+                        utf7.Add(inShiftedRun ? (Byte)'/' : (Byte)',');
                         break;
                     default:
                         utf7.Add((Byte)encodedText[i]);
@@ -260,8 +257,7 @@ namespace Evvelio.Util
                 }
                 last = encodedText[i];
             }
-            byte[] b = Encoding.Convert(Encoding.UTF7, Encoding.Unicode, utf7.ToArray());
-            return Encoding.Unicode.GetString(b);
+            return Encoding.Unicode.GetString(Encoding.Convert(Encoding.UTF7, Encoding.Unicode, utf7.ToArray()));
         }
 
         public enum ENCODE_TYPE
@@ -332,19 +328,19 @@ namespace Evvelio.Util
             // shifted left by 2, so its index stays below 64.
             buffer.Add((Byte)chars[(b & 0xF0) >> 4]);
             buffer.Add((Byte)chars[(b & 0xF) << 2]);
-            byte[] u7buffer = Encoding.UTF8.GetBytes(text);
+            byte[] utf8Bytes = Encoding.UTF8.GetBytes(text);
 
-            StringBuilder utf7 = new StringBuilder(u7buffer.Length / 2 * 7 + 6);
+            StringBuilder utf7 = new StringBuilder(utf8Bytes.Length / 2 * 7 + 6);
             int encode = 0;
             int qty = 0;
-            bool plg = false;
-            int remaining = u7buffer.Length;
+            bool inShiftedRun = false;
+            int remaining = utf8Bytes.Length;
             int j = 0;
-            int len = u7buffer.Length;
+            int len = utf8Bytes.Length;
             while (j < len)
             {
                 // Delimiter
-                if (!plg && (u7buffer[j] == hierarchySeparator))
+                if (!inShiftedRun && (utf8Bytes[j] == hierarchySeparator))
                 {
                     utf7.Append('&');
                     utf7.Append(Encoding.ASCII.GetString(buffer.ToArray()));
@@ -360,35 +356,35 @@ namespace Evvelio.Util
                     // UTF-8 lead-byte decoding. The number of continuation bytes follows from the
                     // lead byte's range, and any malformed sequence makes the whole result an
                     // empty string.
-                    if (u7buffer[j] < 0x80)
+                    if (utf8Bytes[j] < 0x80)
                     {
-                        U = u7buffer[j];
+                        U = utf8Bytes[j];
                         bytes = 0;
                     }
-                    else if (u7buffer[j] < 0xC2) return "";
-                    else if (u7buffer[j] < 0xE0)
+                    else if (utf8Bytes[j] < 0xC2) return "";
+                    else if (utf8Bytes[j] < 0xE0)
                     {
-                        U = u7buffer[j] & 0x1F;
+                        U = utf8Bytes[j] & 0x1F;
                         bytes = 1;
                     }
-                    else if (u7buffer[j] < 0xF0)
+                    else if (utf8Bytes[j] < 0xF0)
                     {
-                        U = u7buffer[j] & 0x0F;
+                        U = utf8Bytes[j] & 0x0F;
                         bytes = 2;
                     }
-                    else if (u7buffer[j] < 0xF8)
+                    else if (utf8Bytes[j] < 0xF8)
                     {
-                        U = u7buffer[j] & 0x07;
+                        U = utf8Bytes[j] & 0x07;
                         bytes = 3;
                     }
-                    else if (u7buffer[j] < 0xFC)
+                    else if (utf8Bytes[j] < 0xFC)
                     {
-                        U = u7buffer[j] & 0x03;
+                        U = utf8Bytes[j] & 0x03;
                         bytes = 4;
                     }
-                    else if (u7buffer[j] < 0xFE)
+                    else if (utf8Bytes[j] < 0xFE)
                     {
-                        U = u7buffer[j] & 0x01;
+                        U = utf8Bytes[j] & 0x01;
                         bytes = 5;
                     }
                     else return "";
@@ -401,9 +397,9 @@ namespace Evvelio.Util
                     --remaining;
                     for (int k = 0; k < bytes; ++k)
                     {
-                        if ((u7buffer[j + k] & 0xC0) != 0x80) return "";
+                        if ((utf8Bytes[j + k] & 0xC0) != 0x80) return "";
 
-                        U = U << 6 | u7buffer[j + k] & 0x3F;
+                        U = U << 6 | utf8Bytes[j + k] & 0x3F;
                     }
 
                     if (bytes > 1)
@@ -421,10 +417,10 @@ namespace Evvelio.Util
                     // Visualizable chars
                     if ((U < 0x20) || (U >= 0x7f))
                     {
-                        if (!plg)
+                        if (!inShiftedRun)
                         {
                             utf7.Append('&');
-                            plg = true;
+                            inShiftedRun = true;
                             encode = 0;
                             qty = 10;
                         }
@@ -451,7 +447,7 @@ namespace Evvelio.Util
                     }
                     else
                     {
-                        if (plg)
+                        if (inShiftedRun)
                         {
                             // qty above 10 means leftover bits are pending, so a final padded
                             // group is written before the closing '-'.
@@ -460,7 +456,7 @@ namespace Evvelio.Util
                                 utf7.Append(chars[encode]);
                             }
                             utf7.Append('-');
-                            plg = false;
+                            inShiftedRun = false;
                         }
                         utf7.Append((char)U);
                         if (U == '&')
@@ -474,7 +470,7 @@ namespace Evvelio.Util
             }
 
             // A shifted run still open at the end is closed the same way.
-            if (plg) 
+            if (inShiftedRun) 
             {
                 if (qty > 10)
                 {
