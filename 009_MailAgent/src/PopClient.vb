@@ -70,8 +70,7 @@ Public Class PopClient
             If oPop.Connected Then Disconnect()
 
             ' Only the first resolved address is used.
-            Dim iP As IPAddress = Dns.GetHostEntry(oMailAccount.oPOPSettings.sPOPAddr).AddressList(0)
-            oPop.MailServer = iP.ToString
+            oPop.MailServer = Dns.GetHostEntry(oMailAccount.oPOPSettings.sPOPAddr).AddressList(0).ToString
             oPop.MailPort = CInt(oMailAccount.oPOPSettings.sPOPPort)
 
             oPop.User = oMailAccount.oPOPSettings.sPOPUser

@@ -203,8 +203,7 @@ Imports DirectMailClient.Email.Tools
         If Not Connect(oAcc) Then
             Exit Sub
         End If
-        Dim oFolderNames As New List(Of String)(New String() {"Inbox", "Sent", "Trash", "Drafts"})
-        For Each sF As String In oFolderNames
+        For Each sF As String In New List(Of String)(New String() {"Inbox", "Sent", "Trash", "Drafts"})
             Dim selInfo As MailboxSelectionInfo
             Try
                 selInfo = oImap.Examine(sF)
@@ -337,8 +336,7 @@ Imports DirectMailClient.Email.Tools
             Return Nothing
         End If
         lResultList.Clear()
-        Dim strCriteria As New StringSearchCriteria("HEADER", "Message-ID """ + markedMsgInfo.sMessageID + """")
-        lResultList = Me.oImap.ListMessages(strCriteria)
+        lResultList = Me.oImap.ListMessages(New StringSearchCriteria("HEADER", "Message-ID """ + markedMsgInfo.sMessageID + """"))
         If lResultList Is Nothing Then
             Return Nothing
         End If
@@ -500,8 +498,7 @@ Imports DirectMailClient.Email.Tools
             Dim bErrors As Boolean
             Dim oFolderEntries As New ImapFoldersXML
             bErrors = False
-            Dim oMailboxes As IEnumerable(Of Evvelio.Net.Mail.Imap.Mailbox) = oImap.ListMailboxes(Nothing, False)
-            For Each Mbox As Evvelio.Net.Mail.Imap.Mailbox In oMailboxes
+            For Each Mbox As Evvelio.Net.Mail.Imap.Mailbox In oImap.ListMailboxes(Nothing, False)
                 If Not EnumerateMaiboxes(oFolderEntries, Mbox) Then
                     bErrors = True
                 End If
@@ -628,9 +625,7 @@ Imports DirectMailClient.Email.Tools
                 serializer.Serialize(sw, msgInfo)
                 Dim buffer As Byte() = Encoding.UTF8.GetBytes(sw.ToString())
                 sw.Close()
-                Dim oMessage As New OpenNETCF.WindowsCE.Messaging.Message(buffer)
-                Dim crStatus As OpenNETCF.WindowsCE.Messaging.ReadWriteResult = omaP2PQueue.Send(oMessage)
-                If crStatus <> OpenNETCF.WindowsCE.Messaging.ReadWriteResult.Success Then
+                If omaP2PQueue.Send(New OpenNETCF.WindowsCE.Messaging.Message(buffer)) <> OpenNETCF.WindowsCE.Messaging.ReadWriteResult.Success Then
                     Return 0
                 End If
                 msg = Nothing
@@ -655,17 +650,14 @@ Imports DirectMailClient.Email.Tools
             End If
 
             ' Select the current folder
-            Dim selInfo As MailboxSelectionInfo = oImap.Select(mailbox_name)
-
-            If selInfo Is Nothing Then
+            If oImap.Select(mailbox_name) Is Nothing Then
                 Exit Sub
             End If
             ' Serialize all folder related info from a sequence to ANOTHER, in a FILE.
             Dim sFolderInfoFileName As String = DirectMailClient.EmailClientAppSettings.Instance.RootDirectoryPath + "Temporary\" + util.ConvertStringToValidFileName(mailbox_name) + "_" + oAcc.sAccountUID + ".xml"
 
             ' IMAP SEARCH command
-            Dim oMessageSearch As New SearchCriteria()
-            Dim searchResults As MessageSequence = oImap.SearchMessages(oMessageSearch)
+            Dim searchResults As MessageSequence = oImap.SearchMessages(New SearchCriteria())
 
             ' With no search results the saved set is deleted and the method exits without
             ' posting folder info or an error.
@@ -702,8 +694,7 @@ Imports DirectMailClient.Email.Tools
             Dim iLast20Seqs As New MessageSequence
             Dim iLastSeq As New MessageSequence
             If Me.crtImapOperation = util.eIMAPOperations.IMAP_GET_MESSAGES_INFO Or Me.crtImapOperation = util.eIMAPOperations.MAIL_LIST Then
-                Dim diffSeq As IEnumerable(Of Integer) = searchResults.Difference(previousMessageSeq)
-                messagesToBeFetched.AddRange(diffSeq)
+                messagesToBeFetched.AddRange(searchResults.Difference(previousMessageSeq))
                 Dim iCount As Integer = 0
                 If messagesToBeFetched.Count > 0 Then
                     ' This walks the difference from its last entry back, taking at most
@@ -736,8 +727,7 @@ Imports DirectMailClient.Email.Tools
                 ' dropped here. The loop runs over the copy in messagesToBeFetched, so
                 ' removing items from previousMessageSeq does not disturb the list being
                 ' walked.
-                Dim iDifferenceSeq As IEnumerable(Of Integer) = previousMessageSeq.Difference(searchResults)
-                iLastSeq.AddRange(iDifferenceSeq)
+                iLastSeq.AddRange(previousMessageSeq.Difference(searchResults))
                 If iLastSeq.Count > 0 Then
                     For i As Integer = 0 To messagesToBeFetched.Count - 1
                         For z As Integer = 0 To iLastSeq.Count - 1
@@ -784,8 +774,7 @@ Imports DirectMailClient.Email.Tools
 
             Dim lFoundMessages As New List(Of Evvelio.Net.Mail.Imap.MessageInfo)
             Dim oCriteriaCollection As New SearchCriteriaCollection
-            Dim oStrCriteria As New StringSearchCriteria("HEADER", "Message-ID """ + messageUID + """")
-            oCriteriaCollection.Add(oStrCriteria)
+            oCriteriaCollection.Add(New StringSearchCriteria("HEADER", "Message-ID """ + messageUID + """"))
             oImap.Select(mailbox_name)
             lFoundMessages = oImap.ListMessages(oCriteriaCollection)
             If lFoundMessages Is Nothing OrElse lFoundMessages.Count <= 0 Then
@@ -835,8 +824,7 @@ Imports DirectMailClient.Email.Tools
 
             Dim lFoundMessages As New List(Of Evvelio.Net.Mail.Imap.MessageInfo)
             Dim oCriteriaCollection As New SearchCriteriaCollection
-            Dim oStrCriteria As New StringSearchCriteria("HEADER", "Message-ID """ + messageUID + """")
-            oCriteriaCollection.Add(oStrCriteria)
+            oCriteriaCollection.Add(New StringSearchCriteria("HEADER", "Message-ID """ + messageUID + """"))
             oImap.Select(mailbox_name)
             lFoundMessages = oImap.ListMessages(oCriteriaCollection)
             If lFoundMessages Is Nothing OrElse lFoundMessages.Count <= 0 Then
