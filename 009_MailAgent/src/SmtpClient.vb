@@ -78,8 +78,8 @@ Public Class SmtpClient
         Dim sMessagePath As String = Path.Combine(emlFilePath, emlFileName)
         ' The server copy path is taken only when the operation is not NoCopy and a sent folder is
         ' configured. Otherwise the file is moved to local Sent Items.
-        Dim altArgs As Boolean = (Not (Me.crtSMTPOperation = util.eSMTPOperations.NoCopy))
-        If (altArgs AndAlso String.IsNullOrEmpty(Me.oAcc.oIMAPSettings.sUserSelectedSentFolder)) Then altArgs = False
+        Dim bCopyOnServer As Boolean = (Not (Me.crtSMTPOperation = util.eSMTPOperations.NoCopy))
+        If (bCopyOnServer AndAlso String.IsNullOrEmpty(Me.oAcc.oIMAPSettings.sUserSelectedSentFolder)) Then bCopyOnServer = False
         Dim alertMsg As Microsoft.WindowsCE.Forms.Message = Microsoft.WindowsCE.Forms.Message.Create(Me.clientWnd, _
                                                                                                      util.UWM_MA_SMTP_SENDING_MESSAGE, _
                                                                                                      IntPtr.Zero, _
@@ -162,7 +162,7 @@ Public Class SmtpClient
         ' file is deleted only after the upload, because UploadToIMAPFolder reads it from
         ' sMessagePath; a failed upload moves it to local Sent Items instead. The other IMAP
         ' calls' return values are not checked, so completion is posted either way.
-        If altArgs Then
+        If bCopyOnServer Then
             Me.DeleteFromIMAPFolder(Me.oAcc, _
                                     Me.sMessageUID, _
                                     Me.oAcc.oIMAPSettings.sUserSelectedDraftsFolder)
