@@ -580,31 +580,31 @@ Imports DirectMailClient.Email.Tools
             Exit Sub
         End If
         Try
-            Dim oProtocolInfo As New DirectMailClient.util.IMAPFolderInfoStruct
+            Dim oFolderInfo As New DirectMailClient.util.IMAPFolderInfoStruct
             Dim reply As Message
             Dim selInfo As MailboxSelectionInfo = oImap.Examine(sFolderName)
 
             If Not selInfo Is Nothing Then
-                oProtocolInfo.iMessagesCount = selInfo.MessageCount
-                oProtocolInfo.iRecentMessages = selInfo.Unseen
-                oProtocolInfo.sFolderName = sFolderName
-                oProtocolInfo.sAccountUID = oAcc.sAccountUID
+                oFolderInfo.iMessagesCount = selInfo.MessageCount
+                oFolderInfo.iRecentMessages = selInfo.Unseen
+                oFolderInfo.sFolderName = sFolderName
+                oFolderInfo.sAccountUID = oAcc.sAccountUID
             End If
 
-            Dim cds1 As New DirectMailClient.util.COPYDATASTRUCT
-            cds1.dwData = 1
-            cds1.cbData = Marshal.SizeOf(GetType(DirectMailClient.util.IMAPFolderInfoStruct))
-            cds1.lpData = Marshal.AllocHGlobal(cds1.cbData)
+            Dim cds As New DirectMailClient.util.COPYDATASTRUCT
+            cds.dwData = 1
+            cds.cbData = Marshal.SizeOf(GetType(DirectMailClient.util.IMAPFolderInfoStruct))
+            cds.lpData = Marshal.AllocHGlobal(cds.cbData)
             ' False is passed because the buffer was just allocated and holds no earlier
             ' structure to release.
-            Marshal.StructureToPtr(oProtocolInfo, cds1.lpData, False)
-            Dim cds2 As IntPtr = Marshal.AllocHGlobal(Marshal.SizeOf(cds1))
-            Marshal.StructureToPtr(cds1, cds2, False)
-            reply = Message.Create(clientWnd, DirectMailClient.util.WM_COPYDATA, New System.IntPtr(1), cds2)
+            Marshal.StructureToPtr(oFolderInfo, cds.lpData, False)
+            Dim pcds As IntPtr = Marshal.AllocHGlobal(Marshal.SizeOf(cds))
+            Marshal.StructureToPtr(cds, pcds, False)
+            reply = Message.Create(clientWnd, DirectMailClient.util.WM_COPYDATA, New System.IntPtr(1), pcds)
             MessageWindow.SendMessage(reply)
             Dim result As Integer = reply.Result.ToInt32
-            Marshal.FreeHGlobal(cds1.lpData)
-            Marshal.FreeHGlobal(cds2)
+            Marshal.FreeHGlobal(cds.lpData)
+            Marshal.FreeHGlobal(pcds)
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
             PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.FETCHING_FOLDERS_LIST_FAILED), IntPtr.Zero))
