@@ -203,10 +203,10 @@ Imports DirectMailClient.Email.Tools
         If Not Connect(oAcc) Then
             Exit Sub
         End If
-        For Each sF As String In New List(Of String)(New String() {"Inbox", "Sent", "Trash", "Drafts"})
+        For Each sFolder As String In New List(Of String)(New String() {"Inbox", "Sent", "Trash", "Drafts"})
             Dim selInfo As MailboxSelectionInfo
             Try
-                selInfo = oImap.Examine(sF)
+                selInfo = oImap.Examine(sFolder)
                 If Not selInfo Is Nothing Then
                     Continue For
                 End If
@@ -215,8 +215,8 @@ Imports DirectMailClient.Email.Tools
                 LogEC.LogIt(ex.ToString())
             End Try
             Try
-                oImap.CreateMailbox(Nothing, sF)
-                oImap.Subscribe(sF)
+                oImap.CreateMailbox(Nothing, sFolder)
+                oImap.Subscribe(sFolder)
             Catch ex As Exception
                 LogEC.LogIt(ex.ToString())
                 bErrors = True
@@ -692,7 +692,7 @@ Imports DirectMailClient.Email.Tools
 
             Dim startFrom As Integer = 0
             Dim iLast20Seqs As New MessageSequence
-            Dim iLastSeq As New MessageSequence
+            Dim iVanishedSeqs As New MessageSequence
             If Me.crtImapOperation = util.eIMAPOperations.IMAP_GET_MESSAGES_INFO Or Me.crtImapOperation = util.eIMAPOperations.MAIL_LIST Then
                 messagesToBeFetched.AddRange(searchResults.Difference(previousMessageSeq))
                 Dim iCount As Integer = 0
@@ -722,16 +722,16 @@ Imports DirectMailClient.Email.Tools
             If previousMessageSeq.Count > 0 Then
                 messagesToBeFetched.Clear()
                 messagesToBeFetched.AddRange(previousMessageSeq)
-                iLastSeq.Clear()
+                iVanishedSeqs.Clear()
                 ' Sequence numbers the client knows but the server no longer returns are
                 ' dropped here. The loop runs over the copy in messagesToBeFetched, so
                 ' removing items from previousMessageSeq does not disturb the list being
                 ' walked.
-                iLastSeq.AddRange(previousMessageSeq.Difference(searchResults))
-                If iLastSeq.Count > 0 Then
+                iVanishedSeqs.AddRange(previousMessageSeq.Difference(searchResults))
+                If iVanishedSeqs.Count > 0 Then
                     For i As Integer = 0 To messagesToBeFetched.Count - 1
-                        For z As Integer = 0 To iLastSeq.Count - 1
-                            If messagesToBeFetched(i) = iLastSeq(z) Then
+                        For z As Integer = 0 To iVanishedSeqs.Count - 1
+                            If messagesToBeFetched(i) = iVanishedSeqs(z) Then
                                 previousMessageSeq.Remove(messagesToBeFetched(i))
                             End If
                         Next
