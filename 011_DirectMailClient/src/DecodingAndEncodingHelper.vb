@@ -488,9 +488,7 @@ Public Class DecodingAndEncodingHelper
                 ' This comparison is exact, unlike the trimmed prefix checks above. Any other part
                 ' type is appended as charset-decoded text.
                 If oMime.PartContentType(i) = "text/html" Then
-                    Dim partText As String
-                    partText = DecodeTextUsingCharset(oMime.PartDecodedString(i), ResturnCharSetName(oMime.PartContentTypeAttr(i)))
-                    extractedMessage &= HTMLtoPlainText(partText)
+                    extractedMessage &= HTMLtoPlainText(DecodeTextUsingCharset(oMime.PartDecodedString(i), ResturnCharSetName(oMime.PartContentTypeAttr(i))))
                     Continue For
                 End If
 
@@ -515,9 +513,7 @@ Public Class DecodingAndEncodingHelper
                 End If
 
                 If oMime.PartContentType(i) = "text/html" Then
-                    Dim partText As String
-                    partText = DecodeTextUsingCharset(oMime.PartDecodedString(i), ResturnCharSetName(oMime.PartContentTypeAttr(i)))
-                    extractedMessage &= HTMLtoPlainText(partText)
+                    extractedMessage &= HTMLtoPlainText(DecodeTextUsingCharset(oMime.PartDecodedString(i), ResturnCharSetName(oMime.PartContentTypeAttr(i))))
                     Continue For
                 End If
 
@@ -553,9 +549,7 @@ Public Class DecodingAndEncodingHelper
                 If oUsedMime.PartContentType(i) = ReturnRequestedContentType(RequestedMessageFormat) Then
                     bFormatFound = True
                     If RequestedMessageFormat = util.eMessageFormats.HTML Then
-                        Dim partText As String
-                        partText = DecodeTextUsingCharset(oUsedMime.PartDecodedString(i), ResturnCharSetName(oUsedMime.PartContentTypeAttr(i)))
-                        sMessage &= HTMLtoPlainText(partText)
+                        sMessage &= HTMLtoPlainText(DecodeTextUsingCharset(oUsedMime.PartDecodedString(i), ResturnCharSetName(oUsedMime.PartContentTypeAttr(i))))
                     Else
                         sMessage = DecodeTextUsingCharset(oUsedMime.PartDecodedString(i), ResturnCharSetName(oUsedMime.PartContentTypeAttr(i)))
                     End If
@@ -571,10 +565,7 @@ Public Class DecodingAndEncodingHelper
 
                 If Not IsAttachment(oUsedMime, i) Then
                     If oUsedMime.PartContentType(i).Trim().StartsWith("text/html") Then
-                        Dim partText As String
-                        partText = DecodeTextUsingCharset(oUsedMime.PartDecodedString(i), ResturnCharSetName(oUsedMime.PartContentTypeAttr(i)))
-
-                        sMessage += HTMLtoPlainText(partText)
+                        sMessage += HTMLtoPlainText(DecodeTextUsingCharset(oUsedMime.PartDecodedString(i), ResturnCharSetName(oUsedMime.PartContentTypeAttr(i))))
 
                         Exit For
                     Else
@@ -603,8 +594,7 @@ Public Class DecodingAndEncodingHelper
             eventCategoryStringBuilder.AppendLine("CC: " & EncodeEmailAddresses(oMailMessage.cc))
             eventCategoryStringBuilder.AppendLine("BCC: " & EncodeEmailAddresses(oMailMessage.bcc))
             eventCategoryStringBuilder.AppendLine("Subject: " & EncodeSingleText(oMailMessage.subject))
-            Dim eventCategoryVersion = System.Reflection.Assembly.GetExecutingAssembly().GetName()
-            Dim version = eventCategoryVersion.Version
+            Dim version = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version
             If version IsNot Nothing Then
                 eventCategoryStringBuilder.AppendLine("X-Mailer: Pronto Email Client " & (version.Major) & "." & (version.Minor))
             End If
@@ -1134,9 +1124,8 @@ Public Class DecodingAndEncodingHelper
 
         ' Encode with quoted-printable for UTF8
         Dim sEncoding As String = System.Text.Encoding.UTF8.WebName
-        Dim arrText As String() = EncodeUTF8TextToQuotedPrintable(sText)
 
-        For Each s As String In arrText
+        For Each s As String In EncodeUTF8TextToQuotedPrintable(sText)
             Dim l As String = s
             ' Underscores are escaped before spaces are turned into underscores, because in this Q
             ' form an underscore decodes as a space. A ? is escaped because it delimits the

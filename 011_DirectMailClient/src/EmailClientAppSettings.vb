@@ -31,8 +31,7 @@ Public Class EmailClientAppSettings
             Return False
         End Try
 
-        Dim x As New System.Xml.Serialization.XmlSerializer(GetType(EmailClientAppSettings))
-        x.Serialize(fs, Me)
+        Call New System.Xml.Serialization.XmlSerializer(GetType(EmailClientAppSettings)).Serialize(fs, Me)
 
         fs.Close()
         Return True
@@ -58,8 +57,7 @@ Public Class EmailClientAppSettings
         End If
 
         Try
-            Dim x As New System.Xml.Serialization.XmlSerializer(GetType(EmailClientAppSettings))
-            Settings = TryCast(x.Deserialize(fs), EmailClientAppSettings)
+            Settings = TryCast(New System.Xml.Serialization.XmlSerializer(GetType(EmailClientAppSettings)).Deserialize(fs), EmailClientAppSettings)
         Catch ex As Exception
             fs.Close()
             Return Settings ' Bad file format

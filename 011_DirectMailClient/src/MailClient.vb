@@ -324,8 +324,7 @@ Public Class MailClient
             End If
             ' Posted, so bProcessingInMA is set from the message loop. LOCAL and SMTP starts use
             ' SendMessage, which handles it before returning.
-            Dim startMessage = Microsoft.WindowsCE.Forms.Message.Create(Me.Hwnd, UWM_MA_STARTED, IntPtr.Zero, IntPtr.Zero)
-            MessageWindow.PostMessage(startMessage)
+            MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(Me.Hwnd, UWM_MA_STARTED, IntPtr.Zero, IntPtr.Zero))
         Catch ex As Exception
             oDirectMUA = Nothing
             MAHandleOperationError(currentOperation, eMailClientErrors.CANNOT_START_IMAP_OPERATION, 1)
@@ -394,8 +393,7 @@ Public Class MailClient
     Public totalNrOfReceivedMessages As Integer = 0
 
     Private Function CheckIfReceiveIsComplete() As Boolean
-        Dim nrOfPopAccounts = accounts.ActivePOPAccountsForReceiving.Count
-        Return nrOfPopAccounts = crtReceiveAccountNr
+        Return accounts.ActivePOPAccountsForReceiving.Count = crtReceiveAccountNr
     End Function
 
     ''' <summary>
@@ -464,8 +462,7 @@ Public Class MailClient
         ' Exited may be raised off the window's thread. Posting UWM_MA_EXITED with the exit code
         ' as WParam lets WndProc finish the operation on the message loop, like the agent's own
         ' messages.
-        Dim exitMessage = Microsoft.WindowsCE.Forms.Message.Create(Me.Hwnd, UWM_MA_EXITED, New IntPtr(oDirectMUA.ExitCode), IntPtr.Zero)
-        MessageWindow.PostMessage(exitMessage)
+        MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(Me.Hwnd, UWM_MA_EXITED, New IntPtr(oDirectMUA.ExitCode), IntPtr.Zero))
     End Sub
 
     Private Sub ReceiveMessagesFromAccount(ByVal sAccountEmailAddress As String)
@@ -490,8 +487,7 @@ Public Class MailClient
                 MAHandleOperationError(currentOperation, eMailClientErrors.CANNOT_START_POP_OPERATION, 1)
                 Return
             End If
-            Dim startMessage = Microsoft.WindowsCE.Forms.Message.Create(Me.Hwnd, UWM_MA_STARTED, IntPtr.Zero, IntPtr.Zero)
-            MessageWindow.PostMessage(startMessage)
+            MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(Me.Hwnd, UWM_MA_STARTED, IntPtr.Zero, IntPtr.Zero))
         Catch ex As Exception
             oDirectMUA = Nothing
             MAHandleOperationError(currentOperation, eMailClientErrors.CANNOT_START_POP_OPERATION, 1)
@@ -604,8 +600,7 @@ Public Class MailClient
                 MAHandleOperationError(currentOperation, eMailClientErrors.CANNOT_START_IMAP_OPERATION, 1)
                 Return
             End If
-            Dim startMessage = Microsoft.WindowsCE.Forms.Message.Create(Me.Hwnd, UWM_MA_STARTED, IntPtr.Zero, IntPtr.Zero)
-            MessageWindow.SendMessage(startMessage)
+            MessageWindow.SendMessage(Microsoft.WindowsCE.Forms.Message.Create(Me.Hwnd, UWM_MA_STARTED, IntPtr.Zero, IntPtr.Zero))
         Catch ex As Exception
             oDirectMUA = Nothing
             MAHandleOperationError(currentOperation, eMailClientErrors.CANNOT_START_IMAP_OPERATION, 1)
@@ -632,8 +627,7 @@ Public Class MailClient
                 MAHandleOperationError(currentOperation, eMailClientErrors.UNKNOWN_ERROR, 1)
                 Return
             End If
-            Dim startMessage = Microsoft.WindowsCE.Forms.Message.Create(Me.Hwnd, UWM_MA_STARTED, IntPtr.Zero, IntPtr.Zero)
-            MessageWindow.SendMessage(startMessage)
+            MessageWindow.SendMessage(Microsoft.WindowsCE.Forms.Message.Create(Me.Hwnd, UWM_MA_STARTED, IntPtr.Zero, IntPtr.Zero))
         Catch ex As Exception
             oDirectMUA = Nothing
             MAHandleOperationError(currentOperation, eMailClientErrors.UNKNOWN_ERROR, 1)
@@ -790,9 +784,8 @@ Public Class MailClient
             Dim msgResult As OpenNETCF.WindowsCE.Messaging.ReadWriteResult = oMAP2PMessageQueue.Receive(m)
             ' Each queue entry is one UTF-8 XML document. It is a MailMessage for POP and a
             ' Evvelio.Net.Mail.Imap.MessageInfo for every other mode.
-            Dim strXML As String = System.Text.Encoding.UTF8.GetString(m.MessageBytes, 0, m.MessageBytes.Length)
 
-            Dim stringReader As New StringReader(strXML)
+            Dim stringReader As New StringReader(System.Text.Encoding.UTF8.GetString(m.MessageBytes, 0, m.MessageBytes.Length))
             Dim readXmlFromQueue As XmlTextReader = New XmlTextReader(stringReader)
 
             If currentOperation.currentEmailOperationMode = eMailOperationMode.POP Then

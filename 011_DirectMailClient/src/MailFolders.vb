@@ -189,8 +189,7 @@ Imports Microsoft.WindowsCE.Forms
     Public Function RenameFolder(ByVal oFolder As MailFolder, ByVal sNewName As String, ByVal oMailClient As MailClient) As Boolean
         If Not IsFolderValidForDeleteRename(oFolder.name) Then Return False
         If oFolder.type = util.FolderType.IMAP_FOLDER Then
-            Dim oAccount As Account = oMailClient.accounts.ReturnAccountBasedOnAccountUID(oFolder.accountUID)
-            oMailClient.emailOperationsQueue.EnqueueOperation(New MailOperation(util.eMailOperationMode.IMAP, util.eIMAPOperations.RENAME_FOLDER, oAccount.sEmailAddress, Nothing, sNewName, oFolder.name), oMailClient)
+            oMailClient.emailOperationsQueue.EnqueueOperation(New MailOperation(util.eMailOperationMode.IMAP, util.eIMAPOperations.RENAME_FOLDER, oMailClient.accounts.ReturnAccountBasedOnAccountUID(oFolder.accountUID).sEmailAddress, Nothing, sNewName, oFolder.name), oMailClient)
             Return True
         End If
         If Not util.IsValidFolderName(sNewName) OrElse LocalFolder(sNewName) IsNot Nothing Then Return False
@@ -204,8 +203,7 @@ Imports Microsoft.WindowsCE.Forms
     Public Function DeleteFolder(ByVal oFolder As MailFolder, ByVal oMailClient As MailClient) As Boolean
         If Not IsFolderValidForDeleteRename(oFolder.name) Then Return False
         If oFolder.type = util.FolderType.IMAP_FOLDER Then
-            Dim oAccount As Account = oMailClient.accounts.ReturnAccountBasedOnAccountUID(oFolder.accountUID)
-            oMailClient.emailOperationsQueue.EnqueueOperation(New MailOperation(util.eMailOperationMode.IMAP, util.eIMAPOperations.DELETE_FOLDER, oAccount.sEmailAddress, Nothing, Nothing, oFolder.name), oMailClient)
+            oMailClient.emailOperationsQueue.EnqueueOperation(New MailOperation(util.eMailOperationMode.IMAP, util.eIMAPOperations.DELETE_FOLDER, oMailClient.accounts.ReturnAccountBasedOnAccountUID(oFolder.accountUID).sEmailAddress, Nothing, Nothing, oFolder.name), oMailClient)
             Return True
         End If
         If IO.Directory.Exists(rootDirectory & oFolder.name) Then IO.Directory.Delete(rootDirectory & oFolder.name, True)

@@ -42,8 +42,7 @@ Public Class clsListOfMessagesLeftOnServer
             Return Nothing
         End Try
         Try
-            Dim x As New System.Xml.Serialization.XmlSerializer(GetType(clsListOfMessagesLeftOnServer))
-            Settings = TryCast(x.Deserialize(fs), clsListOfMessagesLeftOnServer)
+            Settings = TryCast(New System.Xml.Serialization.XmlSerializer(GetType(clsListOfMessagesLeftOnServer)).Deserialize(fs), clsListOfMessagesLeftOnServer)
         Catch ex As Exception
             fs.Close()
             Return Nothing
@@ -62,8 +61,7 @@ Public Class clsListOfMessagesLeftOnServer
             If Not fs Is Nothing Then fs.Close()
             Return False
         End Try
-        Dim x As New System.Xml.Serialization.XmlSerializer(GetType(clsListOfMessagesLeftOnServer))
-        x.Serialize(fs, Me)
+        Call New System.Xml.Serialization.XmlSerializer(GetType(clsListOfMessagesLeftOnServer)).Serialize(fs, Me)
 
         fs.Close()
         Return True

@@ -278,8 +278,7 @@ Public Module util
     Public Function IsMessageDownloadableOrSendable(ByVal iSize As Integer, ByVal sRootDirectory As String) As Boolean
         If IsMessageLimitExceeded(iSize) Then Return False
         Try
-            Dim oDrive As New DriveInfo(Path.GetPathRoot(Path.GetFullPath(sRootDirectory)))
-            Return oDrive.AvailableFreeSpace > 2L * iSize
+            Return New DriveInfo(Path.GetPathRoot(Path.GetFullPath(sRootDirectory))).AvailableFreeSpace > 2L * iSize
         Catch ex As Exception
             Return True
         End Try
