@@ -583,36 +583,36 @@ Public Class DecodingAndEncodingHelper
     Private Shared Function WriteHeaderDataToEmailFile(oMailMessage As MailMessage, fileNameWithPath As String) _
                                                         As Boolean
         Try
-            Dim eventCategoryStringBuilder As New System.Text.StringBuilder()
-            eventCategoryStringBuilder.AppendLine("Message-ID: " & oMailMessage.messageID)
+            Dim headersBuilder As New System.Text.StringBuilder()
+            headersBuilder.AppendLine("Message-ID: " & oMailMessage.messageID)
             ' RFC 5322 form: English day and month names, and the zone as +hhmm without a colon.
-            eventCategoryStringBuilder.AppendLine("Date: " & Regex.Replace(oMailMessage.dateMsg.ToString("ddd, dd MMM yyyy HH':'mm':'ss zzzz", Globalization.CultureInfo.InvariantCulture), ":(\d\d)$", "$1"))
+            headersBuilder.AppendLine("Date: " & Regex.Replace(oMailMessage.dateMsg.ToString("ddd, dd MMM yyyy HH':'mm':'ss zzzz", Globalization.CultureInfo.InvariantCulture), ":(\d\d)$", "$1"))
             ' Display names and the subject go through EncodeSingleText, while the address parts
             ' are written as given.
-            eventCategoryStringBuilder.AppendLine("From: " & EncodeEmailAddresses(oMailMessage.from))
-            eventCategoryStringBuilder.AppendLine("To: " & EncodeEmailAddresses(oMailMessage.toField))
-            eventCategoryStringBuilder.AppendLine("CC: " & EncodeEmailAddresses(oMailMessage.cc))
-            eventCategoryStringBuilder.AppendLine("BCC: " & EncodeEmailAddresses(oMailMessage.bcc))
-            eventCategoryStringBuilder.AppendLine("Subject: " & EncodeSingleText(oMailMessage.subject))
+            headersBuilder.AppendLine("From: " & EncodeEmailAddresses(oMailMessage.from))
+            headersBuilder.AppendLine("To: " & EncodeEmailAddresses(oMailMessage.toField))
+            headersBuilder.AppendLine("CC: " & EncodeEmailAddresses(oMailMessage.cc))
+            headersBuilder.AppendLine("BCC: " & EncodeEmailAddresses(oMailMessage.bcc))
+            headersBuilder.AppendLine("Subject: " & EncodeSingleText(oMailMessage.subject))
             Dim version = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version
             If version IsNot Nothing Then
-                eventCategoryStringBuilder.AppendLine("X-Mailer: Pronto Email Client " & (version.Major) & "." & (version.Minor))
+                headersBuilder.AppendLine("X-Mailer: Pronto Email Client " & (version.Major) & "." & (version.Minor))
             End If
 
 
             ' FileMode.Create truncates any existing file. This header block must be written
             ' before the body is appended after it.
             Dim fs As New System.IO.FileStream(fileNameWithPath, System.IO.FileMode.Create)
-            Dim eventCategoryBinaryWriter As New System.IO.BinaryWriter(fs, System.Text.Encoding.Default)
+            Dim headersWriter As New System.IO.BinaryWriter(fs, System.Text.Encoding.Default)
 
             'write the headers data into the file and close it.
-            eventCategoryBinaryWriter.BaseStream.Position = 0
+            headersWriter.BaseStream.Position = 0
             ' No empty line is added after the headers. The encoded body, produced with
             ' IncludeHeaders=True, follows directly.
-            eventCategoryBinaryWriter.Write(System.Text.Encoding.Default.GetBytes(eventCategoryStringBuilder.ToString()))
-            eventCategoryBinaryWriter.Flush()
+            headersWriter.Write(System.Text.Encoding.Default.GetBytes(headersBuilder.ToString()))
+            headersWriter.Flush()
 
-            eventCategoryBinaryWriter.Close()
+            headersWriter.Close()
 
             fs.Close()
 
