@@ -23,9 +23,9 @@ Public Class DecodingAndEncodingHelper
     Public Shared Function HTMLtoPlainText(ByVal HTMLText As String) As String
         ' Htmlmailer turns the HTML into its text form, and entities left in that text are decoded
         ' afterwards.
-        Dim lobj As New Htmlmailer(sCode)
-        lobj.MessageHTML = HTMLText
-        Return DecodeXMLTags(lobj.MessageText)
+        Dim oMailer As New Htmlmailer(sCode)
+        oMailer.MessageHTML = HTMLText
+        Return DecodeXMLTags(oMailer.MessageText)
     End Function
 
     ''' <summary>
