@@ -180,16 +180,16 @@ Public Class DecodingAndEncodingHelper
     ''' This function retrieves the File Name for an attachment.
     ''' </summary>
     ''' <param name="oMime">The Mime object holding the attachment data</param>
-    ''' <param name="iPartCount">The part number for which Filename should be retrieved</param>
+    ''' <param name="iPartIndex">The part number for which Filename should be retrieved</param>
     ''' <returns>False if message body is empty.</returns>
     ''' <remarks>No attachment information needed.</remarks>
-    Private Shared Function GetAttachementFileNameFromPart(ByVal oMime As nsoftware.IPWorks.Mime, ByVal iPartCount As Integer, ByVal bGenerateFileName As Boolean) As String
-        Dim sFileName As String = oMime.PartFilename(iPartCount)
+    Private Shared Function GetAttachementFileNameFromPart(ByVal oMime As nsoftware.IPWorks.Mime, ByVal iPartIndex As Integer, ByVal bGenerateFileName As Boolean) As String
+        Dim sFileName As String = oMime.PartFilename(iPartIndex)
         If String.IsNullOrEmpty(sFileName) Then
             'Message has no actual attachment name - try to manually extract the name
             Try
                 'Try extracting the file name from the Content-Type-Attributes - name part
-                sFileName = Regex.Match(oMime.PartContentTypeAttr(iPartCount), "name=[""]{1}(?<name>[^""]+)""+").Groups("name").Value
+                sFileName = Regex.Match(oMime.PartContentTypeAttr(iPartIndex), "name=[""]{1}(?<name>[^""]+)""+").Groups("name").Value
             Catch ex As ArgumentException
                 sFileName = ""
             End Try
@@ -202,7 +202,7 @@ Public Class DecodingAndEncodingHelper
                 ' & binds looser than +, so the index is incremented first: part 2 of type
                 ' image/jpeg becomes "3.jpg". SaveAttachments generates names the same way, so it
                 ' can match these generated names.
-                sFileName = iPartCount + 1 & GetFileExtensionByContentType(oMime.PartContentType(iPartCount))
+                sFileName = iPartIndex + 1 & GetFileExtensionByContentType(oMime.PartContentType(iPartIndex))
             End If
         End If
         Return sFileName
@@ -212,33 +212,33 @@ Public Class DecodingAndEncodingHelper
     ''' This function checks if a part is an attachment.
     ''' </summary>
     ''' <param name="oMime">The Mime object holding the attachment data</param>
-    ''' <param name="iPartCount">The part number that is checked for attachment</param>
+    ''' <param name="iPartIndex">The part number that is checked for attachment</param>
     ''' <returns>False for the part is no attachment, true for the part is an attachment.</returns>
     ''' <remarks>No attachment information needed.</remarks>
-    Private Shared Function IsAttachment(ByVal oMime As nsoftware.IPWorks.Mime, ByVal iPartCount As Integer) As Boolean
+    Private Shared Function IsAttachment(ByVal oMime As nsoftware.IPWorks.Mime, ByVal iPartIndex As Integer) As Boolean
         'Was attachment saved well-formed by Content-Disposition?
-        If oMime.PartContentDisposition(iPartCount) = "attachment" Then
+        If oMime.PartContentDisposition(iPartIndex) = "attachment" Then
             Return True
         End If
 
         'Is attachment saved by Content-type of image, application or audio?
-        If oMime.PartContentType(iPartCount).Trim.StartsWith("image") _
-          Or oMime.PartContentType(iPartCount).Trim.StartsWith("application") _
-          Or oMime.PartContentType(iPartCount).Trim.StartsWith("audio") Then
+        If oMime.PartContentType(iPartIndex).Trim.StartsWith("image") _
+          Or oMime.PartContentType(iPartIndex).Trim.StartsWith("application") _
+          Or oMime.PartContentType(iPartIndex).Trim.StartsWith("audio") Then
             Return True
         End If
         ' This is reached only for parts with no exact "attachment" disposition and no image,
         ' application or audio type, so an inline image has already been counted above. Inline
         ' text and message/rfc822 parts count only when they carry a file name.
-        If oMime.PartContentDisposition(iPartCount).Trim.StartsWith("inline") Then
-            If Not oMime.PartContentType(iPartCount).Trim.StartsWith("text") AndAlso Not oMime.PartContentType(iPartCount).StartsWith("message/rfc822") Then
+        If oMime.PartContentDisposition(iPartIndex).Trim.StartsWith("inline") Then
+            If Not oMime.PartContentType(iPartIndex).Trim.StartsWith("text") AndAlso Not oMime.PartContentType(iPartIndex).StartsWith("message/rfc822") Then
                 Return True
             Else
                 'Try getting file name from part even if it is text
                 'In some instances we actually do get a filename from text
                 'Therefore we just need to try this and validate if this works
                 'If there is a file name present
-                Return Not String.IsNullOrEmpty(GetAttachementFileNameFromPart(oMime, iPartCount, False))
+                Return Not String.IsNullOrEmpty(GetAttachementFileNameFromPart(oMime, iPartIndex, False))
             End If
         End If
 
