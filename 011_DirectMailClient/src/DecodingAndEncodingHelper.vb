@@ -1048,10 +1048,10 @@ Public Class DecodingAndEncodingHelper
         Dim lstResult As New List(Of String)
 
         For iPos = 0 To sText.Length - 1
-            Dim myBytes As Byte() = System.Text.Encoding.UTF8.GetBytes(CStr(sText(iPos)))
+            Dim charBytes As Byte() = System.Text.Encoding.UTF8.GetBytes(CStr(sText(iPos)))
             sData &= sText(iPos)
 
-            iCodedLength += (myBytes.Length)
+            iCodedLength += (charBytes.Length)
 
 
             ' A chunk is closed once its UTF-8 byte count times three passes 64, since each byte
@@ -1060,10 +1060,10 @@ Public Class DecodingAndEncodingHelper
             ' character's bytes are never split across chunks. The last character always closes
             ' the final chunk.
             If (iCodedLength * 3 > 64) Or iPos = sText.Length - 1 Then
-                Dim myBytes2 As Byte() = System.Text.Encoding.UTF8.GetBytes(sData.ToString())
+                Dim chunkBytes As Byte() = System.Text.Encoding.UTF8.GetBytes(sData.ToString())
                 ' The UTF-8 bytes are turned into a string through the default code page so the
                 ' encoder sees one character per byte.
-                nc.DecodedData = System.Text.Encoding.Default.GetString(myBytes2, 0, myBytes2.Length)
+                nc.DecodedData = System.Text.Encoding.Default.GetString(chunkBytes, 0, chunkBytes.Length)
                 nc.Format = NetcodeFormats.fmtQP
                 nc.EncodeToString()
                 Dim enc As String = nc.EncodedData
@@ -1126,20 +1126,20 @@ Public Class DecodingAndEncodingHelper
         Dim sEncoding As String = System.Text.Encoding.UTF8.WebName
 
         For Each s As String In EncodeUTF8TextToQuotedPrintable(sText)
-            Dim l As String = s
+            Dim sChunk As String = s
             ' Underscores are escaped before spaces are turned into underscores, because in this Q
             ' form an underscore decodes as a space. A ? is escaped because it delimits the
             ' encoded word.
-            l = l.Replace("_", "=5F")
-            l = l.Replace("?", "=3F")
-            l = l.Replace(" "c, "_"c)
+            sChunk = sChunk.Replace("_", "=5F")
+            sChunk = sChunk.Replace("?", "=3F")
+            sChunk = sChunk.Replace(" "c, "_"c)
 
             If sResult = "" Then
-                sResult = String.Format(ptrn, sEncoding, "Q", l)
+                sResult = String.Format(ptrn, sEncoding, "Q", sChunk)
             Else
                 ' Each later chunk becomes a separate encoded word on a folded continuation line
                 ' that starts with CRLF and a space, so long text spans several header lines.
-                sResult &= vbCrLf & " " & String.Format(ptrn, sEncoding, "Q", l)
+                sResult &= vbCrLf & " " & String.Format(ptrn, sEncoding, "Q", sChunk)
             End If
         Next
         Return sResult
