@@ -749,11 +749,11 @@ Public Class MailClient
         End If
 
         'saving mail to local draft
-        Dim bOldValue As Boolean = oMailMessage.imapMessage
+        Dim bWasImapMessage As Boolean = oMailMessage.imapMessage
         oMailMessage.imapMessage = False
         folders.Drafts.AddMailMessage(oMailMessage, True, Me, True)
 
-        If bOldValue Then
+        If bWasImapMessage Then
             If Util.HasInternetConnection Then
                 If folders.Drafts(oAccount) IsNot Nothing Then folders.Drafts(oAccount).AddMailMessage(oMailMessage, True, Me, True)
             Else
