@@ -33,7 +33,7 @@ Public Class clsListOfMessagesLeftOnServer
     ''' </summary>
     Public Shared Function ReturnMessagesListFromFile(ByVal fileNameWithPath As String) As clsListOfMessagesLeftOnServer
         If String.IsNullOrEmpty(fileNameWithPath) Then Return Nothing
-        Dim Settings As clsListOfMessagesLeftOnServer
+        Dim oMessagesList As clsListOfMessagesLeftOnServer
         Dim fs As IO.Stream = Nothing
         Try
             fs = IO.File.Open(fileNameWithPath, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
@@ -42,13 +42,13 @@ Public Class clsListOfMessagesLeftOnServer
             Return Nothing
         End Try
         Try
-            Settings = TryCast(New System.Xml.Serialization.XmlSerializer(GetType(clsListOfMessagesLeftOnServer)).Deserialize(fs), clsListOfMessagesLeftOnServer)
+            oMessagesList = TryCast(New System.Xml.Serialization.XmlSerializer(GetType(clsListOfMessagesLeftOnServer)).Deserialize(fs), clsListOfMessagesLeftOnServer)
         Catch ex As Exception
             fs.Close()
             Return Nothing
         End Try
         fs.Close()
-        Return Settings
+        Return oMessagesList
     End Function
 
     Public Function SaveMessagesList(ByVal fileNameWithPath As String) As Boolean
