@@ -48,8 +48,7 @@ namespace Evvelio.Net.Storage.Dropbox
             HttpWebRequest request = Create(uri, "GET");
             // The request is passed as the async state so the callback can end the same request.
             request.BeginGetResponse((result) => {
-                HttpWebRequest r = result.AsyncState as HttpWebRequest;
-                EndGetResponse(operation, r, result, doneCallback);
+                EndGetResponse(operation, result.AsyncState as HttpWebRequest, result, doneCallback);
             }, request);
         }
 
@@ -61,8 +60,7 @@ namespace Evvelio.Net.Storage.Dropbox
             HttpWebRequest request = Create(uri, "POST");
             // No body is written, so the POST carries only what is in the URI.
             request.BeginGetResponse((result) => {
-                HttpWebRequest r = result.AsyncState as HttpWebRequest;
-                EndGetResponse(operation, r, result, doneCallback);
+                EndGetResponse(operation, result.AsyncState as HttpWebRequest, result, doneCallback);
             }, request);
         }
 

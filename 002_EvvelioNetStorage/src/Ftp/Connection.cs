@@ -87,8 +87,7 @@ namespace Evvelio.Net.Storage.Ftp
 
                 if (passiveMode)
                 {
-                    string passiveResponse = SwitchToPassiveMode();
-                    endPoint = GetEndPointFromPassiveResponse(passiveResponse); //hostname and port number
+                    endPoint = GetEndPointFromPassiveResponse(SwitchToPassiveMode()); //hostname and port number
                 }
 
                 // endPoint is only filled in when passiveMode is set, which the constructor always
@@ -139,8 +138,7 @@ namespace Evvelio.Net.Storage.Ftp
         {
             // A NOOP is sent straight to the socket and the reply is drained into a scratch
             // buffer, so it never reaches ReadResponse. The wait is at most 40 x 50 ms, about 2 s.
-            string poke = "NOOP\r\n";
-            byte[] pokeData = Encoding.GetBytes(poke);
+            byte[] pokeData = Encoding.GetBytes("NOOP\r\n");
             var buffer = new byte[256];
 
             try

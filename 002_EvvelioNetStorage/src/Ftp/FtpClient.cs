@@ -553,8 +553,7 @@ namespace Evvelio.Net.Storage.Ftp
                         {
                             // A canceled upload can leave a partial file, so a delete command is
                             // sent for it before the cancel is reported.
-                            string remotePath = FtpEntry.MakePath(CurrentFolder.Path, Path.GetFileName(localPath));
-                            this.connection.SendCommand("dele " + remotePath);
+                            this.connection.SendCommand("dele " + FtpEntry.MakePath(CurrentFolder.Path, Path.GetFileName(localPath)));
                             FireOperationCanceled(Operation.Upload,
                                 "Upload canceled by user");
                             return;

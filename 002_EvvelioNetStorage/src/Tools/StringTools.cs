@@ -10,9 +10,7 @@ namespace Evvelio.Net.Storage.Tools
         {
             // Each run of characters that are not allowed in Windows file names, or of line
             // breaks, is replaced with a single underscore; "a:*b" becomes "a_b".
-            Regex reg = new Regex("[\\\\/:\"*?<>|\\r\\n]+");
-            
-            return reg.Replace(filename, "_");
+            return new Regex("[\\\\/:\"*?<>|\\r\\n]+").Replace(filename, "_");
         }
 
         public static bool ContainsUnicodeCharacter(string input)

@@ -19,15 +19,13 @@ namespace Evvelio.Net.Storage.Dropbox.API
         public Uri GetDownloadUri(string path)
         {
             // Only the path is URL-encoded; BaseUri already ends with the root segment.
-            string url = string.Format("{0}{1}", BaseUri, OAuth.OAuthBase.UrlEncode(path));
-            return BuildGetUri(url);
+            return BuildGetUri(string.Format("{0}{1}", BaseUri, OAuth.OAuthBase.UrlEncode(path)));
         }
 
         public Uri GetPutUri(string path)
         {
             // Uploads use the files_put endpoint, which is not based on BaseUri.
-            string url = string.Format("{0}/{1}/files_put/{2}{3}", API_CONTENT, '1', root, OAuthBase.UrlEncode(path));
-            return BuildPutUri(url);
+            return BuildPutUri(string.Format("{0}/{1}/files_put/{2}{3}", API_CONTENT, '1', root, OAuthBase.UrlEncode(path)));
         }
     }
 }

@@ -22,26 +22,22 @@ namespace Evvelio.Net.Storage.Dropbox.API
         public Uri GetCopyUri(string source, string destination)
         {
             // Paths are encoded but culture is inserted as given.
-            string url = string.Format("{0}/copy?root={1}&from_path={2}&to_path={3}&locale={4}", BaseUri, root, OAuth.OAuthBase.UrlEncode(source), OAuth.OAuthBase.UrlEncode(destination), culture);
-            return BuildPostUri(url);
+            return BuildPostUri(string.Format("{0}/copy?root={1}&from_path={2}&to_path={3}&locale={4}", BaseUri, root, OAuth.OAuthBase.UrlEncode(source), OAuth.OAuthBase.UrlEncode(destination), culture));
         }
 
         public Uri GetCreateFolderUri(string path)
         {
-            string url = string.Format("{0}/create_folder?root={1}&path={2}&locale={3}", BaseUri, root, OAuth.OAuthBase.UrlEncode(path), culture);
-            return BuildPostUri(url);
+            return BuildPostUri(string.Format("{0}/create_folder?root={1}&path={2}&locale={3}", BaseUri, root, OAuth.OAuthBase.UrlEncode(path), culture));
         }
 
         public Uri GetDeleteUri(string path)
         {
-            string url = string.Format("{0}/delete?root={1}&path={2}&locale={3}", BaseUri, root, OAuth.OAuthBase.UrlEncode(path), culture);
-            return BuildPostUri(url);
+            return BuildPostUri(string.Format("{0}/delete?root={1}&path={2}&locale={3}", BaseUri, root, OAuth.OAuthBase.UrlEncode(path), culture));
         }
 
         public Uri GetMoveUri(string source, string destination)
         {
-            string url = string.Format("{0}/move?root={1}&from_path={2}&to_path={3}&locale={4}", BaseUri, root, OAuth.OAuthBase.UrlEncode(source), OAuth.OAuthBase.UrlEncode(destination), culture);
-            return BuildPostUri(url);
+            return BuildPostUri(string.Format("{0}/move?root={1}&from_path={2}&to_path={3}&locale={4}", BaseUri, root, OAuth.OAuthBase.UrlEncode(source), OAuth.OAuthBase.UrlEncode(destination), culture));
         }
 
         public override Error GetError(int code)

@@ -14,8 +14,7 @@ namespace Evvelio.Net.Storage.Dropbox.API
         /// </summary>
         public Uri GetMetadataUri(string path)
         {
-            string url = string.Format("{0}/metadata/{1}{2}?list=true&locale={3}", BaseUri, root, OAuthBase.UrlEncode(path ?? "/"), culture);
-            return BuildGetUri(url);
+            return BuildGetUri(string.Format("{0}/metadata/{1}{2}?list=true&locale={3}", BaseUri, root, OAuthBase.UrlEncode(path ?? "/"), culture));
         }
 
         /// <summary>
@@ -23,8 +22,7 @@ namespace Evvelio.Net.Storage.Dropbox.API
         /// </summary>
         public Uri GetMediaUri(string path)
         {
-            string url = string.Format("{0}/media/{1}{2}?locale={3}", BaseUri, root, OAuthBase.UrlEncode(path), culture);
-            return BuildPostUri(url);
+            return BuildPostUri(string.Format("{0}/media/{1}{2}?locale={3}", BaseUri, root, OAuthBase.UrlEncode(path), culture));
         }
 
         public override Error GetError(int code)

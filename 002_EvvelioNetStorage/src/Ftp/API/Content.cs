@@ -48,8 +48,7 @@ namespace Evvelio.Net.Storage.Ftp.API
                         return result;
 
                     // If the file exists, it should get overwritten. 
-                    string savePath = StringTools.CleanFileName(entry.ToString());
-                    string localPath = Path.Combine(localDir, savePath);
+                    string localPath = Path.Combine(localDir, StringTools.CleanFileName(entry.ToString()));
 
                     try
                     {

@@ -17,8 +17,7 @@ namespace Evvelio.Net.Tools
         {
             try
             {
-                var reader = new JsonTextReader(new System.IO.StringReader(json)) { DateParseHandling = DateParseHandling.None };
-                return ToObject(JToken.ReadFrom(reader));
+                return ToObject(JToken.ReadFrom(new JsonTextReader(new System.IO.StringReader(json)) { DateParseHandling = DateParseHandling.None }));
             }
             catch (JsonException)
             {
