@@ -157,9 +157,9 @@ namespace Evvelio.Net.Storage.Ftp.API
                             if (ftpResponse.Succeeded())
                             {
                                 // Send stor command
-                                var command = connection.SendCommand("STOR " + Path.GetFileName(localFilePath));
+                                var storResponse = connection.SendCommand("STOR " + Path.GetFileName(localFilePath));
 
-                                if (command.Id == 150 || command.Id == 125)
+                                if (storResponse.Id == 150 || storResponse.Id == 125)
                                 {
                                     try
                                     {
@@ -172,12 +172,12 @@ namespace Evvelio.Net.Storage.Ftp.API
                                     }
                                 }
                                 else
-                                    ftpResponse = FtpResult.Error("Error uploading", command);
+                                    ftpResponse = FtpResult.Error("Error uploading", storResponse);
 
                                 //  Close data connection
                                 dataConnection.Close();
 
-                                if (command.Id == 150 || command.Id == 125)
+                                if (storResponse.Id == 150 || storResponse.Id == 125)
                                 {
                                     // Read final response
                                     FtpResponse lastResponse = connection.ReadResponse();
