@@ -37,7 +37,7 @@ namespace Evvelio.Net.Storage.Ftp.API
                     DataConnection dataConnection;
                     // Inverted flag: true means the transfer was not cancelled, and it is set to
                     // false when the user cancels.
-                    bool canceled = true;
+                    bool notCanceled = true;
                     bool retrStarted = false;
 
                     // open connection
@@ -78,7 +78,7 @@ namespace Evvelio.Net.Storage.Ftp.API
                                     prog(progress);
                                     if (oc.Cancel)
                                     {
-                                        canceled = false;
+                                        notCanceled = false;
                                         break;
                                     }
                                     bytesRead = dataConnection.Read(this.buffer, 0, this.buffer.Length);
@@ -125,7 +125,7 @@ namespace Evvelio.Net.Storage.Ftp.API
                         if (lastResponse == null)
                             result = FtpResult.Error("Error downloading ");
 
-                        else if (!canceled)
+                        else if (!notCanceled)
                             result = FtpResult.CanceledByUser("Download Canceled by user");
                     }
 
@@ -143,7 +143,7 @@ namespace Evvelio.Net.Storage.Ftp.API
                 prog =>
                 {
                     FtpResult ftpResponse;
-                    bool canceled = true;
+                    bool notCanceled = true;
 
                     try
                     {
@@ -164,7 +164,7 @@ namespace Evvelio.Net.Storage.Ftp.API
                                     try
                                     {
                                         // Send Data
-                                        canceled = SendFile(fs, dataConnection, prog, oc);
+                                        notCanceled = SendFile(fs, dataConnection, prog, oc);
                                     }
                                     catch (Exception e)
                                     {
@@ -194,7 +194,7 @@ namespace Evvelio.Net.Storage.Ftp.API
 
                             // A cancel takes priority over both success and the server's error
                             // reply.
-                            if (!canceled)
+                            if (!notCanceled)
                                 ftpResponse =  FtpResult.CanceledByUser("Uploading canceled by user");
                         }
                     }
@@ -217,7 +217,7 @@ namespace Evvelio.Net.Storage.Ftp.API
         {
             long progress = 0;
             int bytesRead = 0;
-            bool canceled = true;
+            bool notCanceled = true;
 
             do
             {
@@ -225,7 +225,7 @@ namespace Evvelio.Net.Storage.Ftp.API
 
                 if (oc.Cancel)
                 {
-                    canceled = false;
+                    notCanceled = false;
                     break;
                 }
 
@@ -239,7 +239,7 @@ namespace Evvelio.Net.Storage.Ftp.API
 
             } while (bytesRead > 0);
 
-            return canceled;
+            return notCanceled;
         }
 
     }
