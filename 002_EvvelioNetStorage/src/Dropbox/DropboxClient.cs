@@ -204,12 +204,12 @@ namespace Evvelio.Net.Storage.Dropbox
                         return;
                     }
 
-                    DropboxEntry temp = new DropboxEntry(meta as Hashtable,
+                    DropboxEntry loadedFolder = new DropboxEntry(meta as Hashtable,
                             culture);
 
                     // Only the children are copied into the existing entry, so references that
                     // callers hold to that entry remain valid.
-                    entry.SetContents(temp.Children);
+                    entry.SetContents(loadedFolder.Children);
 
                     CurrentFolder = entry;
                     FireOperationComplete(Operation.RefreshFolder,
