@@ -203,11 +203,10 @@ Imports DirectMailClient.Email.Tools
         If Not Connect(oAcc) Then
             Exit Sub
         End If
-        Dim oFolderNames As New List(Of String)(New String() {"Inbox", "Sent", "Trash", "Drafts"})
-        For Each sF As String In oFolderNames
+        For Each sFolder As String In New List(Of String)(New String() {"Inbox", "Sent", "Trash", "Drafts"})
             Dim selInfo As MailboxSelectionInfo
             Try
-                selInfo = oImap.Examine(sF)
+                selInfo = oImap.Examine(sFolder)
                 If Not selInfo Is Nothing Then
                     Continue For
                 End If
@@ -216,8 +215,8 @@ Imports DirectMailClient.Email.Tools
                 LogEC.LogIt(ex.ToString())
             End Try
             Try
-                oImap.CreateMailbox(Nothing, sF)
-                oImap.Subscribe(sF)
+                oImap.CreateMailbox(Nothing, sFolder)
+                oImap.Subscribe(sFolder)
             Catch ex As Exception
                 LogEC.LogIt(ex.ToString())
                 bErrors = True
@@ -337,8 +336,7 @@ Imports DirectMailClient.Email.Tools
             Return Nothing
         End If
         lResultList.Clear()
-        Dim strCriteria As New StringSearchCriteria("HEADER", "Message-ID """ + markedMsgInfo.sMessageID + """")
-        lResultList = Me.oImap.ListMessages(strCriteria)
+        lResultList = Me.oImap.ListMessages(New StringSearchCriteria("HEADER", "Message-ID """ + markedMsgInfo.sMessageID + """"))
         If lResultList Is Nothing Then
             Return Nothing
         End If
@@ -500,8 +498,7 @@ Imports DirectMailClient.Email.Tools
             Dim bErrors As Boolean
             Dim oFolderEntries As New ImapFoldersXML
             bErrors = False
-            Dim oMailboxes As IEnumerable(Of Evvelio.Net.Mail.Imap.Mailbox) = oImap.ListMailboxes(Nothing, False)
-            For Each Mbox As Evvelio.Net.Mail.Imap.Mailbox In oMailboxes
+            For Each Mbox As Evvelio.Net.Mail.Imap.Mailbox In oImap.ListMailboxes(Nothing, False)
                 If Not EnumerateMaiboxes(oFolderEntries, Mbox) Then
                     bErrors = True
                 End If
@@ -583,31 +580,31 @@ Imports DirectMailClient.Email.Tools
             Exit Sub
         End If
         Try
-            Dim oProtocolInfo As New DirectMailClient.util.IMAPFolderInfoStruct
+            Dim oFolderInfo As New DirectMailClient.util.IMAPFolderInfoStruct
             Dim reply As Message
             Dim selInfo As MailboxSelectionInfo = oImap.Examine(sFolderName)
 
             If Not selInfo Is Nothing Then
-                oProtocolInfo.iMessagesCount = selInfo.MessageCount
-                oProtocolInfo.iRecentMessages = selInfo.Unseen
-                oProtocolInfo.sFolderName = sFolderName
-                oProtocolInfo.sAccountUID = oAcc.sAccountUID
+                oFolderInfo.iMessagesCount = selInfo.MessageCount
+                oFolderInfo.iRecentMessages = selInfo.Unseen
+                oFolderInfo.sFolderName = sFolderName
+                oFolderInfo.sAccountUID = oAcc.sAccountUID
             End If
 
-            Dim cds1 As New DirectMailClient.util.COPYDATASTRUCT
-            cds1.dwData = 1
-            cds1.cbData = Marshal.SizeOf(GetType(DirectMailClient.util.IMAPFolderInfoStruct))
-            cds1.lpData = Marshal.AllocHGlobal(cds1.cbData)
+            Dim cds As New DirectMailClient.util.COPYDATASTRUCT
+            cds.dwData = 1
+            cds.cbData = Marshal.SizeOf(GetType(DirectMailClient.util.IMAPFolderInfoStruct))
+            cds.lpData = Marshal.AllocHGlobal(cds.cbData)
             ' False is passed because the buffer was just allocated and holds no earlier
             ' structure to release.
-            Marshal.StructureToPtr(oProtocolInfo, cds1.lpData, False)
-            Dim cds2 As IntPtr = Marshal.AllocHGlobal(Marshal.SizeOf(cds1))
-            Marshal.StructureToPtr(cds1, cds2, False)
-            reply = Message.Create(clientWnd, DirectMailClient.util.WM_COPYDATA, New System.IntPtr(1), cds2)
+            Marshal.StructureToPtr(oFolderInfo, cds.lpData, False)
+            Dim pcds As IntPtr = Marshal.AllocHGlobal(Marshal.SizeOf(cds))
+            Marshal.StructureToPtr(cds, pcds, False)
+            reply = Message.Create(clientWnd, DirectMailClient.util.WM_COPYDATA, New System.IntPtr(1), pcds)
             MessageWindow.SendMessage(reply)
             Dim result As Integer = reply.Result.ToInt32
-            Marshal.FreeHGlobal(cds1.lpData)
-            Marshal.FreeHGlobal(cds2)
+            Marshal.FreeHGlobal(cds.lpData)
+            Marshal.FreeHGlobal(pcds)
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
             PostMessage(Message.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.FETCHING_FOLDERS_LIST_FAILED), IntPtr.Zero))
@@ -628,9 +625,7 @@ Imports DirectMailClient.Email.Tools
                 serializer.Serialize(sw, msgInfo)
                 Dim buffer As Byte() = Encoding.UTF8.GetBytes(sw.ToString())
                 sw.Close()
-                Dim oMessage As New OpenNETCF.WindowsCE.Messaging.Message(buffer)
-                Dim crStatus As OpenNETCF.WindowsCE.Messaging.ReadWriteResult = omaP2PQueue.Send(oMessage)
-                If crStatus <> OpenNETCF.WindowsCE.Messaging.ReadWriteResult.Success Then
+                If omaP2PQueue.Send(New OpenNETCF.WindowsCE.Messaging.Message(buffer)) <> OpenNETCF.WindowsCE.Messaging.ReadWriteResult.Success Then
                     Return 0
                 End If
                 msg = Nothing
@@ -655,17 +650,14 @@ Imports DirectMailClient.Email.Tools
             End If
 
             ' Select the current folder
-            Dim selInfo As MailboxSelectionInfo = oImap.Select(mailbox_name)
-
-            If selInfo Is Nothing Then
+            If oImap.Select(mailbox_name) Is Nothing Then
                 Exit Sub
             End If
             ' Serialize all folder related info from a sequence to ANOTHER, in a FILE.
             Dim sFolderInfoFileName As String = DirectMailClient.EmailClientAppSettings.Instance.RootDirectoryPath + "Temporary\" + util.ConvertStringToValidFileName(mailbox_name) + "_" + oAcc.sAccountUID + ".xml"
 
             ' IMAP SEARCH command
-            Dim oMessageSearch As New SearchCriteria()
-            Dim searchResults As MessageSequence = oImap.SearchMessages(oMessageSearch)
+            Dim searchResults As MessageSequence = oImap.SearchMessages(New SearchCriteria())
 
             ' With no search results the saved set is deleted and the method exits without
             ' posting folder info or an error.
@@ -700,10 +692,9 @@ Imports DirectMailClient.Email.Tools
 
             Dim startFrom As Integer = 0
             Dim iLast20Seqs As New MessageSequence
-            Dim iLastSeq As New MessageSequence
+            Dim iVanishedSeqs As New MessageSequence
             If Me.crtImapOperation = util.eIMAPOperations.IMAP_GET_MESSAGES_INFO Or Me.crtImapOperation = util.eIMAPOperations.MAIL_LIST Then
-                Dim diffSeq As IEnumerable(Of Integer) = searchResults.Difference(previousMessageSeq)
-                messagesToBeFetched.AddRange(diffSeq)
+                messagesToBeFetched.AddRange(searchResults.Difference(previousMessageSeq))
                 Dim iCount As Integer = 0
                 If messagesToBeFetched.Count > 0 Then
                     ' This walks the difference from its last entry back, taking at most
@@ -731,17 +722,16 @@ Imports DirectMailClient.Email.Tools
             If previousMessageSeq.Count > 0 Then
                 messagesToBeFetched.Clear()
                 messagesToBeFetched.AddRange(previousMessageSeq)
-                iLastSeq.Clear()
+                iVanishedSeqs.Clear()
                 ' Sequence numbers the client knows but the server no longer returns are
                 ' dropped here. The loop runs over the copy in messagesToBeFetched, so
                 ' removing items from previousMessageSeq does not disturb the list being
                 ' walked.
-                Dim iDifferenceSeq As IEnumerable(Of Integer) = previousMessageSeq.Difference(searchResults)
-                iLastSeq.AddRange(iDifferenceSeq)
-                If iLastSeq.Count > 0 Then
+                iVanishedSeqs.AddRange(previousMessageSeq.Difference(searchResults))
+                If iVanishedSeqs.Count > 0 Then
                     For i As Integer = 0 To messagesToBeFetched.Count - 1
-                        For z As Integer = 0 To iLastSeq.Count - 1
-                            If messagesToBeFetched(i) = iLastSeq(z) Then
+                        For z As Integer = 0 To iVanishedSeqs.Count - 1
+                            If messagesToBeFetched(i) = iVanishedSeqs(z) Then
                                 previousMessageSeq.Remove(messagesToBeFetched(i))
                             End If
                         Next
@@ -784,8 +774,7 @@ Imports DirectMailClient.Email.Tools
 
             Dim lFoundMessages As New List(Of Evvelio.Net.Mail.Imap.MessageInfo)
             Dim oCriteriaCollection As New SearchCriteriaCollection
-            Dim oStrCriteria As New StringSearchCriteria("HEADER", "Message-ID """ + messageUID + """")
-            oCriteriaCollection.Add(oStrCriteria)
+            oCriteriaCollection.Add(New StringSearchCriteria("HEADER", "Message-ID """ + messageUID + """"))
             oImap.Select(mailbox_name)
             lFoundMessages = oImap.ListMessages(oCriteriaCollection)
             If lFoundMessages Is Nothing OrElse lFoundMessages.Count <= 0 Then
@@ -835,8 +824,7 @@ Imports DirectMailClient.Email.Tools
 
             Dim lFoundMessages As New List(Of Evvelio.Net.Mail.Imap.MessageInfo)
             Dim oCriteriaCollection As New SearchCriteriaCollection
-            Dim oStrCriteria As New StringSearchCriteria("HEADER", "Message-ID """ + messageUID + """")
-            oCriteriaCollection.Add(oStrCriteria)
+            oCriteriaCollection.Add(New StringSearchCriteria("HEADER", "Message-ID """ + messageUID + """"))
             oImap.Select(mailbox_name)
             lFoundMessages = oImap.ListMessages(oCriteriaCollection)
             If lFoundMessages Is Nothing OrElse lFoundMessages.Count <= 0 Then

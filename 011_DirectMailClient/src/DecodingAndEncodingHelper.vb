@@ -23,9 +23,9 @@ Public Class DecodingAndEncodingHelper
     Public Shared Function HTMLtoPlainText(ByVal HTMLText As String) As String
         ' Htmlmailer turns the HTML into its text form, and entities left in that text are decoded
         ' afterwards.
-        Dim lobj As New Htmlmailer(sCode)
-        lobj.MessageHTML = HTMLText
-        Return DecodeXMLTags(lobj.MessageText)
+        Dim oMailer As New Htmlmailer(sCode)
+        oMailer.MessageHTML = HTMLText
+        Return DecodeXMLTags(oMailer.MessageText)
     End Function
 
     ''' <summary>
@@ -180,16 +180,16 @@ Public Class DecodingAndEncodingHelper
     ''' This function retrieves the File Name for an attachment.
     ''' </summary>
     ''' <param name="oMime">The Mime object holding the attachment data</param>
-    ''' <param name="iPartCount">The part number for which Filename should be retrieved</param>
+    ''' <param name="iPartIndex">The part number for which Filename should be retrieved</param>
     ''' <returns>False if message body is empty.</returns>
     ''' <remarks>No attachment information needed.</remarks>
-    Private Shared Function GetAttachementFileNameFromPart(ByVal oMime As nsoftware.IPWorks.Mime, ByVal iPartCount As Integer, ByVal bGenerateFileName As Boolean) As String
-        Dim sFileName As String = oMime.PartFilename(iPartCount)
+    Private Shared Function GetAttachementFileNameFromPart(ByVal oMime As nsoftware.IPWorks.Mime, ByVal iPartIndex As Integer, ByVal bGenerateFileName As Boolean) As String
+        Dim sFileName As String = oMime.PartFilename(iPartIndex)
         If String.IsNullOrEmpty(sFileName) Then
             'Message has no actual attachment name - try to manually extract the name
             Try
                 'Try extracting the file name from the Content-Type-Attributes - name part
-                sFileName = Regex.Match(oMime.PartContentTypeAttr(iPartCount), "name=[""]{1}(?<name>[^""]+)""+").Groups("name").Value
+                sFileName = Regex.Match(oMime.PartContentTypeAttr(iPartIndex), "name=[""]{1}(?<name>[^""]+)""+").Groups("name").Value
             Catch ex As ArgumentException
                 sFileName = ""
             End Try
@@ -202,7 +202,7 @@ Public Class DecodingAndEncodingHelper
                 ' & binds looser than +, so the index is incremented first: part 2 of type
                 ' image/jpeg becomes "3.jpg". SaveAttachments generates names the same way, so it
                 ' can match these generated names.
-                sFileName = iPartCount + 1 & GetFileExtensionByContentType(oMime.PartContentType(iPartCount))
+                sFileName = iPartIndex + 1 & GetFileExtensionByContentType(oMime.PartContentType(iPartIndex))
             End If
         End If
         Return sFileName
@@ -212,33 +212,33 @@ Public Class DecodingAndEncodingHelper
     ''' This function checks if a part is an attachment.
     ''' </summary>
     ''' <param name="oMime">The Mime object holding the attachment data</param>
-    ''' <param name="iPartCount">The part number that is checked for attachment</param>
+    ''' <param name="iPartIndex">The part number that is checked for attachment</param>
     ''' <returns>False for the part is no attachment, true for the part is an attachment.</returns>
     ''' <remarks>No attachment information needed.</remarks>
-    Private Shared Function IsAttachment(ByVal oMime As nsoftware.IPWorks.Mime, ByVal iPartCount As Integer) As Boolean
+    Private Shared Function IsAttachment(ByVal oMime As nsoftware.IPWorks.Mime, ByVal iPartIndex As Integer) As Boolean
         'Was attachment saved well-formed by Content-Disposition?
-        If oMime.PartContentDisposition(iPartCount) = "attachment" Then
+        If oMime.PartContentDisposition(iPartIndex) = "attachment" Then
             Return True
         End If
 
         'Is attachment saved by Content-type of image, application or audio?
-        If oMime.PartContentType(iPartCount).Trim.StartsWith("image") _
-          Or oMime.PartContentType(iPartCount).Trim.StartsWith("application") _
-          Or oMime.PartContentType(iPartCount).Trim.StartsWith("audio") Then
+        If oMime.PartContentType(iPartIndex).Trim.StartsWith("image") _
+          Or oMime.PartContentType(iPartIndex).Trim.StartsWith("application") _
+          Or oMime.PartContentType(iPartIndex).Trim.StartsWith("audio") Then
             Return True
         End If
         ' This is reached only for parts with no exact "attachment" disposition and no image,
         ' application or audio type, so an inline image has already been counted above. Inline
         ' text and message/rfc822 parts count only when they carry a file name.
-        If oMime.PartContentDisposition(iPartCount).Trim.StartsWith("inline") Then
-            If Not oMime.PartContentType(iPartCount).Trim.StartsWith("text") AndAlso Not oMime.PartContentType(iPartCount).StartsWith("message/rfc822") Then
+        If oMime.PartContentDisposition(iPartIndex).Trim.StartsWith("inline") Then
+            If Not oMime.PartContentType(iPartIndex).Trim.StartsWith("text") AndAlso Not oMime.PartContentType(iPartIndex).StartsWith("message/rfc822") Then
                 Return True
             Else
                 'Try getting file name from part even if it is text
                 'In some instances we actually do get a filename from text
                 'Therefore we just need to try this and validate if this works
                 'If there is a file name present
-                Return Not String.IsNullOrEmpty(GetAttachementFileNameFromPart(oMime, iPartCount, False))
+                Return Not String.IsNullOrEmpty(GetAttachementFileNameFromPart(oMime, iPartIndex, False))
             End If
         End If
 
@@ -488,9 +488,7 @@ Public Class DecodingAndEncodingHelper
                 ' This comparison is exact, unlike the trimmed prefix checks above. Any other part
                 ' type is appended as charset-decoded text.
                 If oMime.PartContentType(i) = "text/html" Then
-                    Dim partText As String
-                    partText = DecodeTextUsingCharset(oMime.PartDecodedString(i), ResturnCharSetName(oMime.PartContentTypeAttr(i)))
-                    extractedMessage &= HTMLtoPlainText(partText)
+                    extractedMessage &= HTMLtoPlainText(DecodeTextUsingCharset(oMime.PartDecodedString(i), ResturnCharSetName(oMime.PartContentTypeAttr(i))))
                     Continue For
                 End If
 
@@ -515,9 +513,7 @@ Public Class DecodingAndEncodingHelper
                 End If
 
                 If oMime.PartContentType(i) = "text/html" Then
-                    Dim partText As String
-                    partText = DecodeTextUsingCharset(oMime.PartDecodedString(i), ResturnCharSetName(oMime.PartContentTypeAttr(i)))
-                    extractedMessage &= HTMLtoPlainText(partText)
+                    extractedMessage &= HTMLtoPlainText(DecodeTextUsingCharset(oMime.PartDecodedString(i), ResturnCharSetName(oMime.PartContentTypeAttr(i))))
                     Continue For
                 End If
 
@@ -553,9 +549,7 @@ Public Class DecodingAndEncodingHelper
                 If oUsedMime.PartContentType(i) = ReturnRequestedContentType(RequestedMessageFormat) Then
                     bFormatFound = True
                     If RequestedMessageFormat = util.eMessageFormats.HTML Then
-                        Dim partText As String
-                        partText = DecodeTextUsingCharset(oUsedMime.PartDecodedString(i), ResturnCharSetName(oUsedMime.PartContentTypeAttr(i)))
-                        sMessage &= HTMLtoPlainText(partText)
+                        sMessage &= HTMLtoPlainText(DecodeTextUsingCharset(oUsedMime.PartDecodedString(i), ResturnCharSetName(oUsedMime.PartContentTypeAttr(i))))
                     Else
                         sMessage = DecodeTextUsingCharset(oUsedMime.PartDecodedString(i), ResturnCharSetName(oUsedMime.PartContentTypeAttr(i)))
                     End If
@@ -571,10 +565,7 @@ Public Class DecodingAndEncodingHelper
 
                 If Not IsAttachment(oUsedMime, i) Then
                     If oUsedMime.PartContentType(i).Trim().StartsWith("text/html") Then
-                        Dim partText As String
-                        partText = DecodeTextUsingCharset(oUsedMime.PartDecodedString(i), ResturnCharSetName(oUsedMime.PartContentTypeAttr(i)))
-
-                        sMessage += HTMLtoPlainText(partText)
+                        sMessage += HTMLtoPlainText(DecodeTextUsingCharset(oUsedMime.PartDecodedString(i), ResturnCharSetName(oUsedMime.PartContentTypeAttr(i))))
 
                         Exit For
                     Else
@@ -592,37 +583,36 @@ Public Class DecodingAndEncodingHelper
     Private Shared Function WriteHeaderDataToEmailFile(oMailMessage As MailMessage, fileNameWithPath As String) _
                                                         As Boolean
         Try
-            Dim eventCategoryStringBuilder As New System.Text.StringBuilder()
-            eventCategoryStringBuilder.AppendLine("Message-ID: " & oMailMessage.messageID)
+            Dim headersBuilder As New System.Text.StringBuilder()
+            headersBuilder.AppendLine("Message-ID: " & oMailMessage.messageID)
             ' RFC 5322 form: English day and month names, and the zone as +hhmm without a colon.
-            eventCategoryStringBuilder.AppendLine("Date: " & Regex.Replace(oMailMessage.dateMsg.ToString("ddd, dd MMM yyyy HH':'mm':'ss zzzz", Globalization.CultureInfo.InvariantCulture), ":(\d\d)$", "$1"))
+            headersBuilder.AppendLine("Date: " & Regex.Replace(oMailMessage.dateMsg.ToString("ddd, dd MMM yyyy HH':'mm':'ss zzzz", Globalization.CultureInfo.InvariantCulture), ":(\d\d)$", "$1"))
             ' Display names and the subject go through EncodeSingleText, while the address parts
             ' are written as given.
-            eventCategoryStringBuilder.AppendLine("From: " & EncodeEmailAddresses(oMailMessage.from))
-            eventCategoryStringBuilder.AppendLine("To: " & EncodeEmailAddresses(oMailMessage.toField))
-            eventCategoryStringBuilder.AppendLine("CC: " & EncodeEmailAddresses(oMailMessage.cc))
-            eventCategoryStringBuilder.AppendLine("BCC: " & EncodeEmailAddresses(oMailMessage.bcc))
-            eventCategoryStringBuilder.AppendLine("Subject: " & EncodeSingleText(oMailMessage.subject))
-            Dim eventCategoryVersion = System.Reflection.Assembly.GetExecutingAssembly().GetName()
-            Dim version = eventCategoryVersion.Version
+            headersBuilder.AppendLine("From: " & EncodeEmailAddresses(oMailMessage.from))
+            headersBuilder.AppendLine("To: " & EncodeEmailAddresses(oMailMessage.toField))
+            headersBuilder.AppendLine("CC: " & EncodeEmailAddresses(oMailMessage.cc))
+            headersBuilder.AppendLine("BCC: " & EncodeEmailAddresses(oMailMessage.bcc))
+            headersBuilder.AppendLine("Subject: " & EncodeSingleText(oMailMessage.subject))
+            Dim version = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version
             If version IsNot Nothing Then
-                eventCategoryStringBuilder.AppendLine("X-Mailer: Pronto Email Client " & (version.Major) & "." & (version.Minor))
+                headersBuilder.AppendLine("X-Mailer: Pronto Email Client " & (version.Major) & "." & (version.Minor))
             End If
 
 
             ' FileMode.Create truncates any existing file. This header block must be written
             ' before the body is appended after it.
             Dim fs As New System.IO.FileStream(fileNameWithPath, System.IO.FileMode.Create)
-            Dim eventCategoryBinaryWriter As New System.IO.BinaryWriter(fs, System.Text.Encoding.Default)
+            Dim headersWriter As New System.IO.BinaryWriter(fs, System.Text.Encoding.Default)
 
             'write the headers data into the file and close it.
-            eventCategoryBinaryWriter.BaseStream.Position = 0
+            headersWriter.BaseStream.Position = 0
             ' No empty line is added after the headers. The encoded body, produced with
             ' IncludeHeaders=True, follows directly.
-            eventCategoryBinaryWriter.Write(System.Text.Encoding.Default.GetBytes(eventCategoryStringBuilder.ToString()))
-            eventCategoryBinaryWriter.Flush()
+            headersWriter.Write(System.Text.Encoding.Default.GetBytes(headersBuilder.ToString()))
+            headersWriter.Flush()
 
-            eventCategoryBinaryWriter.Close()
+            headersWriter.Close()
 
             fs.Close()
 
@@ -1058,10 +1048,10 @@ Public Class DecodingAndEncodingHelper
         Dim lstResult As New List(Of String)
 
         For iPos = 0 To sText.Length - 1
-            Dim myBytes As Byte() = System.Text.Encoding.UTF8.GetBytes(CStr(sText(iPos)))
+            Dim charBytes As Byte() = System.Text.Encoding.UTF8.GetBytes(CStr(sText(iPos)))
             sData &= sText(iPos)
 
-            iCodedLength += (myBytes.Length)
+            iCodedLength += (charBytes.Length)
 
 
             ' A chunk is closed once its UTF-8 byte count times three passes 64, since each byte
@@ -1070,10 +1060,10 @@ Public Class DecodingAndEncodingHelper
             ' character's bytes are never split across chunks. The last character always closes
             ' the final chunk.
             If (iCodedLength * 3 > 64) Or iPos = sText.Length - 1 Then
-                Dim myBytes2 As Byte() = System.Text.Encoding.UTF8.GetBytes(sData.ToString())
+                Dim chunkBytes As Byte() = System.Text.Encoding.UTF8.GetBytes(sData.ToString())
                 ' The UTF-8 bytes are turned into a string through the default code page so the
                 ' encoder sees one character per byte.
-                nc.DecodedData = System.Text.Encoding.Default.GetString(myBytes2, 0, myBytes2.Length)
+                nc.DecodedData = System.Text.Encoding.Default.GetString(chunkBytes, 0, chunkBytes.Length)
                 nc.Format = NetcodeFormats.fmtQP
                 nc.EncodeToString()
                 Dim enc As String = nc.EncodedData
@@ -1134,23 +1124,22 @@ Public Class DecodingAndEncodingHelper
 
         ' Encode with quoted-printable for UTF8
         Dim sEncoding As String = System.Text.Encoding.UTF8.WebName
-        Dim arrText As String() = EncodeUTF8TextToQuotedPrintable(sText)
 
-        For Each s As String In arrText
-            Dim l As String = s
+        For Each s As String In EncodeUTF8TextToQuotedPrintable(sText)
+            Dim sChunk As String = s
             ' Underscores are escaped before spaces are turned into underscores, because in this Q
             ' form an underscore decodes as a space. A ? is escaped because it delimits the
             ' encoded word.
-            l = l.Replace("_", "=5F")
-            l = l.Replace("?", "=3F")
-            l = l.Replace(" "c, "_"c)
+            sChunk = sChunk.Replace("_", "=5F")
+            sChunk = sChunk.Replace("?", "=3F")
+            sChunk = sChunk.Replace(" "c, "_"c)
 
             If sResult = "" Then
-                sResult = String.Format(ptrn, sEncoding, "Q", l)
+                sResult = String.Format(ptrn, sEncoding, "Q", sChunk)
             Else
                 ' Each later chunk becomes a separate encoded word on a folded continuation line
                 ' that starts with CRLF and a space, so long text spans several header lines.
-                sResult &= vbCrLf & " " & String.Format(ptrn, sEncoding, "Q", l)
+                sResult &= vbCrLf & " " & String.Format(ptrn, sEncoding, "Q", sChunk)
             End If
         Next
         Return sResult

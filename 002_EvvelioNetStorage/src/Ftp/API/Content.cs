@@ -37,7 +37,7 @@ namespace Evvelio.Net.Storage.Ftp.API
                     DataConnection dataConnection;
                     // Inverted flag: true means the transfer was not cancelled, and it is set to
                     // false when the user cancels.
-                    bool canceled = true;
+                    bool notCanceled = true;
                     bool retrStarted = false;
 
                     // open connection
@@ -48,8 +48,7 @@ namespace Evvelio.Net.Storage.Ftp.API
                         return result;
 
                     // If the file exists, it should get overwritten. 
-                    string savePath = StringTools.CleanFileName(entry.ToString());
-                    string localPath = Path.Combine(localDir, savePath);
+                    string localPath = Path.Combine(localDir, StringTools.CleanFileName(entry.ToString()));
 
                     try
                     {
@@ -79,7 +78,7 @@ namespace Evvelio.Net.Storage.Ftp.API
                                     prog(progress);
                                     if (oc.Cancel)
                                     {
-                                        canceled = false;
+                                        notCanceled = false;
                                         break;
                                     }
                                     bytesRead = dataConnection.Read(this.buffer, 0, this.buffer.Length);
@@ -126,7 +125,7 @@ namespace Evvelio.Net.Storage.Ftp.API
                         if (lastResponse == null)
                             result = FtpResult.Error("Error downloading ");
 
-                        else if (!canceled)
+                        else if (!notCanceled)
                             result = FtpResult.CanceledByUser("Download Canceled by user");
                     }
 
@@ -144,7 +143,7 @@ namespace Evvelio.Net.Storage.Ftp.API
                 prog =>
                 {
                     FtpResult ftpResponse;
-                    bool canceled = true;
+                    bool notCanceled = true;
 
                     try
                     {
@@ -158,14 +157,14 @@ namespace Evvelio.Net.Storage.Ftp.API
                             if (ftpResponse.Succeeded())
                             {
                                 // Send stor command
-                                var command = connection.SendCommand("STOR " + Path.GetFileName(localFilePath));
+                                var storResponse = connection.SendCommand("STOR " + Path.GetFileName(localFilePath));
 
-                                if (command.Id == 150 || command.Id == 125)
+                                if (storResponse.Id == 150 || storResponse.Id == 125)
                                 {
                                     try
                                     {
                                         // Send Data
-                                        canceled = SendFile(fs, dataConnection, prog, oc);
+                                        notCanceled = SendFile(fs, dataConnection, prog, oc);
                                     }
                                     catch (Exception e)
                                     {
@@ -173,12 +172,12 @@ namespace Evvelio.Net.Storage.Ftp.API
                                     }
                                 }
                                 else
-                                    ftpResponse = FtpResult.Error("Error uploading", command);
+                                    ftpResponse = FtpResult.Error("Error uploading", storResponse);
 
                                 //  Close data connection
                                 dataConnection.Close();
 
-                                if (command.Id == 150 || command.Id == 125)
+                                if (storResponse.Id == 150 || storResponse.Id == 125)
                                 {
                                     // Read final response
                                     FtpResponse lastResponse = connection.ReadResponse();
@@ -195,7 +194,7 @@ namespace Evvelio.Net.Storage.Ftp.API
 
                             // A cancel takes priority over both success and the server's error
                             // reply.
-                            if (!canceled)
+                            if (!notCanceled)
                                 ftpResponse =  FtpResult.CanceledByUser("Uploading canceled by user");
                         }
                     }
@@ -218,7 +217,7 @@ namespace Evvelio.Net.Storage.Ftp.API
         {
             long progress = 0;
             int bytesRead = 0;
-            bool canceled = true;
+            bool notCanceled = true;
 
             do
             {
@@ -226,7 +225,7 @@ namespace Evvelio.Net.Storage.Ftp.API
 
                 if (oc.Cancel)
                 {
-                    canceled = false;
+                    notCanceled = false;
                     break;
                 }
 
@@ -240,7 +239,7 @@ namespace Evvelio.Net.Storage.Ftp.API
 
             } while (bytesRead > 0);
 
-            return canceled;
+            return notCanceled;
         }
 
     }
