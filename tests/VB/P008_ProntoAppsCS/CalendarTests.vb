@@ -163,6 +163,10 @@ Public Class CalendarTests
                    Cal.JumpTo(Day1.AddDays(7))
                    Cal.Click(Cal.Form(), "MI_DeleteAppointment")
                    Cal.Click(Cal.Member(Cal.Form(), "frmDeleteElOrSer"), "BT_ThisElement")
+                   ' right after the delete, "next appointment" steps to the series' next occurrence
+                   Cal.Click(Cal.Form(), "MI_NavAppFw")
+                   Assert.NotNull(mCalendar.ShownMyApp)
+                   Assert.Equal(Day1.AddDays(14).AddHours(19), mCalendar.ShownMyApp.InstStart)
                End Sub)
         Assert.True(Ui.WaitFor(Function() Cal.Steps(Day1, 5) = "2027-03-02 19:00 2027-03-03 09:00 2027-03-16 19:00"))
         Ui.Run(Sub()
@@ -176,23 +180,6 @@ Public Class CalendarTests
         Ui.Answer("Yes")
         Assert.True(Ui.WaitFor(Function() Cal.Items().Count = 0))
         Assert.Contains("Appointment deleted.", Ui.TakeOutput())
-    End Sub
-
-    <Fact>
-    Public Sub AfterDeletingAnOccurrenceTheNextAppointmentIsTheSeriesNextOne()
-        Ui.Run(Sub()
-                   Cal.Reset()
-                   Weekly("Choir", Day1.AddHours(19), 3)
-               End Sub)
-        Ui.Open("Calendar")
-        Ui.Run(Sub()
-                   Cal.JumpTo(Day1.AddDays(7))
-                   Cal.Click(Cal.Form(), "MI_DeleteAppointment")
-                   Cal.Click(Cal.Member(Cal.Form(), "frmDeleteElOrSer"), "BT_ThisElement")
-                   Cal.Click(Cal.Form(), "MI_NavAppFw")
-                   Assert.NotNull(mCalendar.ShownMyApp)
-                   Assert.Equal(Day1.AddDays(14).AddHours(19), mCalendar.ShownMyApp.InstStart)
-               End Sub)
     End Sub
 
     <Fact>
